@@ -14,15 +14,13 @@ Public Class AppTools
     Try
 
       appDir = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetModules()(0).FullyQualifiedName)
-      ' Trailing backslash lets the Replace below strip the separator too, leaving a bare file
-      ' name.
       If Not appDir.EndsWith("\") Then
         appDir += "\"
       End If
 
       CMDLineArgs = System.Environment.GetCommandLineArgs()
       appLongName = CMDLineArgs(0)
-      appName = appLongName.Replace(appDir, "")
+      appName = System.IO.Path.GetFileName(appLongName)
       ' Case-sensitive, so "Foo.EXE" gives "Foo.EXE.xml".
       If appName.LastIndexOf(".exe") > 0 Then
         appInitFile = appName.Substring(0, appName.LastIndexOf(".exe")) + ".xml"

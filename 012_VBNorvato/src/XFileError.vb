@@ -22,10 +22,10 @@ Public Class XFileError
     ''' </summary>
     Public Function ReadError() As String
 
-        If myXmlInfo.Item("number") = "0" Then Return ""
-        If myXmlInfo.Item("number") = "" Then Return ""
+        If myXmlInfo.Value("number") = "0" Then Return ""
+        If myXmlInfo.Value("number") = "" Then Return ""
 
-        Return myXmlInfo.Item("number") & " - " & myXmlInfo.Item("description")
+        Return myXmlInfo.Value("number") & " - " & myXmlInfo.Value("description")
 
     End Function
 
