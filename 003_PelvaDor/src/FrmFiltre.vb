@@ -165,7 +165,7 @@ Public Class FrmFiltre
 
             ' On a failed connection this returns before isLoaded is set and before
             ' initialControlSize. The next Load therefore tries again.
-            Dim db As New DBTools(gPPCTelvitia.dbName)
+            Dim db As New SQLiteDBTools(gPPCTelvitia.dbName)
             If db.OpenConnexion = False Then
                 MsgBox("Connexion impossible à la base")
                 Exit Sub
@@ -499,7 +499,7 @@ Public Class FrmFiltre
         valideFiltre = getFiltre()
         If valideFiltre = "" Then Exit Sub
 
-        Dim db As New DBTools(gPPCTelvitia.dbName)
+        Dim db As New SQLiteDBTools(gPPCTelvitia.dbName)
         If db.OpenConnexion = False Then
             MsgBox("connexion impossible")
             Exit Sub
@@ -555,7 +555,7 @@ Public Class FrmFiltre
             CBX_Type.Items.Clear()
         ElseIf CBX_Famille.SelectedIndex > 0 And CBX_Famille.Items.Count > 1 Then
 
-            Dim db As New DBTools(gPPCTelvitia.dbName)
+            Dim db As New SQLiteDBTools(gPPCTelvitia.dbName)
 
             If db.OpenConnexion = False Then
                 MsgBox("connexion impossible")
@@ -632,7 +632,7 @@ Public Class FrmFiltre
 
             CBX_Batiment.Items.Add("")
 
-            Dim db As New DBTools(gPPCTelvitia.dbName)
+            Dim db As New SQLiteDBTools(gPPCTelvitia.dbName)
             If db.OpenConnexion = False Then
                 MsgBox("connexion impossible")
                 Exit Sub
@@ -688,7 +688,7 @@ Public Class FrmFiltre
             CBX_Lieu.Text = ""
             CBX_Niveau.Items.Add("")
 
-            Dim db As New DBTools(gPPCTelvitia.dbName)
+            Dim db As New SQLiteDBTools(gPPCTelvitia.dbName)
             If db.OpenConnexion = False Then
                 MsgBox("connexion impossible")
                 Exit Sub
@@ -743,7 +743,7 @@ Public Class FrmFiltre
             CBX_Lieu.Text = ""
             CBX_Zone.Items.Add("")
 
-            Dim db As New DBTools(gPPCTelvitia.dbName)
+            Dim db As New SQLiteDBTools(gPPCTelvitia.dbName)
             If db.OpenConnexion = False Then
                 MsgBox("connexion impossible")
                 Exit Sub
@@ -789,7 +789,7 @@ Public Class FrmFiltre
             CBX_Lieu.Text = ""
             CBX_Lieu.Items.Add("")
 
-            Dim db As New DBTools(gPPCTelvitia.dbName)
+            Dim db As New SQLiteDBTools(gPPCTelvitia.dbName)
             If db.OpenConnexion = False Then
                 MsgBox("connexion impossible")
                 Exit Sub
@@ -928,7 +928,7 @@ Public Class FrmFiltre
     End Sub
 
     ''' <summary>
-    ''' The database file is checked first because DBTools is given the path directly. The dialog
+    ''' The database file is checked first because SQLiteDBTools is given the path directly. The dialog
     ''' closes with OK only when the count is above 0; otherwise a message is shown and the form
     ''' stays open.
     ''' </summary>
@@ -947,7 +947,7 @@ Public Class FrmFiltre
         ' With no criterion, the click does nothing: no message appears and the dialog stays open.
         If valideFiltre = "" Then Exit Sub
 
-        Dim db As New DBTools(gPPCTelvitia.dbName)
+        Dim db As New SQLiteDBTools(gPPCTelvitia.dbName)
         If db.OpenConnexion = False Then
             MsgBox("connexion impossible")
             Exit Sub

@@ -124,7 +124,7 @@ Partial Public Class FrmMain
         ' ajout des colonnes qui ne sont pas présentes
 
 
-        Dim cDB As New DBTools(gPPCTelvitia.dbName)
+        Dim cDB As New SQLiteDBTools(gPPCTelvitia.dbName)
         If cDB.OpenConnexion() Then
             Dim aDBInfos() As String = cDB.getColumns("ELEMENTS", "COLUMN_NAME")
 
@@ -187,7 +187,7 @@ Partial Public Class FrmMain
         Me.actuelOrder = " [NUM] ASC"
 
         If IO.File.Exists(gPPCTelvitia.dbName) Then
-            Dim vdb As New DBTools(gPPCTelvitia.dbName)
+            Dim vdb As New SQLiteDBTools(gPPCTelvitia.dbName)
             ' This exit skips the keyboard and activation steps at the end, which every other
             ' branch reaches.
             If Not vdb.OpenConnexion() Then
@@ -295,7 +295,7 @@ Partial Public Class FrmMain
         Me.minElement = 0
         Me.maxElement = 0
 
-        Dim cDB As New DBTools(gPPCTelvitia.dbName)
+        Dim cDB As New SQLiteDBTools(gPPCTelvitia.dbName)
 
         If Not cDB.OpenConnexion() Then
             Exit Sub
@@ -321,7 +321,7 @@ Partial Public Class FrmMain
         Dim sImgName As String
         'Lecture de la base systeme pour compléter informations et images
         Dim j As Integer
-        Dim dSysDB As DBTools
+        Dim dSysDB As SQLiteDBTools
         Dim nbFamillesSecondaires As Integer
         Dim entiteNum As Long
 
@@ -352,7 +352,7 @@ Partial Public Class FrmMain
             gPPCTelvitia.sysDBSecondaireIndex = -1
         End If
 
-        dSysDB = New DBTools(dbPPCSysMSecondaire)
+        dSysDB = New SQLiteDBTools(dbPPCSysMSecondaire)
         If Not dSysDB.OpenConnexion() Then
             MsgBox("Connexion impossible à la base systeme " & dbPPCSysMSecondaire)
             MsgBox(dSysDB.DBError)
@@ -452,7 +452,7 @@ Partial Public Class FrmMain
     Private Function loadDB() As Boolean
         Dim bool As Boolean = False
 
-        Dim dOpt As New DBTools(gPPCTelvitia.dbName)
+        Dim dOpt As New SQLiteDBTools(gPPCTelvitia.dbName)
 
         'on recherche les paramètres de la base
 
@@ -503,7 +503,7 @@ Partial Public Class FrmMain
         ' with none validated is stamped with the current app major version.
         Dim Version As String = "10"
 
-        Dim dOpt As New DBTools(gPPCTelvitia.dbName)
+        Dim dOpt As New SQLiteDBTools(gPPCTelvitia.dbName)
 
         If Not dOpt.OpenConnexion() Then
             dOpt = Nothing
@@ -531,12 +531,12 @@ Partial Public Class FrmMain
         Return Version
     End Function
     Private Function login() As Boolean
-        Dim dOpt As DBTools
+        Dim dOpt As SQLiteDBTools
         Dim boolOption As Boolean
         Dim nmbUsers As Long = 0
 
         ' on vérifie si on est en mode SUpErvieur
-        dOpt = New DBTools(gPPCTelvitia.dbName)
+        dOpt = New SQLiteDBTools(gPPCTelvitia.dbName)
 
         ' If the query fails or USERS is empty, no sign-in is asked and UserLog is taken as is.
         If Not dOpt.ExecuteSimpleSQL("SELECT COUNT(NOM) FROM USERS") Is Nothing Then

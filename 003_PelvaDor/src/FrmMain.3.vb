@@ -15,7 +15,7 @@ Partial Public Class FrmMain
 
         '-------------------------
         'Affiche la date de vérif si elle existe
-        Dim dt As DBTools = Nothing
+        Dim dt As SQLiteDBTools = Nothing
         Dim Chaine As String = ""
         Dim DateV As String = ""
         Dim DateA As String = ""
@@ -25,7 +25,7 @@ Partial Public Class FrmMain
 
         Dim TypeExiste As Boolean = False
 
-        dt = New DBTools(gPPCTelvitia.sysDBName)
+        dt = New SQLiteDBTools(gPPCTelvitia.sysDBName)
         If dt.OpenConnexion = True Then
             ' Single quotes are doubled so a quote in FAM or TYPE cannot end the literal. Because
             ' the match uses LIKE, a % or _ in those values still acts as a wildcard. Only the
@@ -135,7 +135,7 @@ Partial Public Class FrmMain
         ' Nothing in this method assigns bResult.
         Dim bResult As Boolean
         Dim Message As String = ""
-        Dim dt As DBTools = Nothing
+        Dim dt As SQLiteDBTools = Nothing
 
         'Affiche la date de vérif si elle existe
         Dim DateV As String = ""
@@ -148,7 +148,7 @@ Partial Public Class FrmMain
         'Test Alarme Actif ?
         If MNUI_DateAlarmes.Checked = True Then
 
-            dt = New DBTools(gPPCTelvitia.sysDBName)
+            dt = New SQLiteDBTools(gPPCTelvitia.sysDBName)
             If dt.OpenConnexion = True Then
 
                 If dt.ExecuteSimpleSQL("SELECT * FROM [TYPES] WHERE [FAM] LIKE '" & Replace(element(GetIndexOfChamps("FAM")), "'", "''") & "' AND [TYPE] LIKE '" & Replace(element(GetIndexOfChamps("TYPE")), "'", "''") & "'") IsNot Nothing Then

@@ -43,7 +43,7 @@ Partial Public Class FrmMain
         ' NULL NOT LIKE '%B%' yields NULL, so without the IS NULL test rows with no TOUREFF would
         ' be skipped. SQLite LIKE ignores ASCII case, so b is excluded too.
         Dim strWhereTourRond As String = " AND ([TOUREFF] NOT LIKE '%B%' OR [TOUREFF] IS NULL) "
-        Dim MyDBLocal As VBNorvato.DBTools
+        Dim MyDBLocal As VBNorvato.SQLiteDBTools
         Dim lastIndex As Integer
         ' The dialogs at the end fire only when the loaded NUM differs from this one, or when move
         ' is 8.
@@ -55,7 +55,7 @@ Partial Public Class FrmMain
 
         If NBElement > 0 And Not gPPCTelvitia.dbName = "" Then
 
-            MyDBLocal = New VBNorvato.DBTools(gPPCTelvitia.dbName)
+            MyDBLocal = New VBNorvato.SQLiteDBTools(gPPCTelvitia.dbName)
             If Not MyDBLocal.OpenConnexion Then
                 MyDBLocal = Nothing
                 ' Nothing below runs; the screen keeps the previous record.
@@ -323,7 +323,7 @@ Partial Public Class FrmMain
         If Not element(GetIndexOfChamps("FAM")) = "" And Not element(GetIndexOfChamps("TYPE")) = "" Then
             Dim resultatDB As Object
             Dim mysql As String
-            Dim MyDBLocal As VBNorvato.DBTools
+            Dim MyDBLocal As VBNorvato.SQLiteDBTools
 
             ' LIKE rather than =: quotes are doubled, but % and _ in a code still act as wildcards
             ' and ASCII case is ignored. Only the first matching row counts.
@@ -332,7 +332,7 @@ Partial Public Class FrmMain
                 "' AND [TYPE] LIKE '" & _
                 element(GetIndexOfChamps("TYPE")).Replace("'", "''") & "'"
 
-            MyDBLocal = New VBNorvato.DBTools(gPPCTelvitia.sysDBName)
+            MyDBLocal = New VBNorvato.SQLiteDBTools(gPPCTelvitia.sysDBName)
 
             resultatDB = MyDBLocal.ExecuteSimpleSQL(mysql)
             If Not resultatDB Is Nothing Then
@@ -435,7 +435,7 @@ Partial Public Class FrmMain
         ' raises no dialogs and does not map family tags. The connection is opened even when
         ' NBElement is 0.
         Dim i As Integer
-        Dim MyDBLocal As New VBNorvato.DBTools(gPPCTelvitia.dbName)
+        Dim MyDBLocal As New VBNorvato.SQLiteDBTools(gPPCTelvitia.dbName)
         If Not MyDBLocal.OpenConnexion Then
             MyDBLocal = Nothing
             MsgBox("Connexion impossible")

@@ -45,8 +45,8 @@ Partial Public Class FrmMain
             Exit Function
         End If
 
-        Dim DB As DBTools
-        DB = New DBTools(gPPCTelvitia.dbName)
+        Dim DB As SQLiteDBTools
+        DB = New SQLiteDBTools(gPPCTelvitia.dbName)
 
         If DB.OpenConnexion() = False Then
             MsgBox("Problème de connexion à la base")
@@ -479,7 +479,7 @@ Partial Public Class FrmMain
     Public Function SuivantNonVu() As Int32
 
         'recherche du prochain ou index>index
-        Dim DB As DBTools
+        Dim DB As SQLiteDBTools
         Dim sql As String
 
         If System.IO.File.Exists(gPPCTelvitia.dbName) = False Then Exit Function
@@ -502,7 +502,7 @@ Partial Public Class FrmMain
 
         sql = sql & " ORDER BY [NUM] ASC LIMIT 1"
 
-        DB = New DBTools(gPPCTelvitia.dbName)
+        DB = New SQLiteDBTools(gPPCTelvitia.dbName)
 
         If DB.OpenConnexion = False Then
             DB = Nothing
@@ -529,7 +529,7 @@ Partial Public Class FrmMain
     ''' </summary>
     Public Function PrecedentVu() As Int32
 
-        Dim DB As DBTools
+        Dim DB As SQLiteDBTools
         Dim sql As String
         Dim element As Int32
 
@@ -546,7 +546,7 @@ Partial Public Class FrmMain
         If Not getFiltre() = "" Then sql = sql & " AND " & getFiltre()
         sql = sql & " ORDER BY [NUM] DESC LIMIT 1"
 
-        DB = New DBTools(gPPCTelvitia.dbName)
+        DB = New SQLiteDBTools(gPPCTelvitia.dbName)
 
         If DB.OpenConnexion = False Then
             DB = Nothing

@@ -7,7 +7,7 @@ Partial Public Class FrmMain
     Private Sub IMNU_FinTravail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles IMNU_FinTravail.Click
         Dim fullDBName As String
         Dim currentDBName As String
-        Dim currentbdd As DBTools
+        Dim currentbdd As SQLiteDBTools
         ' This starts at 1 so that a failed or empty count query counts as "rows remain", and the
         ' source database is then kept rather than deleted.
         Dim valideFinal As Long = 1
@@ -57,7 +57,7 @@ Partial Public Class FrmMain
         ' If an archive with this name already exists, validated rows are appended to it.
         ' Otherwise a new archive is built from a copy of the source.
         If System.IO.File.Exists(fullDBName) Then
-            currentbdd = New DBTools(fullDBName)
+            currentbdd = New SQLiteDBTools(fullDBName)
             If Not currentbdd.OpenConnexion() Then Exit Sub
             ' Déplacement des éléments modifiés dans la base ARCHIVE
             If Not currentbdd.ExecuteSimpleSQL("ATTACH DATABASE """ & currentDBName & """ AS DBSOURCE") Is Nothing Then
@@ -104,7 +104,7 @@ Partial Public Class FrmMain
             ' Création de la base archive
             valide = False
             notValide = True
-            currentbdd = New DBTools(currentDBName)
+            currentbdd = New SQLiteDBTools(currentDBName)
             ' With no validated rows, nothing is copied and the source is left unchanged.
             If Not currentbdd.ExecuteSimpleSQL("SELECT COUNT(NUM) FROM ELEMENTS WHERE (VALID='Y')") Is Nothing Then
                 If currentbdd.dr.Read Then
@@ -127,7 +127,7 @@ Partial Public Class FrmMain
                 System.IO.File.Copy(currentDBName, fullDBName)
 
                 ' On teste le nombres d'éléments
-                currentbdd = New DBTools(fullDBName)
+                currentbdd = New SQLiteDBTools(fullDBName)
                 If Not currentbdd.ExecuteSimpleSQL("SELECT COUNT(*) FROM ELEMENTS WHERE (VALID<>'Y' OR VALID IS NULL)") Is Nothing Then
                     If currentbdd.dr.Read Then
                         valideFinal = CLng(currentbdd.dr(0))
@@ -151,7 +151,7 @@ Partial Public Class FrmMain
 
 
                 If notValide Then
-                    currentbdd = New DBTools(fullDBName)
+                    currentbdd = New SQLiteDBTools(fullDBName)
                     If currentbdd.OpenConnexion() Then
                         If Not currentbdd.ExecuteSimpleSQL("DROP TABLE ELEMENTS") Is Nothing Then
                             ' ELEMENTS is dropped and recreated empty. It must hold every column
@@ -170,7 +170,7 @@ Partial Public Class FrmMain
                     End If
                 Else
                     ' on efface directement les valides
-                    currentbdd = New DBTools(currentDBName)
+                    currentbdd = New SQLiteDBTools(currentDBName)
                     ' Here validated rows are deleted from the source directly, and valideFinal is
                     ' re-read from the source.
                     If Not currentbdd.ExecuteSimpleSQL("DELETE FROM ELEMENTS WHERE (VALID='Y' AND VALID IS NOT NULL)") Is Nothing Then
@@ -191,7 +191,7 @@ Partial Public Class FrmMain
                 ' they are removed here and the archive keeps only validated rows. When
                 ' valideFinal is 0 the copy never had any non-valid rows.
                 If EraseDB And valideFinal > 0 Then
-                    currentbdd = New DBTools(fullDBName)
+                    currentbdd = New SQLiteDBTools(fullDBName)
                     If Not currentbdd.ExecuteSimpleSQL("DELETE FROM ELEMENTS WHERE (VALID<>'Y' OR VALID IS NULL)") Is Nothing Then
                         EraseDB = True
                     End If
@@ -226,7 +226,7 @@ Partial Public Class FrmMain
         Dim myCMD As SQLiteCommand
         Dim myParam As SQLiteParameter
         Dim sqlSTR As String
-        Dim currentbdd As DBTools
+        Dim currentbdd As SQLiteDBTools
 
         If Not System.IO.File.Exists(gPPCTelvitia.dbName) Then
             MsgBox("la base actuelle n'existe plus.")
@@ -252,7 +252,7 @@ Partial Public Class FrmMain
             gParametres.load("LOCALISATION", localTag.Total)
             sqlSTR = "INSERT INTO PARAMS (VALEUR,PARAM) values ($VALEUR,'LOCALISATION')"
 
-            currentbdd = New DBTools(gPPCTelvitia.dbName)
+            currentbdd = New SQLiteDBTools(gPPCTelvitia.dbName)
             If currentbdd.OpenConnexion() Then
                 ' Delete then insert keeps a single LOCALISATION row in PARAMS. If the insert then
                 ' fails, no such row remains.

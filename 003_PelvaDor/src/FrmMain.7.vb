@@ -61,7 +61,7 @@ Partial Public Class FrmMain
             Dim dr As SQLiteDataReader
             ' Characteristic definitions are read from the system database, not from the current
             ' inventory database used for operations.
-            Dim dbT As DBTools = New DBTools(gPPCTelvitia.sysDBName)
+            Dim dbT As SQLiteDBTools = New SQLiteDBTools(gPPCTelvitia.sysDBName)
             ' Disabled first, so any early exit leaves the button off.
             Me.PCB_Caract.Enabled = False
             If Not dbT.OpenConnexion() Then
@@ -219,7 +219,7 @@ Partial Public Class FrmMain
         If Me.element(GetIndexOfChamps("OPAUTOR")).IndexOf("O") > -1 Then
             Dim cmd As SQLiteCommand
             Dim dr As SQLiteDataReader
-            Dim dbT As New DBTools(gPPCTelvitia.dbName)
+            Dim dbT As New SQLiteDBTools(gPPCTelvitia.dbName)
             Dim isCaract As Boolean = False, i As Integer = 0
             Dim Val As New ExtraInfo
             If Not dbT.OpenConnexion() Then

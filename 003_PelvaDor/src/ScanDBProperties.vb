@@ -16,7 +16,7 @@ Public Class ScanDBProperties
 	''' Permet de charger les différentes infos sur la base
 	''' </summary>
 	Public Function loadInfos() As Boolean
-		Dim sqlC As DBTools = New DBTools(dbPathPPCSYS)
+		Dim sqlC As SQLiteDBTools = New SQLiteDBTools(dbPathPPCSYS)
 		Dim rq As String = ""
 
 		If sqlC.OpenConnexion() Then

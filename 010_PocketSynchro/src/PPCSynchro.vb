@@ -36,7 +36,7 @@ Module PPCSynchro
 
     Sub main()
         Dim appIniFile As String
-        Dim iniF As Cara_INIFile
+        Dim iniF As INIFile
         Dim result As Integer = -1
         Dim appMode As String = Nothing
 
@@ -53,7 +53,7 @@ Module PPCSynchro
         ' Without the settings file the program ends at once, with no mode run and no flags
         ' written.
         If File.Exists(appIniFile) Then
-            iniF = New Cara_INIFile(appIniFile)
+            iniF = New INIFile(appIniFile)
         Else
             app = Nothing
             Exit Sub
@@ -280,7 +280,7 @@ Module PPCSynchro
                         appError = "Le fichier " & deviceFile.Substring(deviceFile.LastIndexOf("\")) & " existe déjà. Impossible de se connecter à la base temporaire pour effectuer une concaténation des données."
                         Return -1
                     End If
-                    If dstDB.ExecuteSimpleSQL("ATTACH DATABASE """ & app.appDir & localTempDir & srcF & """ AS DBSOURCE") IsNot Nothing Then
+                    If dstDB.ExecuteSimpleSQL("ATTACH DATABASE """ & Path.GetFullPath(app.appDir & localTempDir & srcF) & """ AS DBSOURCE") IsNot Nothing Then
                         ' Only rows with VALID='Y' are merged, and DBChamps names the columns on
                         ' both sides in the same order, so both ELEMENTS tables must carry every
                         ' listed column. Zero rows inserted is treated as a failure (-1), which
@@ -316,7 +316,7 @@ Module PPCSynchro
                             appError = "Le fichier " & deviceFile.Substring(deviceFile.LastIndexOf("\")) & " existe déjà. Impossible de se connecter à la base temporaire pour effectuer une concaténation des données."
                             Return -1
                         End If
-                        If dstDB.ExecuteSimpleSQL("ATTACH DATABASE """ & app.appDir & "\temp\" & srcF & """ AS DBSOURCE") IsNot Nothing Then
+                        If dstDB.ExecuteSimpleSQL("ATTACH DATABASE """ & Path.GetFullPath(app.appDir & "\temp\" & srcF) & """ AS DBSOURCE") IsNot Nothing Then
                             If dstDB.ExecuteSimpleSQL("INSERT INTO ELEMENTS (" & Join(DBChamps, ",") & ") SELECT " & Join(DBChamps, ",") & " FROM DBSOURCE.ELEMENTS WHERE VALID='Y'") > 0 Then
                                 dstDB.ExecuteSimpleSQL("DETACH DATABASE DBSOURCE")
                                 File.Delete(app.appDir & "\temp\" & srcF)
@@ -529,7 +529,7 @@ Module PPCSynchro
     End Function
 
     ''' <summary>
-    ''' Returns -1 on any failure. Otherwise it returns the number of root upload files, or 0 when
+    ''' Returns -1 on any failure. Otherwise it returns the number of upload files, or 0 when
     ''' there are none.
     ''' </summary>
     Function Upload(Optional ByVal Sortie As Object = Nothing) As Integer
@@ -589,17 +589,11 @@ Module PPCSynchro
                 Return -1
             End If
 
-            lbFiles = Directory.GetFiles(dirList, "*.db")
-            If lbFiles.Length = 0 Then
-                ppc = Nothing
-                Return 0
-            End If
-            stt = lbFiles.Length
+            lbFiles = Array.ConvertAll(Directory.GetFiles(dirList, "*.db"), Function(f) dirList & Path.GetFileName(f))
             Dim dblen As Integer = lbFiles.Length
             Dim files() As String
             Dim a As Integer
             ' Files from the subfolder named after the device ID are appended to the root files.
-            ' stt was already set from the root count alone.
             If ID.Length > 0 Then
                 dblen = lbFiles.Length
                 ID = ID & "\"
@@ -607,11 +601,16 @@ Module PPCSynchro
                     files = Directory.GetFiles(dirList & ID, "*.db")
                     For a = 0 To files.Length - 1
                         ReDim Preserve lbFiles(dblen + a)
-                        lbFiles(dblen + a) = files(a)
+                        lbFiles(dblen + a) = dirList & ID & Path.GetFileName(files(a))
                     Next
                     ReDim files(0)
                 End If
             End If
+            If lbFiles.Length = 0 Then
+                ppc = Nothing
+                Return 0
+            End If
+            stt = lbFiles.Length
 
 
             Select Case sortieType
@@ -872,16 +871,16 @@ Module PPCSynchro
                 xml = New XmlInfo
                 xml.OpenFile(localPA_fn)
                 If xml.CD("general") Then
-                    PPCAppDir = xml.get_Value("appDir")
+                    PPCAppDir = xml.Value("appDir")
                     ppcIni.appDir = PPCAppDir
 
-                    PPCDataDir = xml.get_Value("dirDB")
+                    PPCDataDir = xml.Value("dirDB")
                     ppcIni.dirDB = PPCDataDir
                     ' Each value is read at the "general" level, then the code enters the element
                     ' to read its "relatif" attribute and must return with CD("..") so the next
                     ' sibling lookups still work.
                     If xml.CD("dirDB") Then
-                        If xml.get_Attribute("relatif") = "1" Then
+                        If xml.Attribute("relatif") = "1" Then
                             ' A relative directory is prefixed with the application directory. For
                             ' example, appDir "\Prog\App\" with dirDB "data\" gives
                             ' "\Prog\App\data\".
@@ -890,22 +889,22 @@ Module PPCSynchro
                         End If
                         xml.CD("..")
                     End If
-                    PPCRetourDir = xml.get_Value("dirRetour")
+                    PPCRetourDir = xml.Value("dirRetour")
                     ppcIni.dirRetour = PPCRetourDir
                     If xml.CD("dirRetour") Then
-                        If xml.get_Attribute("relatif") = "1" Then
+                        If xml.Attribute("relatif") = "1" Then
                             PPCRetourDir = PPCAppDir & PPCRetourDir
                             ppcIni.dirRetour = PPCRetourDir
                         End If
                         xml.CD("..")
                     End If
 
-                    PPCID = xml.get_Value("id")
+                    PPCID = xml.Value("id")
                     ppcIni.id = PPCID
 
-                    ppcIni.dirPhotos = xml.get_Value("dirPhotos")
+                    ppcIni.dirPhotos = xml.Value("dirPhotos")
                     If xml.CD("dirPhotos") Then
-                        If xml.get_Attribute("relatif") = "1" Then
+                        If xml.Attribute("relatif") = "1" Then
                             ' The photo directory is only stored in ppcIni and not returned to the
                             ' caller. It is prefixed from ppcIni.appDir, which was set above.
                             ppcIni.dirPhotos = ppcIni.appDir & ppcIni.dirPhotos
@@ -1000,7 +999,7 @@ Module PPCSynchro
                 ppc.PPC_DeleteFolder(dstDir)
                 ppc.createDir(dstDir)
                 For i = 0 To UBound(files)
-                    files(i) = files(i).Replace(srcDir, "")
+                    files(i) = IO.Path.GetFileName(files(i))
                     copyOk = ppc.PCtoPPC_CopyFile(srcDir & files(i), dstDir & files(i))
                 Next
             Catch ex As Exception

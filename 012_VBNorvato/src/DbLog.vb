@@ -11,7 +11,7 @@ Public Class DbLog
     Private Const cDbLogsVersion As String = "1"
 
     Private _filename As String
-    Private _dbt As DBTools
+    Private _dbt As SQLiteDBTools
     Dim actif As Boolean
 
     Public Sub New(ByVal fileName As String)
@@ -22,7 +22,7 @@ Public Class DbLog
 
     Private Function dblog_create(ByVal fn As String) As Boolean
         If File.Exists(fn) = False Then
-            Dim dbt As New DBTools(fn)
+            Dim dbt As New SQLiteDBTools(fn)
             If dbt.OpenConnexion() Then
                 dbt.ExecuteSimpleSQL(DbLog.cCreateTbLogs)
                 dbt.ExecuteSimpleSQL(DbLog.cCreateSysLogs)
@@ -38,7 +38,7 @@ Public Class DbLog
     End Function
 
     Public Function dblog_Open() As Boolean
-        _dbt = New DBTools(_filename)
+        _dbt = New SQLiteDBTools(_filename)
         If _dbt.OpenConnexion() Then
             Return True
         Else

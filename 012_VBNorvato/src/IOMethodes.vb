@@ -141,7 +141,8 @@ Public Class IOMethodes
         Dim findex As Integer
         str1 = DelLastSlash(p)
 
-        findex = str1.LastIndexOf("\")
+        ' sous Mono, GetDirectories/GetFiles joignent le nom par "/"
+        findex = str1.LastIndexOfAny("\/".ToCharArray)
         If findex > 0 Then str1 = str1.Substring(findex + 1)
 
         Return str1

@@ -118,7 +118,7 @@ Public Class PPCTransfert
         For i = 0 To vI - 1
             fAttr = IO.File.GetAttributes(fEntries(i))
 
-            fName = fEntries(i).Substring(fEntries(i).LastIndexOf("\") + 1)
+            fName = IO.Path.GetFileName(fEntries(i))
 
             If fAttr = IO.FileAttributes.Directory Then 'on crée le sous dossier
                 If gRapi.DeviceFileExists(dirDestination & fName) = False Then
@@ -131,8 +131,9 @@ Public Class PPCTransfert
                 ' after the nested copy.
                 If delSrc = True Then IO.Directory.Delete(dirSource & fName)
             Else
-                PCtoPPC_CopyFile(dirSource & fName, dirDestination & fName)
-                If delSrc = True Then IO.File.Delete(dirSource & fName)
+                If PCtoPPC_CopyFile(dirSource & fName, dirDestination & fName) Then
+                    If delSrc = True Then IO.File.Delete(dirSource & fName)
+                End If
             End If
         Next
         fEntries = Nothing

@@ -65,6 +65,7 @@ Public Class SQLiteDBTools
                         Return True
                     End If
                 Catch ex As Exception
+                    _lastError = ex.Message
                     ret = False
                 End Try
 
@@ -79,6 +80,7 @@ Public Class SQLiteDBTools
                         Return True
                     End If
                 Catch ex As Exception
+                    _lastError = ex.Message
                     ret = False
                 End Try
 
@@ -169,6 +171,45 @@ Public Class SQLiteDBTools
     Dim _lastError As String
     Public Function getLastError() As String
         Return _lastError
+    End Function
+
+    ' dernière erreur (ouverture ou requête)
+    Public ReadOnly Property DBError() As String
+        Get
+            Return _lastError
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Une chaine ExtraInfo par colonne de la table, avec les champs du schéma demandés
+    ''' (ex: "COLUMN_NAME"), Nothing en cas d'échec.
+    ''' </summary>
+    Public Function getColumns(ByVal table As String, ByVal fields As String) As String()
+        If Not OpenConnexion() Then Return Nothing
+        Try
+            Dim dt As DataTable = cnx.GetSchema("Columns", New String() {Nothing, Nothing, table, Nothing})
+            Dim champs() As String = fields.Split(","c)
+            Dim ret(dt.Rows.Count - 1) As String
+            For i As Integer = 0 To dt.Rows.Count - 1
+                Dim ei As New ExtraInfo
+                For Each c As String In champs
+                    ei.Value(c) = dt.Rows(i)(c.Trim).ToString
+                Next
+                ret(i) = ei.Total
+            Next
+            Return ret
+        Catch ex As Exception
+            _lastError = ex.Message
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Pour retirer les notions de nullité dans les datareader
+    ''' </summary>
+    Public Function PasNull(ByVal o As Object, Optional ByVal def As String = "") As Object
+        If IsDBNull(o) Then Return def
+        Return o
     End Function
 
     Public Function TransactionBegin()

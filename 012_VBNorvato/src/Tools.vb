@@ -49,7 +49,7 @@ Public Module Tools
         lModule = lTmp Mod n
         ret = cAlphaHex.Substring(CInt(lModule), 1) & ret
 
-        If lQuotient >= n Then
+        If lQuotient > 0 Then
             Do While lQuotient >= n
                 lTmp = lQuotient
                 lQuotient = lTmp \ n

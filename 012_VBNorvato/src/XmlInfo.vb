@@ -45,11 +45,9 @@ Public Class XmlInfo
 
 
     Public Function MD(ByVal TagName As String, ByVal tagValue As String, ByVal AttribName As String, ByVal AttribValue As String, ByVal Save As Boolean) As Boolean
-        Dim Attrib As XmlAttribute = data.CreateAttribute(AttribName)
-        Attrib.Value = AttribValue
         Dim ele As XmlElement = data.CreateElement(TagName)
         ele.InnerText = tagValue
-        ele.Attributes.SetNamedItem(Attrib)
+        If AttribName <> "" Then ele.SetAttribute(AttribName, AttribValue)
         NodeActuel.AppendChild(ele)
         ' Save = False lets a caller batch several additions and write once with saveXInfo.
         If FileExist And Save Then
@@ -59,13 +57,14 @@ Public Class XmlInfo
     Public Function MD(ByVal TagName As String, ByVal tagValue As String, ByVal AttribName As String, ByVal AttribValue As String) As Boolean
         Return MD(TagName, tagValue, AttribName, AttribValue, True)
     End Function
+    Public Function MD(ByVal TagName As String, ByVal tagValue As String) As Boolean
+        Return MD(TagName, tagValue, "", "", True)
+    End Function
     Public Function MDCD(ByVal TagName As String, ByVal tagValue As String, ByVal AttribName As String, ByVal AttribValue As String, ByVal Save As Boolean) As Boolean
         Try
-            Dim Attrib As XmlAttribute = data.CreateAttribute(AttribName)
-            Attrib.Value = AttribValue
             Dim ele As XmlElement = data.CreateElement(TagName)
             ele.InnerText = tagValue
-            ele.Attributes.SetNamedItem(Attrib)
+            If AttribName <> "" Then ele.SetAttribute(AttribName, AttribValue)
             ' AppendChild returns the added element, so the current node moves into it. If Save
             ' throws, the element stays appended and the current node has already moved, yet False
             ' is returned.
@@ -80,6 +79,12 @@ Public Class XmlInfo
     End Function
     Public Function MDCD(ByVal TagName As String, ByVal tagValue As String, ByVal AttribName As String, ByVal AttribValue As String) As Boolean
         Return MDCD(TagName, tagValue, AttribName, AttribValue, True)
+    End Function
+    Public Function MDCD(ByVal TagName As String) As Boolean
+        Return MDCD(TagName, "", "", "", True)
+    End Function
+    Public Function up() As Boolean
+        Return CD("..")
     End Function
     Public Function saveXInfo() As Boolean
         If FileExist And saveFile Then

@@ -54,11 +54,15 @@ namespace Microsoft.WindowsCE.Forms
 
         protected virtual void WndProc(ref Message m) { }
 
+        // HWND_BROADCAST (0xFFFF) reaches every window, as the system's power notices do.
         public static void SendMessage(ref Message m)
         {
+            var to = new List<MessageWindow>();
             MessageWindow w;
-            lock (windows) windows.TryGetValue(m.HWnd, out w);
-            if (w != null) w.WndProc(ref m);
+            lock (windows)
+                if (m.HWnd == new IntPtr(0xFFFF)) to.AddRange(windows.Values);
+                else if (windows.TryGetValue(m.HWnd, out w)) to.Add(w);
+            foreach (MessageWindow t in to) t.WndProc(ref m);
         }
 
         public static void PostMessage(ref Message m) { SendMessage(ref m); }
