@@ -272,7 +272,7 @@ Public Class NorvaToice
             End If
         Else
             Dim fs As FileSystem = adbDevice.FileSystem
-            Return Not fs.Exists(filePath)
+            Return fs.Exists(filePath)
         End If
     End Function
 

@@ -77,9 +77,10 @@ Partial Public Class FrmMain
     End Sub
 
 #Region "Events"
-    Private Sub FrmMain_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub FrmMain_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated, Me.Shown
         ' Activated fires each time the form comes back, so the loading runs only once but the
         ' scanner is reactivated every time.
+        ' Shown also calls it: without a window manager (Xvfb) Mono raises no Activated.
         If firstLoad Then
             firstLoad = False
             PremierChargement()
@@ -116,7 +117,7 @@ Partial Public Class FrmMain
         DBTypes = Split(LDBTypes, ",")
 
         Dim sSizes() As String = Split(LDBSizes, ",")
-        ReDim DBSizes(sSizes.Length)
+        ReDim DBSizes(sSizes.Length - 1)
         For i = 0 To sSizes.Length - 1
             DBSizes(i) = CInt(sSizes(i))
         Next

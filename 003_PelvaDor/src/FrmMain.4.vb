@@ -190,6 +190,7 @@ Partial Public Class FrmMain
 
                         index = Convert.ToInt32(MyDBLocal.dr("NUM"))
                     End If
+                    MyDBLocal.dr.Close()
                 End If
             End If
 

@@ -653,8 +653,8 @@ Partial Public Class FrmMain
                 ' OK without NewDB assumes one row of the list is selected. Otherwise
                 ' SelectedIndices(0) throws.
                 ei = DirectCast(FrmDB.LVW_DB.Items(FrmDB.LVW_DB.SelectedIndices(0)).Tag, ExtraInfo)
-                gPPCTelvitia.dbName = ei.get_Value("PATH")
-                gPPCTelvitia.save("general", "lastDB", ei.get_Value("FILENAME"), "1")
+                gPPCTelvitia.dbName = ei.Value("PATH")
+                gPPCTelvitia.save("general", "lastDB", ei.Value("FILENAME"), "1")
             End If
             PremierChargement()
 

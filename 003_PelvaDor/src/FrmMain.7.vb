@@ -570,7 +570,7 @@ Partial Public Class FrmMain
         Me.PCB_Filtre.BackColor = Me.defColorButton
     End Sub
 
-    Private Sub PCB_Recherche_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PCB_Recherche_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_Recherche.Click
         'gestion du cas où la base n'existe plus / et une appli tiers l'a renommée
         If Not System.IO.File.Exists(gPPCTelvitia.dbName) Then
             MsgBox("la base actuelle n'existe plus.")

@@ -572,7 +572,7 @@ Partial Class FrmMain
 
 #Region "Code généré par le Concepteur Windows Form "
     Public Shared Sub Main()
-        System.Windows.Forms.Application.Run(New FrmMain)
+        If Demarrage(System.AppDomain.CurrentDomain.BaseDirectory) Then Call New FrmMain().ShowDialog()
     End Sub
 #End Region
 

@@ -40,6 +40,7 @@ Partial Public Class FrmMain
         ' This runs after InitializeComponent, so every control on the form already exists when it
         ' is called.
         ConfigHWButton()
+        Methodes.RFIDControl = Me.myRFID
     End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)

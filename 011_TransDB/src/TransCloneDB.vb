@@ -54,5 +54,6 @@ Public Class TransCloneDB
             cDB = New SqliteTools(fd, True)
             cMDB = New AccessTools(fs, False)
         End If
+        Return cDB.cnx IsNot Nothing AndAlso cMDB.cnx IsNot Nothing
     End Function
 End Class

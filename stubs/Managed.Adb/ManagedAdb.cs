@@ -266,10 +266,9 @@ namespace Managed.Adb
             return r;
         }
 
-        // One program argument, quoted as the command line parser expects.
+        // One program argument, always in quotes: Mono's parser takes a bare "\" as an escape.
         static string Quote(string a)
         {
-            if (a.Length > 0 && a.IndexOfAny(new[] { ' ', '\t', '"' }) < 0) return a;
             var sb = new StringBuilder("\"");
             int bs = 0;
             foreach (char c in a)

@@ -1,0 +1,38 @@
+''' <summary>
+''' Saisie des anomalies (isAnomalie) ou des notes de l'élément : la liste propose les libellés
+''' prévus, un clic les ajoute au texte.
+''' </summary>
+Public Class FrmAnoObs
+    Inherits System.Windows.Forms.Form
+
+    Public isAnomalie As Boolean = False
+    'images de l'élément (champ IMAGES)
+    Public imgElement As String = ""
+    Public WithEvents LBL_Anomalies As Label
+    Public WithEvents LBX_Ano As ListBox
+    Public WithEvents TXT_Ano As TextBox
+    Public WithEvents CHK_SupAno As CheckBox
+    Public WithEvents PCB_Images As Button
+    Public WithEvents PCB_OK As Button
+    Public WithEvents PCB_Annuler As Button
+
+    Public Sub New()
+        Me.ControlBox = False
+        Me.ClientSize = New Size(240, 294)
+        LBL_Anomalies = New Label : LBL_Anomalies.SetBounds(4, 4, 232, 20)
+        LBX_Ano = New ListBox : LBX_Ano.SetBounds(4, 26, 232, 100)
+        TXT_Ano = New TextBox : TXT_Ano.Multiline = True : TXT_Ano.ScrollBars = ScrollBars.Vertical : TXT_Ano.SetBounds(4, 130, 232, 90)
+        CHK_SupAno = New CheckBox : CHK_SupAno.Text = "Anomalie levée" : CHK_SupAno.SetBounds(4, 224, 150, 22) : CHK_SupAno.Visible = False
+        PCB_Images = New Button : PCB_Images.Text = "Images" : PCB_Images.SetBounds(160, 224, 76, 22) : PCB_Images.Visible = False
+        PCB_OK = New Button : PCB_OK.Text = "OK" : PCB_OK.SetBounds(30, 254, 80, 34) : PCB_OK.DialogResult = DialogResult.OK
+        PCB_Annuler = New Button : PCB_Annuler.Text = "Annuler" : PCB_Annuler.SetBounds(130, 254, 80, 34) : PCB_Annuler.DialogResult = DialogResult.Cancel
+        Me.Controls.AddRange(New Control() {LBL_Anomalies, LBX_Ano, TXT_Ano, CHK_SupAno, PCB_Images, PCB_OK, PCB_Annuler})
+    End Sub
+
+    Private Sub LBX_Ano_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LBX_Ano.Click
+        If LBX_Ano.SelectedIndex < 0 Then Exit Sub
+        If TXT_Ano.Text <> "" Then TXT_Ano.Text &= vbCrLf
+        TXT_Ano.Text &= LBX_Ano.SelectedItem.ToString
+    End Sub
+
+End Class

@@ -1,0 +1,79 @@
+Imports System.Data.SQLite
+Imports TransDB
+
+Public Class TransDBTests
+
+    ' une base SQLite de départ : ELEMENTS (clé, texte court, texte long, date) et PARAMS
+    Private Shared Function NewSource(ByVal d As String) As String
+        Dim f As String = Path.Combine(d, "src.db")
+        Using c As New SQLiteConnection("Data Source=" & f)
+            c.Open()
+            Using cmd As SQLiteCommand = c.CreateCommand()
+                cmd.CommandText = "CREATE TABLE ELEMENTS(NUM INTEGER PRIMARY KEY, CODE VARCHAR(255) NOT NULL, OBSA VARCHAR(4000), DATE DATETIME);" &
+                    "CREATE TABLE PARAMS(PARAM VARCHAR(255), VALEUR VARCHAR(4000)); INSERT INTO ELEMENTS(CODE) VALUES ('A1')"
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        Return f
+    End Function
+
+    Private Shared Function TempDir() As String
+        Dim d As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(d)
+        Return d
+    End Function
+
+    <Fact>
+    Public Sub SqliteToolsReadsTablesColumnsAndStructure()
+        Dim t As New SqliteTools(NewSource(TempDir()))
+        Dim noms As New List(Of String)
+        For Each r As DataRow In t.GetTables().Rows : noms.Add(r("TABLE_NAME")) : Next
+        noms.Sort()
+        Assert.Equal({"ELEMENTS", "PARAMS"}, noms)
+        Assert.Equal(4, t.GetTableColumns("ELEMENTS").Rows.Count)
+        Dim s As DBTableStructure = t.GetTableStructure("ELEMENTS")
+        Assert.Equal(4, s.Columns.Count)
+        Assert.Equal("NUM,8,I,,PRIMARY", s.Columns("0"))
+        Assert.Equal("CODE,255,S,,", s.Columns("1"))
+        Assert.Equal("OBSA,4000,M,NULL,", s.Columns("2"))
+        Assert.Equal("DATE,8,D,NULL,", s.Columns("3"))
+        t.cnx.Close()
+    End Sub
+
+    <Fact>
+    Public Sub TransCloneDBCreatesTheSQLiteSideOfAMissingAccessFile()
+        Dim d As String = TempDir()
+        Dim c As New TransCloneDB()
+        Assert.False(c.Open(Path.Combine(d, "absent.mdb"), Path.Combine(d, "new.db")))
+        Assert.True(File.Exists(Path.Combine(d, "new.db")))
+        Assert.Equal(ConnectionState.Open, c.cDB.cnx.State)
+        Assert.Null(c.cMDB.cnx)
+        c.cDB.cnx.Close()
+    End Sub
+
+    ' T1 : PocketTrans.exe src.db dst.mdb lit la source SQLite, recrée le fichier Access (ADOX) puis
+    ' s'arrête sur OleDb, absent sous Mono, avec son propre message : le processus attend sur ce message.
+    <Fact>
+    Public Sub PocketTransReachesTheAccessStep()
+        Dim d As String = TempDir()
+        Dim src As String = NewSource(d)
+        Dim dst As String = Path.Combine(d, "dst.mdb")
+        File.WriteAllText(dst, "ancien")
+        Dim psi As New Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(Path.GetDirectoryName(GetType(TransDBTests).Assembly.Location), "PocketTrans.exe") & """ """ & src & """ """ & dst & """")
+        psi.UseShellExecute = False
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        Dim p As Diagnostics.Process = Diagnostics.Process.Start(psi)
+        Try
+            Dim fin As Date = Now.AddSeconds(30)
+            While Not (File.Exists(dst) AndAlso New FileInfo(dst).Length = 0) AndAlso Not p.HasExited AndAlso Now < fin
+                Threading.Thread.Sleep(200)
+            End While
+            Assert.Equal(0L, New FileInfo(dst).Length)
+            Threading.Thread.Sleep(1000)
+            Assert.False(p.HasExited)
+        Finally
+            If Not p.HasExited Then p.Kill()
+            p.WaitForExit(5000)
+        End Try
+    End Sub
+End Class
