@@ -544,7 +544,7 @@ Partial Public Class FrmMain
         End If
 
         Select Case e.KeyCode
-            Case Keys.A, Keys.F17
+            Case Keys.A Or Keys.F17
                 e.Handled = False
                 Me.TXT_Search.Focus()
                 Me.TXT_Search.SelectAll()

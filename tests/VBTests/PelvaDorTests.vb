@@ -5,7 +5,7 @@ Imports PelvaDor
 ' un dossier temporaire ; les étapes sont jouées par un timer dans la boucle de la fenêtre.
 Public Class PelvaDorTests
 
-    Private Shared Sub Sql(ByVal fichier As String, ByVal ParamArray ordres() As String)
+    Friend Shared Sub Sql(ByVal fichier As String, ByVal ParamArray ordres() As String)
         Using c As New SQLiteConnection("Data Source=" & fichier)
             c.Open()
             For Each o As String In ordres
@@ -14,7 +14,7 @@ Public Class PelvaDorTests
         End Using
     End Sub
 
-    Private Shared Function Valeur(ByVal fichier As String, ByVal requete As String) As Object
+    Friend Shared Function Valeur(ByVal fichier As String, ByVal requete As String) As Object
         Using c As New SQLiteConnection("Data Source=" & fichier)
             c.Open()
             Using cmd As New SQLiteCommand(requete, c) : Return cmd.ExecuteScalar() : End Using
@@ -22,7 +22,7 @@ Public Class PelvaDorTests
     End Function
 
     ' dossier de l'application : PocketTelvitia.ini, db\r.db (C1, C2 vu, C3), ppcsysr.db
-    Private Shared Function Tournee(ByVal lastDB As String, ByVal user As Boolean) As String
+    Friend Shared Function Tournee(ByVal lastDB As String, ByVal user As Boolean) As String
         Dim d As String = Path.Combine(Path.GetTempPath(), "pelvador_" & Guid.NewGuid.ToString("N")) & "/"
         Directory.CreateDirectory(d & "db")
         File.WriteAllText(d & "PocketTelvitia.ini", "<?xml version=""1.0"" encoding=""utf-8""?><PocketTelvitia><general><dirDB relatif=""1"">db/</dirDB><lastDB>" & lastDB & "</lastDB></general></PocketTelvitia>")
@@ -39,7 +39,7 @@ Public Class PelvaDorTests
     End Function
 
     ' démarre l'application dans d et joue une étape par tick ; rend le résultat de la fenêtre
-    Private Shared Function Lancer(ByVal d As String, ByVal ParamArray etapes() As Action(Of FrmMain)) As DialogResult
+    Friend Shared Function Lancer(ByVal d As String, ByVal ParamArray etapes() As Action(Of FrmMain)) As DialogResult
         Assert.True(Demarrage(d))
         Dim f As New FrmMain()
         Dim n As Integer = 0
@@ -73,14 +73,14 @@ Public Class PelvaDorTests
         Return r
     End Function
 
-    Private Shared Function Ouverte(Of T As Form)() As T
+    Friend Shared Function Ouverte(Of T As Form)() As T
         For Each o As Form In Application.OpenForms
             If TypeOf o Is T Then Return CType(o, T)
         Next
         Throw New Exception(GetType(T).Name & " n'est pas ouverte")
     End Function
 
-    Private Shared Sub Cliquer(ByVal f As Form, ByVal nom As String)
+    Friend Shared Sub Cliquer(ByVal f As Form, ByVal nom As String)
         CType(f.Controls.Find(nom, True)(0), Button).PerformClick()
     End Sub
 
