@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Saisie des anomalies (isAnomalie) ou des notes de l'élément : la liste propose les libellés
-''' prévus, un clic les ajoute au texte.
+''' prévus, un choix dans la liste l'ajoute au texte.
 ''' </summary>
 Public Class FrmAnoObs
     Inherits System.Windows.Forms.Form
@@ -19,17 +19,31 @@ Public Class FrmAnoObs
     Public Sub New()
         Me.ControlBox = False
         Me.ClientSize = New Size(240, 294)
-        LBL_Anomalies = New Label : LBL_Anomalies.SetBounds(4, 4, 232, 20)
-        LBX_Ano = New ListBox : LBX_Ano.SetBounds(4, 26, 232, 100)
-        TXT_Ano = New TextBox : TXT_Ano.Multiline = True : TXT_Ano.ScrollBars = ScrollBars.Vertical : TXT_Ano.SetBounds(4, 130, 232, 90)
+        'les contrôles suivent la largeur de la fenêtre (FrmMain la réduit pour les anomalies)
+        Dim largeur As AnchorStyles = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
+        LBL_Anomalies = New Label : LBL_Anomalies.SetBounds(4, 4, 232, 20) : LBL_Anomalies.Anchor = largeur
+        LBX_Ano = New ListBox : LBX_Ano.SetBounds(4, 26, 232, 100) : LBX_Ano.Anchor = largeur
+        TXT_Ano = New TextBox : TXT_Ano.Multiline = True : TXT_Ano.ScrollBars = ScrollBars.Vertical : TXT_Ano.SetBounds(4, 130, 232, 90) : TXT_Ano.Anchor = largeur
         CHK_SupAno = New CheckBox : CHK_SupAno.Text = "Anomalie levée" : CHK_SupAno.SetBounds(4, 224, 150, 22) : CHK_SupAno.Visible = False
-        PCB_Images = New Button : PCB_Images.Text = "Images" : PCB_Images.SetBounds(160, 224, 76, 22) : PCB_Images.Visible = False
-        PCB_OK = New Button : PCB_OK.Text = "OK" : PCB_OK.SetBounds(30, 254, 80, 34) : PCB_OK.DialogResult = DialogResult.OK
-        PCB_Annuler = New Button : PCB_Annuler.Text = "Annuler" : PCB_Annuler.SetBounds(130, 254, 80, 34) : PCB_Annuler.DialogResult = DialogResult.Cancel
+        PCB_Images = New Button : PCB_Images.Text = "Images" : PCB_Images.SetBounds(160, 224, 76, 22) : PCB_Images.Visible = False : PCB_Images.Anchor = AnchorStyles.Top Or AnchorStyles.Right
+        PCB_OK = New Button : PCB_OK.Text = "OK" : PCB_OK.SetBounds(4, 254, 76, 34) : PCB_OK.DialogResult = DialogResult.OK
+        PCB_Annuler = New Button : PCB_Annuler.Text = "Annuler" : PCB_Annuler.SetBounds(160, 254, 76, 34) : PCB_Annuler.DialogResult = DialogResult.Cancel : PCB_Annuler.Anchor = AnchorStyles.Top Or AnchorStyles.Right
         Me.Controls.AddRange(New Control() {LBL_Anomalies, LBX_Ano, TXT_Ano, CHK_SupAno, PCB_Images, PCB_OK, PCB_Annuler})
     End Sub
 
-    Private Sub LBX_Ano_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LBX_Ano.Click
+    ''' <summary>
+    ''' Le texte ne se saisit librement que si GENERAL le permet (anomalies ou notes éditables) ;
+    ''' sinon il se compose des libellés de la liste.
+    ''' </summary>
+    Private Sub FrmAnoObs_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        If isAnomalie Then
+            TXT_Ano.ReadOnly = Not gParametres.isChampsAnomalieEditable()
+        Else
+            TXT_Ano.ReadOnly = Not gParametres.isChampsObservationEditable()
+        End If
+    End Sub
+
+    Private Sub LBX_Ano_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles LBX_Ano.SelectedIndexChanged
         If LBX_Ano.SelectedIndex < 0 Then Exit Sub
         If TXT_Ano.Text <> "" Then TXT_Ano.Text &= vbCrLf
         TXT_Ano.Text &= LBX_Ano.SelectedItem.ToString

@@ -22,7 +22,7 @@ Public Class FrmCaract
         PNL_Caract = New Panel : PNL_Caract.AutoScroll = True : PNL_Caract.SetBounds(0, 0, 240, 230)
         Dim ctrls(9) As CTRLcaract
         For i As Integer = 9 To 0 Step -1
-            ctrls(i) = New CTRLcaract : ctrls(i).Dock = DockStyle.Top : ctrls(i).Visible = False
+            ctrls(i) = New CTRLcaract : ctrls(i).Dock = DockStyle.Top : ctrls(i).Height = 26 : ctrls(i).Visible = False
             PNL_Caract.Controls.Add(ctrls(i))
         Next
         CTRLcaract1 = ctrls(0) : CtrLcaract2 = ctrls(1) : CtrLcaract3 = ctrls(2) : CtrLcaract4 = ctrls(3) : CtrLcaract5 = ctrls(4)
@@ -35,7 +35,7 @@ Public Class FrmCaract
 
     ''' <summary>
     ''' Chaque caractéristique affichée écrit sa valeur à sa position dans Caracteristiques ; une
-    ''' obligatoire laissée vide empêche la validation.
+    ''' obligatoire non remplie (CTRLcaract.isOK) empêche la validation.
     ''' </summary>
     Private Sub PCB_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_OK.Click
         Dim val As New ExtraInfo
@@ -43,8 +43,9 @@ Public Class FrmCaract
         val.Total = Caracteristiques
         For Each c As CTRLcaract In New CTRLcaract() {CTRLcaract1, CtrLcaract2, CtrLcaract3, CtrLcaract4, CtrLcaract5, CtrLcaract6, CtrLcaract7, CtrLcaract8, CtrLcaract9, CtrLcaract10}
             If c.Visible Then
-                If c.pObligatoire And c.getValue() = "" Then
-                    MsgBox("Caractéristique obligatoire : " & c.pNom)
+                Dim msg As String = ""
+                If Not c.isOK(msg) Then
+                    MsgBox(msg)
                     Exit Sub
                 End If
                 val.Value(c.pPosition) = c.getValue()

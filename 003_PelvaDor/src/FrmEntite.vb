@@ -1,7 +1,9 @@
 Imports VBNorvato
+Imports System.Data.SQLite
 
 ''' <summary>
-''' Choix de l'entité de l'élément dans ENTITES (base système).
+''' Choix de l'entité de l'élément dans ENTITES (base système) : les entités de la liste [NUM] que
+''' nomme le paramètre ENTITE de la base (dont ENTITELABELS donne le libellé).
 ''' </summary>
 Public Class FrmEntite
     Inherits System.Windows.Forms.Form
@@ -24,13 +26,19 @@ Public Class FrmEntite
 
     Private Sub FrmEntite_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim db As New SQLiteDBTools(gPPCTelvitia.sysDBName)
-        If Not db.ExecuteSimpleSQL("SELECT [NOM] FROM [ENTITES] ORDER BY [NOM]") Is Nothing Then
-            While db.dr.Read
-                If Not db.dr.IsDBNull(0) Then CBX_Entites.Items.Add(db.dr.GetString(0))
-            End While
-            db.dr.Close()
+        If db.OpenConnexion() Then
+            Dim cmd As SQLiteCommand = db.GetCommandSQL("SELECT [NOM] FROM [ENTITES] WHERE [NUM]=$NUM ORDER BY [NOM]")
+            cmd.Parameters.AddWithValue("$NUM", gParametres.entite)
+            Try
+                Dim dr As SQLiteDataReader = cmd.ExecuteReader()
+                While dr.Read
+                    If Not dr.IsDBNull(0) Then CBX_Entites.Items.Add(dr.GetString(0))
+                End While
+                dr.Close()
+            Catch ex As Exception
+            End Try
+            db.CloseConnexion()
         End If
-        db.CloseConnexion()
         CBX_Entites.SelectedItem = eEntite
     End Sub
 

@@ -419,21 +419,22 @@ Partial Public Class FrmMain
 
         ' Images are rebuilt for every tag on each call, so the secondary call also reloads the
         ' primary images. Only tags listed in newFamilles get one: .bmp first, then .gif, then
-        ' Defaut.bmp, else Nothing.
+        ' Defaut.bmp, else Nothing. The files are read through IO.File, which follows the
+        ' backslash paths under Mono (GDI+ given a path opens it by itself and does not).
         ReDim ImageFamilles(TagFamilles.Length - 1)
         For j = 0 To TagFamilles.Length - 1
 
             If Array.IndexOf(aTagFamillesNew, TagFamilles(j), 0, aTagFamillesNew.Length) > -1 Then
                 sImgName = (gPPCTelvitia.appDir & "images\" & TagFamilles(j))
                 If IO.File.Exists(sImgName & ".bmp") Then
-                    Dim bm As New System.Drawing.Bitmap(sImgName & ".bmp")
+                    Dim bm As New System.Drawing.Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(sImgName & ".bmp")))
                     ImageFamilles(j) = bm
                 ElseIf IO.File.Exists(sImgName & ".gif") Then
-                    Dim bm As New System.Drawing.Bitmap(sImgName & ".gif")
+                    Dim bm As New System.Drawing.Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(sImgName & ".gif")))
                     ImageFamilles(j) = bm
                 Else
                     If IO.File.Exists(gPPCTelvitia.appDir & "images\Defaut.bmp") Then
-                        Dim bm As New System.Drawing.Bitmap(gPPCTelvitia.appDir & "images\Defaut.bmp")
+                        Dim bm As New System.Drawing.Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(gPPCTelvitia.appDir & "images\Defaut.bmp")))
                         ImageFamilles(j) = bm
                     Else
                         ImageFamilles(j) = Nothing

@@ -60,7 +60,7 @@ Partial Public Class FrmMain
             currentbdd = New SQLiteDBTools(fullDBName)
             If Not currentbdd.OpenConnexion() Then Exit Sub
             ' Déplacement des éléments modifiés dans la base ARCHIVE
-            If Not currentbdd.ExecuteSimpleSQL("ATTACH DATABASE """ & currentDBName & """ AS DBSOURCE") Is Nothing Then
+            If Not currentbdd.ExecuteSimpleSQL("ATTACH DATABASE """ & IO.Path.GetFullPath(currentDBName) & """ AS DBSOURCE") Is Nothing Then
                 ' Valid rows are deleted from the source only when this INSERT returns more than
                 ' zero. Otherwise the source keeps them and nothing is removed.
                 If currentbdd.ExecuteSimpleSQL("INSERT INTO ELEMENTS (" & Join(DBChamps, ",") & ") SELECT " & Join(DBChamps, ",") & " FROM DBSOURCE.ELEMENTS WHERE (VALID='Y' AND VALID IS NOT NULL) ") > 0 Then
@@ -157,7 +157,7 @@ Partial Public Class FrmMain
                             ' ELEMENTS is dropped and recreated empty. It must hold every column
                             ' in DBChamps, or the INSERT below fails and EraseDB stays False.
                             If Not currentbdd.ExecuteSimpleSQL("CREATE TABLE ELEMENTS (NUM INTEGER PRIMARY KEY AUTOINCREMENT,CODE VARCHAR(20),FAM VARCHAR(10),TYPE VARCHAR(12),SITE VARCHAR(80),BATIMENT VARCHAR(80),NIVEAU VARCHAR(80),ZONE VARCHAR(80),LIEU VARCHAR(80),INFOS VARCHAR(255),OPAUTOR VARCHAR(16),NCODE VARCHAR(20),DATE DATETIME,OBSN VARCHAR(4000),OBSA VARCHAR(32000),CARACT VARCHAR(255),TOUREFF VARCHAR(20),OPEFF VARCHAR(100),NUMOP VARCHAR(20),VALID VARCHAR(20),OPERA VARCHAR(100),ALERT VARCHAR(20),NBRE VARCHAR(8),ENTITE VARCHAR(250), IMAGES VARCHAR(255),DATE_PROVERIF DATETIME,DATE_PEREM DATETIME,DATE_PROCYCLE DATETIME,DATE_PROINTERNE DATETIME,DATE_PROCTRL DATETIME,DOCUMENT VARCHAR(255),OPAF VARCHAR(10),TOURAF VARCHAR(10),PUCE VARCHAR(255),DELAI VARCHAR(255))") Is Nothing Then
-                                If Not currentbdd.ExecuteSimpleSQL("ATTACH DATABASE """ & currentDBName & """ AS DBSOURCE") Is Nothing Then
+                                If Not currentbdd.ExecuteSimpleSQL("ATTACH DATABASE """ & IO.Path.GetFullPath(currentDBName) & """ AS DBSOURCE") Is Nothing Then
                                     If currentbdd.ExecuteSimpleSQL("INSERT INTO ELEMENTS (" & Join(DBChamps, ",") & ") SELECT " & Join(DBChamps, ",") & " FROM DBSOURCE.ELEMENTS WHERE (VALID='Y' AND VALID IS NOT NULL) ") > 0 Then
                                         currentbdd.ExecuteSimpleSQL("DELETE FROM DBSOURCE.ELEMENTS WHERE (VALID='Y' AND VALID IS NOT NULL)")
                                         EraseDB = True
@@ -428,7 +428,7 @@ Partial Public Class FrmMain
         ' showed before.
         If System.IO.File.Exists(gPPCTelvitia.appDir & "images\" & "TOUT.bmp") Then
 
-            TMPBMP = New Bitmap(gPPCTelvitia.appDir & "images\TOUT.bmp")
+            TMPBMP = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(gPPCTelvitia.appDir & "images\TOUT.bmp")))
         Else
             Return
 
@@ -500,7 +500,7 @@ Partial Public Class FrmMain
 
     End Sub
 
-    Private Sub PCB_Entite_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PCB_Entite_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_Entite.Click
         Dim tmpStr() As String
         Dim indexStr As Integer
 
@@ -554,7 +554,7 @@ Partial Public Class FrmMain
 
     End Sub
 
-    Private Sub MenuItem5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem5.Click
         Me.MenuItem5.Checked = Not Me.MenuItem5.Checked
 
         ModeAffectation = Me.MenuItem5.Checked
@@ -606,7 +606,7 @@ Partial Public Class FrmMain
         fRFIDAffectation.Close()
 
     End Function
-    Private Sub TxtAction_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TxtAction_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TxtAction.TextChanged
         Dim CaraAction As String
         Dim sTag As String
 
@@ -646,7 +646,7 @@ Partial Public Class FrmMain
 
     End Sub
 
-    Private Sub timerSCan_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub timerSCan_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerSCan.Tick
         ' A recognised timerAction runs once, then the timer stops and the action is cleared. Any
         ' other value only counts ticks until timerOnScanRepeatMax, then gives up.
         If timerOnScanRepeat < timerOnScanRepeatMax Then
@@ -689,7 +689,7 @@ Partial Public Class FrmMain
     End Sub
 
 
-    Private Sub IMG_RFIDEchange_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub IMG_RFIDEchange_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles IMG_RFIDEchange.Click
         ' DOECHANGE is not one of the cases in timerSCan_Tick. Unless timerAction is changed
         ' elsewhere, the timer only counts to timerOnScanRepeatMax.
         timerAction = "DOECHANGE"
@@ -698,15 +698,15 @@ Partial Public Class FrmMain
         Methodes.RFIDControl.actionReadDataContinue(0, 16)
     End Sub
 
-    Private Sub IMG_RFIDEchange_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub IMG_RFIDEchange_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles IMG_RFIDEchange.MouseDown
         Me.IMG_RFIDEchange.Image = My.Resources.ScanEchangeb
     End Sub
-    Private Sub IMG_RFIDEchange_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub IMG_RFIDEchange_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles IMG_RFIDEchange.MouseUp
         Me.IMG_RFIDEchange.Image = My.Resources.ScanEchange
     End Sub
 
 
-    Private Sub APropos_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub APropos_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles APropos.Click
         Dim idf As FrmIdentification
         idf = New FrmIdentification()
         idf.ShowDialog()

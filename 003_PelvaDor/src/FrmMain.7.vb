@@ -17,7 +17,7 @@ Partial Public Class FrmMain
     Private lstOperations() As String 'Valeurs
 
 #Region "SelectOperation"
-    Private Sub PCB_Anomalies_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PCB_Anomalies_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_Anomalies.Click
         fAnomalie = New FrmAnoObs()
         Me.OBSERVATION_ANOMALIE("OBSA", fAnomalie.LBX_Ano)  'Affichage des anomalies
         fAnomalie.TXT_Ano.Text = Me.element(GetIndexOfChamps("OBSA")) 'Remplissage des anomalies s'il y en avait
@@ -38,7 +38,7 @@ Partial Public Class FrmMain
         fAnomalie = Nothing
     End Sub
 
-    Private Sub PCB_OBSN_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PCB_OBSN_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_OBSN.Click
         fAnomalie = New FrmAnoObs()
         Me.OBSERVATION_ANOMALIE("OBSN", fAnomalie.LBX_Ano)  'Affichage des anomalies
         fAnomalie.TXT_Ano.Text = Me.element(GetIndexOfChamps("OBSN")) 'Remplissage des anomalies s'il y en avait
@@ -86,7 +86,7 @@ Partial Public Class FrmMain
                 P1.Value = Me.element(GetIndexOfChamps("TYPE")).Trim
                 cmdLIM.Parameters.Add(P1)
                 dr = cmdLIM.ExecuteReader(CommandBehavior.Default)
-                Dim strLIM As String
+                Dim strLIM As String = ""
                 If Not dr Is Nothing Then
                     If dr.Read Then
                         strLIM = dbT.PasNull(dr.Item(0), "")
@@ -148,7 +148,7 @@ Partial Public Class FrmMain
     End Sub
 
     'Permet de remplir les caractéristiques
-    Private Sub PCB_Caract_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PCB_Caract_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_Caract.Click
         fCaracteristiques = New FrmCaract()
         'gestion du cas où la base n'existe plus / et une appli tiers l'a renommée
         If Not System.IO.File.Exists(gPPCTelvitia.dbName) Then
@@ -292,7 +292,7 @@ Partial Public Class FrmMain
         If res Then Me.PCB_Operations.Enabled = True Else Me.PCB_Operations.Enabled = res
     End Sub
 
-    Private Sub PCB_Operations_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PCB_Operations_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_Operations.Click
         If Me.lstOperations.Length <= 0 Then Exit Sub
         Dim val As New ExtraInfo
         Dim i As Integer, newOP As String
@@ -339,7 +339,7 @@ Partial Public Class FrmMain
         End If
     End Sub
 
-    Private Sub PCB_Stock_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PCB_Stock_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_Stock.Click
         'gestion du cas où la base n'existe plus / et une appli tiers l'a renommée
         If Not System.IO.File.Exists(gPPCTelvitia.dbName) Then
             MsgBox("la base actuelle n'existe plus.")
@@ -386,7 +386,7 @@ Partial Public Class FrmMain
         End If
     End Sub
 
-    Private Sub PCB_RechercheLoc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PCB_RechercheLoc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_RechercheLoc.Click
         'gestion du cas où la base n'existe plus / et une appli tiers l'a renommée
         If Not System.IO.File.Exists(gPPCTelvitia.dbName) Then
             MsgBox("la base actuelle n'existe plus.")
@@ -414,7 +414,7 @@ Partial Public Class FrmMain
         fEchange = Nothing
     End Sub
 
-    Private Sub PCB_Move_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PCB_Move_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_Move.Click
         'gestion du cas où la base n'existe plus / et une appli tiers l'a renommée
         If Not System.IO.File.Exists(gPPCTelvitia.dbName) Then
             MsgBox("la base actuelle n'existe plus.")
@@ -449,7 +449,7 @@ Partial Public Class FrmMain
         fLocalisation = Nothing
     End Sub
 
-    Private Sub PCB_FamilleType_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PCB_FamilleType_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_FamilleType.Click
         'gestion du cas où la base n'existe plus / et une appli tiers l'a renommée
         If Not System.IO.File.Exists(gPPCTelvitia.dbName) Then
             MsgBox("la base actuelle n'existe plus.")
@@ -478,7 +478,7 @@ Partial Public Class FrmMain
         End If
     End Sub
 
-    Private Sub PCB_Echange_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PCB_Echange_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_Echange.Click
         'gestion du cas où la base n'existe plus / et une appli tiers l'a renommée
         If Not System.IO.File.Exists(gPPCTelvitia.dbName) Then
             MsgBox("la base actuelle n'existe plus.")
@@ -506,7 +506,7 @@ Partial Public Class FrmMain
         fEchange = Nothing
     End Sub
 
-    Private Sub PCB_Filtre_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PCB_Filtre_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_Filtre.Click
         'gestion du cas où la base n'existe plus / et une appli tiers l'a renommée
         If Not System.IO.File.Exists(gPPCTelvitia.dbName) Then
             MsgBox("la base actuelle n'existe plus.")

@@ -173,7 +173,7 @@ Partial Public Class FrmMain
 #End Region
 
 #Region "Menus"
-    Private Sub MNU_BigButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MNU_BigButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MNU_BigButton.Click
         ' Checked must be flipped before affichageMode runs, because the layout branch is chosen
         ' from this flag.
         MNU_BigButton.Checked = Not MNU_BigButton.Checked
@@ -183,7 +183,7 @@ Partial Public Class FrmMain
 #End Region
 
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_Document.Click
         ' An empty DOCUMENT field leaves the browser where it is instead of pointing it at the
         ' documents directory itself.
         If element(GetIndexOfChamps("DOCUMENT")) <> "" Then
@@ -191,7 +191,7 @@ Partial Public Class FrmMain
         End If
     End Sub
 
-    Private Sub Button1_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button1_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim FrmSignature As New FrmSignature
         FrmSignature.ShowDialog()
     End Sub
@@ -234,6 +234,7 @@ Partial Public Class FrmMain
                     End If
 
                 End If
+                reader.Close()
             End If
             DbLog.dblog_Close()
         Else

@@ -191,4 +191,33 @@ Partial Public Class FrmMain
 
 #End Region
 
+#Region "RFID"
+
+    ''' <summary>
+    ''' Puce lue par le lecteur RFID (numéro de série et code écrit dans la puce), quand l'écran
+    ''' principal est devant : en mode affectation, la puce est proposée pour l'élément courant
+    ''' (RFIDAffectation par timerSCan) ; pendant un échange (DOECHANGE) le code lu devient le
+    ''' remplaçant (NCODE) ; sinon l'élément du code lu est recherché (SEARCHCODE par TxtAction).
+    ''' Une lecture sans puce (numéro nul) est ignorée.
+    ''' </summary>
+    Private Sub myRFID_onBelrorelTransponderRead(ByVal Serial() As Byte, ByVal dataRead() As Byte) Handles myRFID.onBelrorelTransponderRead
+        If Array.TrueForAll(Serial, Function(b As Byte) b = 0) Then Exit Sub
+        If Not Application.OpenForms(Application.OpenForms.Count - 1) Is Me Then Exit Sub
+        gLastNSerialRFID = myRFID.BytesToHexa(Serial)
+        Dim code As String = myRFID.ConvertDataToAscii(dataRead).Trim
+        If ModeAffectation Then
+            timerAction = "affectation"
+            timerOnScanRepeat = 0
+            timerSCan.Enabled = True
+        ElseIf timerAction = "DOECHANGE" Then
+            timerAction = ""
+            MAJ_Element("NCODE", code)
+        Else
+            TxtAction.Tag = code
+            TxtAction.Text = "SEARCHCODE-" & gLastNSerialRFID & "-"
+        End If
+    End Sub
+
+#End Region
+
 End Class

@@ -572,7 +572,12 @@ Partial Class FrmMain
 
 #Region "Code généré par le Concepteur Windows Form "
     Public Shared Sub Main()
-        If Demarrage(System.AppDomain.CurrentDomain.BaseDirectory) Then Call New FrmMain().ShowDialog()
+        If Demarrage(System.AppDomain.CurrentDomain.BaseDirectory) Then
+            ' libérée avant la sortie : finalisée par Mono avec ses dialogues, elle fait tomber le processus
+            Using f As New FrmMain()
+                f.ShowDialog()
+            End Using
+        End If
     End Sub
 #End Region
 

@@ -55,7 +55,7 @@ Public Class AndroidSynchroTests
         psi.EnvironmentVariables("ANDROID_DEVICE") = dev
         Dim ui As Process = Nothing
         If clics <> "" Then
-            File.WriteAllText(Path.Combine(racine, "ui.sh"), "c() { xdotool search --sync --onlyvisible --name ""^$1\$"" mousemove --window %1 $2 $3 click 1; sleep 0.5; }" & vbLf & clics & vbLf)
+            File.WriteAllText(Path.Combine(racine, "ui.sh"), "c() { xdotool search --sync --onlyvisible --name ""^$1\$"" windowraise %1 mousemove --window %1 $2 $3 click 1; sleep 0.5; }" & vbLf & clics & vbLf)
             ui = Process.Start("timeout", "30 bash " & Path.Combine(racine, "ui.sh"))
         End If
         Using p As Process = Process.Start(psi)

@@ -68,6 +68,9 @@ Public Class PelvaDorTests
                            End Sub
         t.Start()
         Dim r As DialogResult = f.ShowDialog()
+        ' libérée ici : finalisée plus tard par Mono, avec ses fenêtres liées, elle fait tomber le processus
+        f.Dispose()
+        Application.DoEvents()
         t.Stop()
         If erreur IsNot Nothing Then Throw New Exception("étape " & n, erreur)
         Return r
