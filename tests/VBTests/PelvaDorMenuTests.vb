@@ -231,12 +231,19 @@ Public Class PelvaDorMenuTests
                     Dim a As RFIDAffectation = PelvaDorTests.Ouverte(Of RFIDAffectation)()
                     code = a.lblCode.Text
                     a.PCB_OK.PerformClick()
-                End Sub, AddressOf Quitter)
+                End Sub,
+                Sub(f)
+                    ' échange par RFID : le code lu devient le remplaçant
+                    ModeAffectation = False
+                    GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f.IMG_RFIDEchange, {EventArgs.Empty})
+                    f.myRFID.raiseReadEvent()
+                    Quitter(f)
+                End Sub)
         Finally
             ModeAffectation = False
         End Try
         Assert.Equal("TEST", code)
-        Assert.Equal("Y54455354", PelvaDorTests.Valeur(d & "db/r.db", "SELECT VALID || PUCE FROM ELEMENTS WHERE CODE='TEST'"))
+        Assert.Equal("Y54455354TEST", PelvaDorTests.Valeur(d & "db/r.db", "SELECT VALID || PUCE || NCODE FROM ELEMENTS WHERE CODE='TEST'"))
     End Sub
 
     <Fact>
