@@ -1,6 +1,3 @@
-Imports VBNorvato
-Imports System.Data.SQLite
-
 ''' <summary>
 ''' Choix de l'entité de l'élément dans ENTITES (base système) : les entités de la liste [NUM] que
 ''' nomme le paramètre ENTITE de la base (dont ENTITELABELS donne le libellé).
@@ -25,20 +22,10 @@ Public Class FrmEntite
     End Sub
 
     Private Sub FrmEntite_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim db As New SQLiteDBTools(gPPCTelvitia.sysDBName)
-        If db.OpenConnexion() Then
-            Dim cmd As SQLiteCommand = db.GetCommandSQL("SELECT [NOM] FROM [ENTITES] WHERE [NUM]=$NUM ORDER BY [NOM]")
-            cmd.Parameters.AddWithValue("$NUM", gParametres.entite)
-            Try
-                Dim dr As SQLiteDataReader = cmd.ExecuteReader()
-                While dr.Read
-                    If Not dr.IsDBNull(0) Then CBX_Entites.Items.Add(dr.GetString(0))
-                End While
-                dr.Close()
-            Catch ex As Exception
-            End Try
-            db.CloseConnexion()
-        End If
+        Try
+            CBX_Entites.Items.AddRange(ListeValeurs(gPPCTelvitia.sysDBName, "SELECT [NOM] FROM [ENTITES] WHERE [NUM]=$NUM ORDER BY [NOM]", "$NUM", gParametres.entite))
+        Catch ex As Exception
+        End Try
         CBX_Entites.SelectedItem = eEntite
     End Sub
 

@@ -136,21 +136,12 @@ Partial Public Class FrmMain
         Dim table As String = "OBSERVATIONS", colonne As String = "observation"
         If champs = "OBSA" Then table = "ANOMALIES" : colonne = "anomalie"
         liste.Items.Clear()
-        Dim db As New SQLiteDBTools(gPPCTelvitia.sysDBName)
-        If Not db.OpenConnexion() Then Exit Sub
         Try
-            Dim cmd As SQLiteCommand = db.GetCommandSQL("SELECT [" & colonne & "] FROM [" & table & "] WHERE [FAM]=$FAM AND ([TYPE] IS NULL OR [TYPE]='' OR [TYPE]=$TYPE)")
-            cmd.Parameters.AddWithValue("$FAM", element(GetIndexOfChamps("FAM")))
-            cmd.Parameters.AddWithValue("$TYPE", element(GetIndexOfChamps("TYPE")))
-            Dim dr As SQLiteDataReader = cmd.ExecuteReader()
-            While dr.Read
-                If Not dr.IsDBNull(0) Then liste.Items.Add(dr.GetString(0))
-            End While
-            dr.Close()
+            liste.Items.AddRange(ListeValeurs(gPPCTelvitia.sysDBName, "SELECT [" & colonne & "] FROM [" & table & "] WHERE [FAM]=$FAM AND ([TYPE] IS NULL OR [TYPE]='' OR [TYPE]=$TYPE)", _
+                "$FAM", element(GetIndexOfChamps("FAM")), "$TYPE", element(GetIndexOfChamps("TYPE"))))
         Catch ex As Exception
             debugMsg = ex.Message
         End Try
-        db.CloseConnexion()
     End Sub
 
 #End Region

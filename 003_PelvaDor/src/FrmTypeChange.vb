@@ -1,6 +1,3 @@
-Imports VBNorvato
-Imports System.Data.SQLite
-
 ''' <summary>
 ''' Changement de type : CBX_Type liste les types (TYPES de la base système) de la famille.
 ''' </summary>
@@ -28,20 +25,10 @@ Public Class FrmTypeChange
 
     Private Sub FrmTypeChange_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         LBL_Code.Text = eCode
-        Dim db As New SQLiteDBTools(gPPCTelvitia.sysDBName)
-        If db.OpenConnexion() Then
-            Dim cmd As SQLiteCommand = db.GetCommandSQL("SELECT [TYPE] FROM [TYPES] WHERE [FAM]=$FAM ORDER BY [TYPE]")
-            cmd.Parameters.AddWithValue("$FAM", eTagFamille)
-            Try
-                Dim dr As SQLiteDataReader = cmd.ExecuteReader()
-                While dr.Read
-                    If Not dr.IsDBNull(0) Then CBX_Type.Items.Add(dr.GetString(0))
-                End While
-                dr.Close()
-            Catch ex As Exception
-            End Try
-            db.CloseConnexion()
-        End If
+        Try
+            CBX_Type.Items.AddRange(ListeValeurs(gPPCTelvitia.sysDBName, "SELECT [TYPE] FROM [TYPES] WHERE [FAM]=$FAM ORDER BY [TYPE]", "$FAM", eTagFamille))
+        Catch ex As Exception
+        End Try
         CBX_Type.SelectedItem = eType
     End Sub
 

@@ -40,6 +40,31 @@ Public Module Methodes
     End Function
 
     ''' <summary>
+    ''' Valeurs non nulles de la première colonne d'une requête sur la base fichier ; les paramètres
+    ''' sont donnés par paires (nom, valeur). Vide si la base ne s'ouvre pas ; une erreur de requête
+    ''' remonte à l'appelant.
+    ''' </summary>
+    Public Function ListeValeurs(ByVal fichier As String, ByVal sql As String, ByVal ParamArray parametres() As Object) As Object()
+        Dim valeurs As New List(Of Object)
+        Dim db As New SQLiteDBTools(fichier)
+        If Not db.OpenConnexion() Then Return valeurs.ToArray
+        Try
+            Dim cmd As System.Data.SQLite.SQLiteCommand = db.GetCommandSQL(sql)
+            For i As Integer = 0 To parametres.Length - 2 Step 2
+                cmd.Parameters.AddWithValue(CStr(parametres(i)), parametres(i + 1))
+            Next
+            Using dr As System.Data.SQLite.SQLiteDataReader = cmd.ExecuteReader()
+                While dr.Read
+                    If Not dr.IsDBNull(0) Then valeurs.Add(dr.GetString(0))
+                End While
+            End Using
+        Finally
+            db.CloseConnexion()
+        End Try
+        Return valeurs.ToArray
+    End Function
+
+    ''' <summary>
     ''' Crée une nouvelle base de tournée dans dirDB (nom demandé à l'utilisateur) avec les
     ''' paramètres prévus pour les nouvelles bases, et en fait la base courante.
     ''' </summary>
