@@ -175,10 +175,10 @@ Module PPCSynchro
                 dl = Download()
                 launchWebSynchro()
                 result = Upload()
-                ' Both calls must return exactly 1. A 0 from either side, with no -1, writes
-                ' neither the success flags nor an ERROR, so ISDONE stays at the "0" written
-                ' above.
-                If dl = 1 And result = 1 Then
+                ' Download must return 1 and Upload the number of files sent, at least 1. A 0
+                ' from either side, with no -1, writes neither the success flags nor an ERROR, so
+                ' ISDONE stays at the "0" written above.
+                If dl = 1 And result >= 1 Then
                     iniF.SetCle("APPBIDON", "ISDONE", "-1", "")
                     iniF.SetCle("RET", "ISDONE", "-1", "")
                     If synchroAfficheResultat Then

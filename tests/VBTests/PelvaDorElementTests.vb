@@ -63,20 +63,36 @@ Public Class PelvaDorElementTests
         Assert.Equal({"C3", "C2"}, codes.ToArray())
     End Sub
 
+    ' la fenêtre d'ouverture de fichier (la dernière ouverte) : le nom saisi, puis Open
+    Private Shared Sub Choisir(ByVal fichier As String)
+        Dim dlg As Form = Application.OpenForms(Application.OpenForms.Count - 1)
+        For Each c As Control In dlg.Controls
+            If TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then c.Text = fichier
+        Next
+        CType(dlg.AcceptButton, Button).PerformClick()
+    End Sub
+
     <Fact>
-    Public Sub P6_AnomalieLeveeEtNotes()
+    Public Sub P6_AnomalieLeveeImagesEtNotes()
         Dim d As String = Tournee()
+        File.WriteAllText(d & "a.bmp", "a")
+        Directory.CreateDirectory(d & "photos/r")
+        File.WriteAllText(d & "photos/r/b.bmp", "b")
+        Dim images As Action(Of FrmMain) = Sub(f) PelvaDorTests.Ouverte(Of FrmAnoObs)().PCB_Images.PerformClick()
         PelvaDorTests.Lancer(d, Sub(f) PelvaDorTests.Cliquer(f, "PCB_Anomalies"),
             Sub(f)
                 Dim a As FrmAnoObs = PelvaDorTests.Ouverte(Of FrmAnoObs)()
                 Assert.Equal(1, a.LBX_Ano.Items.Count)
                 a.LBX_Ano.SelectedIndex = 0
                 a.CHK_SupAno.Checked = True
-                a.PCB_OK.PerformClick()
+                a.PCB_Images.PerformClick()
             End Sub,
+            Sub(f) Choisir(d & "a.bmp"), images, Sub(f) Choisir(d & "photos/r/b.bmp"), images, Sub(f) Choisir(d & "a.bmp"),
+            Sub(f) PelvaDorTests.Ouverte(Of FrmAnoObs)().PCB_OK.PerformClick(),
             Sub(f) PelvaDorTests.Cliquer(f, "PCB_OBSN"),
             Sub(f)
                 Dim o As FrmAnoObs = PelvaDorTests.Ouverte(Of FrmAnoObs)()
+                Assert.False(o.PCB_Images.Visible)
                 o.LBX_Ano.SelectedIndex = 0
                 o.PCB_OK.PerformClick()
             End Sub,
@@ -84,6 +100,8 @@ Public Class PelvaDorElementTests
         Dim db As String = d & "db/r.db"
         Assert.Equal("Fuite", PelvaDorTests.Valeur(db, "SELECT OBSA FROM ELEMENTS WHERE CODE='C1'"))
         Assert.Equal("AX", PelvaDorTests.Valeur(db, "SELECT TOUREFF FROM ELEMENTS WHERE CODE='C1'"))
+        Assert.Equal("a.bmp;b.bmp", PelvaDorTests.Valeur(db, "SELECT IMAGES FROM ELEMENTS WHERE CODE='C1'"))
+        Assert.Equal("a", File.ReadAllText(d & "photos/r/a.bmp"))
         Assert.Equal("RAS", PelvaDorTests.Valeur(db, "SELECT OBSN FROM ELEMENTS WHERE CODE='C1'"))
     End Sub
 

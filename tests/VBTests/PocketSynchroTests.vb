@@ -134,10 +134,13 @@ Public Class PocketSynchroTests
     Public Sub S3_BothDownloadsThenUploads()
         Base(D("App/retour/R1.db"), "3", "1, 'Y'")
         File.WriteAllText(P("upload/A.db"), "a")
+        File.WriteAllText(P("upload/B.db"), "b")
         Executer("both")
         Assert.True(File.Exists(P("download/7/R1.db")))
         Assert.True(File.Exists(D("App/data/A.db")))
+        Assert.True(File.Exists(D("App/data/B.db")))
         Assert.Equal("-1", Ini.GetCle("APPBIDON", "ISDONE"))
+        Assert.Equal("-1", Ini.GetCle("RET", "ISDONE"))
     End Sub
 
     <Fact>
