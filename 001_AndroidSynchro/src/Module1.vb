@@ -399,8 +399,8 @@ Module Module1
                 End If
                 'Traitement du filtre -F typeFiltre par la ligne de commande
                 i = Array.IndexOf(myApp.CMDLineArgs, "-F")
-                If i > 0 Then
-                    DBFiltre = myApp.CMDLineArgs(i)
+                If i > 0 AndAlso i < myApp.CMDLineArgs.Length - 1 Then
+                    DBFiltre = myApp.CMDLineArgs(i + 1)
                 End If
             Else
                 mode = iniF.GetCle("SYNCHRO", "type")

@@ -427,7 +427,7 @@ Public Class NorvaToice
             End If
             If modeShell Then
                 Dim rep As String = shellADBDirect("shell ls " & """" & fsFolder & """")
-                Dim tmp() As String = rep.Split(vbCrLf.ToCharArray)
+                Dim tmp() As String = rep.Split(vbCrLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
                 If tmp.Length > 0 Then
                     If tmp(0) <> "" Then
                         For i As Integer = 0 To tmp.Length - 1
@@ -585,7 +585,7 @@ Public Class NorvaToice
                     Else
                         'methode propre avec le sync
                         Dim result As SyncResult
-                        result = adbDevice.SyncService.PushFile(dosPath, fsPath.Replace(" ", "\ "), New NullSyncProgressMonitor)
+                        result = adbDevice.SyncService.PushFile(dosPath, fsPath, New NullSyncProgressMonitor)
                         If result.Code <> 0 Then
                             lastError = "ADB PushFile - error " & dosPath & " vers " & fsPath & " : " & result.Message
                             Throw New SystemException("ADB PushFile - error " & dosPath & " vers " & fsPath & " : " & result.Message)
@@ -719,7 +719,7 @@ Public Class NorvaToice
             End If
 
             Try
-                Dim fe As FileEntry = adbDevice.FileListingService().FindFileEntry("""" & remoteFolder & fileName & """")
+                Dim fe As FileEntry = adbDevice.FileListingService().FindFileEntry(remoteFolder & fileName)
                 If fe Is Nothing Then
                     Return False
                 End If

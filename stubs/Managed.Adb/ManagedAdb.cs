@@ -1,8 +1,8 @@
 // Stand-in for the Managed.Adb client library, which no registry serves: only the members that
 // AndroidSynchro calls. Instead of talking to the adb server over its socket, every call runs the
 // adb program given to AndroidDebugBridge.CreateBridge (the real one, or stubs/adb) and reads
-// its answer. Shell commands and the paths given to FindFileEntry, FileSystem.Exists and
-// FileSystem.Delete go to the device shell as written; push and pull take paths literally.
+// its answer. Shell commands and the paths given to FileSystem.Exists and FileSystem.Delete go
+// to the device shell as written; FindFileEntry, push and pull take paths literally.
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
@@ -153,7 +153,7 @@ namespace Managed.Adb
         // Nothing when the path does not exist on the device.
         public FileEntry FindFileEntry(string path)
         {
-            return FileEntry.Parse(device.Shell("ls -l -d " + path).Split('\n')[0], null);
+            return FileEntry.Parse(device.Shell("ls -l -d " + Adb.ShellQuote(path)).Split('\n')[0], null);
         }
 
         public FileEntry[] GetChildren(FileEntry entry, bool useCache, object receiver)
@@ -174,7 +174,7 @@ namespace Managed.Adb
         readonly Device device;
         internal FileSystem(Device d) { device = d; }
 
-        public bool Exists(string path) { return device.FileListingService.FindFileEntry(path) != null; }
+        public bool Exists(string path) { return FileEntry.Parse(device.Shell("ls -l -d " + path).Split('\n')[0], null) != null; }
 
         public void Delete(string path)
         {

@@ -82,14 +82,14 @@ Public Class AndroidSynchroTests
         Assert.False(Directory.Exists(R("photos/T1")))
     End Sub
 
-    ' A2 : upload\*.db et upload\M1\*.db envoyés dans BDD/, puis effacés du PC
+    ' A2 : upload\*.db et upload\M1\*.db envoyés dans BDD/ (nom avec espace compris), puis effacés du PC
     <Theory, InlineData("1"), InlineData("0")>
     Public Sub A2_Upload(ByVal shell As String)
-        Put(A("upload/a.db"))
+        Put(A("upload/a b.db"))
         Put(A("upload/M1/b.db"))
         Run(shell, "upload")
         Assert.Equal("-1", Lire("RET", "ISDONE"))
-        Assert.True(File.Exists(R("BDD/a.db")) And File.Exists(R("BDD/b.db")))
+        Assert.True(File.Exists(R("BDD/a b.db")) And File.Exists(R("BDD/b.db")))
         Assert.Empty(Directory.GetFiles(A("upload"), "*.db", SearchOption.AllDirectories))
     End Sub
 
@@ -117,15 +117,20 @@ Public Class AndroidSynchroTests
         Assert.Equal({"ppcsysm.db", "ppcsysr.db"}, Directory.GetFiles(R("ppcsys")).Select(AddressOf Path.GetFileName).OrderBy(Function(f) f))
     End Sub
 
-    ' A5 : FrmMaintenance, T1.db choisi dans les bases de retour puis supprimé avec son dossier photos
+    ' A5 : FrmMaintenance, T1.db choisi dans les bases de retour puis supprimé avec son dossier photos ;
+    ' puis T2.db, dont les photos restent car T2.db est encore dans BDD/
     <Theory, InlineData("1"), InlineData("0")>
     Public Sub A5_Maintenance(ByVal shell As String)
         Put(R("retour/T1.db"))
         Put(R("retour/T2.db"))
+        Put(R("BDD/T2.db"))
         Put(R("photos/T1/p.png"))
-        Run(shell, "maint", "c 'Bases de retour :' 20 28; c Supprimer 10 10; c OK 10 10; c Fermer 10 10")
-        Assert.Equal({"T2.db"}, Directory.GetFiles(R("retour")).Select(AddressOf Path.GetFileName))
+        Put(R("photos/T2/p.png"))
+        Dim suppr As String = "c 'Bases de retour :' 20 28; c Supprimer 10 10; c OK 10 10; "
+        Run(shell, "maint", suppr & suppr & "c Fermer 10 10")
+        Assert.Empty(Directory.GetFiles(R("retour")))
         Assert.False(Directory.Exists(R("photos/T1")))
+        Assert.True(File.Exists(R("photos/T2/p.png")))
     End Sub
 
     ' A6 : permanent / nonpermanent réécrivent [SYNCHRO] sans toucher à l'appareil
