@@ -97,8 +97,7 @@ public class LogTracing
 		try
 		{
 			// If creation fails, the error goes only to the console, the initialised flag stays
-			// false, and _logFolder stays null. Trace still runs afterwards and builds a path
-			// rooted at the drive.
+			// false, and _logFolder stays null. Trace then writes nothing and returns 1.
 			if (!Directory.Exists(pathFolder))
 			{
 				//Try to create folder if not exists
@@ -175,6 +174,11 @@ public class LogTracing
 	public int Trace(string msg, string Section)
 	{
 		lastError = "";
+		if (!_logTracingInitialised)
+		{
+			lastError = "Log folder not set";
+			return 1;
+		}
 		StreamWriter logFile = null;
 		try
 		{

@@ -292,8 +292,8 @@ class RFIDTempSens
 		Int32	newOffset = -logstate.iCalTemp1 * logstate.dwCal2 + logstate.iCalTemp2 * logstate.dwCal1;
 		Int32	deltaTemp = logstate.iCalTemp2 - logstate.iCalTemp1;
 		
-		// Returns 0 when both calibration tick values are equal.
-		if(deltaTick != 0)
+		// Returns 0 when both calibration temperatures are equal.
+		if(deltaTemp != 0)
 		{
 			result = (float)(10 * nTemp * deltaTick + newOffset) / (float)deltaTemp;
 		}

@@ -1307,13 +1307,12 @@ namespace SelveLor
 		/// <param name="register">The data for this register</param>
 		private void ExtractSwitchingTrigger(byte register)
 		{
-			// The checks run in order, so a value with both low bits set (0x03) matches the 0x01
-			// case first.
-			if ((register & 0x01) == 0x01)
+			// The two low bits are compared as a whole, so 0x03 is anti-collision.
+			if ((register & 0x03) == 0x01)
 			{
 				this.Config.TriggerMode = RFIDTriggerMode.TM_RISINGEDGE;
 			}
-			else if ((register & 0x02) == 0x02)
+			else if ((register & 0x03) == 0x02)
 			{
 				this.Config.TriggerMode = RFIDTriggerMode.TM_TRAILINGEDGE;
 			}
@@ -1326,12 +1325,12 @@ namespace SelveLor
 				this.Config.TriggerMode = RFIDTriggerMode.TM_HIGHLEVEL;
 			}
 
-			// As above, 0x28 contains 0x08, so the 0x08 branch wins whenever that bit is set.
-			if ((register & 0x08) == 0x08)
+			// As above, the 0x08 and 0x20 bits are compared together, so 0x28 is SO_NROH.
+			if ((register & 0x28) == 0x08)
 			{
 				this.Config.SwitchingOutputMode = RFIDSwitchingOutput.SO_NROL;
 			}
-			else if ((register & 0x20) == 0x20)
+			else if ((register & 0x28) == 0x20)
 			{
 				this.Config.SwitchingOutputMode = RFIDSwitchingOutput.SO_RSOH;
 			}
@@ -2210,44 +2209,44 @@ namespace SelveLor
 
 		private void port_OnError(int errorCode) 
 		{
-			if (OnHardwareError != null)
+			RFIDError error = null;
+
+			switch ( errorCode )
 			{
-				RFIDError error = null;
-
-				switch ( errorCode )
-				{
-					// 1000 is a communication failure; it is reported and the connection is torn
-					// down. 1001 is ignored.
-					case 1000:
-						error = new RFIDError(RFIDErrorCodes.ERR_COMM);
-				
+				// 1000 is a communication failure; it is reported and the connection is torn
+				// down. 1001 is ignored.
+				case 1000:
+					error = new RFIDError(RFIDErrorCodes.ERR_COMM);
+			
+					if (OnHardwareError != null)
+					{
 						this.OnHardwareError(error);
-				
-						if (this.Online)
-						{
-							this.Disconnect();
-						}
-						break;
-					case 1001:
-						break;
-				}
+					}
+			
+					if (this.Online)
+					{
+						this.Disconnect();
+					}
+					break;
+				case 1001:
+					break;
+			}
 
-				// unlock port since the port may be unlocked due to corresponding error!
-				if(Locked)
-				{
-					port.Locked = false;
-				}
+			// unlock port since the port may be unlocked due to corresponding error!
+			if(Locked)
+			{
+				port.Locked = false;
+			}
 
-				if (bReset)
-				{
-					bReset = false;
-				}
+			if (bReset)
+			{
+				bReset = false;
+			}
 
-				if (port.ResetConfiguration)
-				{
-					port.ResetConfiguration = false;
-				}
-			}		
+			if (port.ResetConfiguration)
+			{
+				port.ResetConfiguration = false;
+			}
 		}	// port_OnError
 		#endregion
 

@@ -313,8 +313,10 @@ namespace SelveLor
                         default:
                             // unknown symbol.
                             {
-                                // With an unknown second byte, the 0xF8 itself is not copied, but
-                                // countIter still advances, leaving a zero in that slot.
+                                // As in CheckCRC, the pair with an unknown second byte counts as
+                                // one shift: the 0xF8 is kept and the second byte skipped.
+                                correctedData[countIter] = 0xF8;
+                                i++;
                                 continue;
                             }
                     }
