@@ -780,7 +780,7 @@ Public Class FrmFiltre
 
     Private Sub CBX_Zone_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CBX_Zone.SelectedIndexChanged
 
-        If CBX_Niveau.SelectedIndex = 0 Then
+        If CBX_Zone.SelectedIndex = 0 Then
             CBX_Lieu.Items.Clear()
             CBX_Lieu.Text = ""
 
@@ -798,9 +798,9 @@ Public Class FrmFiltre
             Dim strQuery As String
 
             If ValidOnly Then
-                strQuery = "SELECT DISTINCT [LIEU] FROM [ELEMENTS] WHERE [LIEU] NOTNULL AND [VALID]='Y' AND [SITE]='" & Replace(CStr(CBX_Site.SelectedItem), "'", "''") & "' AND [BATIMENT]='" & Replace(CStr(CBX_Batiment.SelectedItem), "'", "''") & "' AND [NIVEAU]='" & Replace(CStr(CBX_Niveau.SelectedItem), "'", "''") & "' AND [ZONE]='" & Replace(CStr(CBX_Zone.SelectedItem), "'", "''") & "' ORDER BY [ZONE] ASC"
+                strQuery = "SELECT DISTINCT [LIEU] FROM [ELEMENTS] WHERE [LIEU] NOTNULL AND [VALID]='Y' AND [SITE]='" & Replace(CStr(CBX_Site.SelectedItem), "'", "''") & "' AND [BATIMENT]='" & Replace(CStr(CBX_Batiment.SelectedItem), "'", "''") & "' AND [NIVEAU]='" & Replace(CStr(CBX_Niveau.SelectedItem), "'", "''") & "' AND [ZONE]='" & Replace(CStr(CBX_Zone.SelectedItem), "'", "''") & "' ORDER BY [LIEU] ASC"
             Else
-                strQuery = "SELECT DISTINCT [LIEU] FROM [ELEMENTS] WHERE [LIEU] NOTNULL AND [SITE]='" & Replace(CStr(CBX_Site.SelectedItem), "'", "''") & "' AND [BATIMENT]='" & Replace(CStr(CBX_Batiment.SelectedItem), "'", "''") & "' AND [NIVEAU]='" & Replace(CStr(CBX_Niveau.SelectedItem), "'", "''") & "' AND [ZONE]='" & Replace(CStr(CBX_Zone.SelectedItem), "'", "''") & "' ORDER BY [ZONE] ASC"
+                strQuery = "SELECT DISTINCT [LIEU] FROM [ELEMENTS] WHERE [LIEU] NOTNULL AND [SITE]='" & Replace(CStr(CBX_Site.SelectedItem), "'", "''") & "' AND [BATIMENT]='" & Replace(CStr(CBX_Batiment.SelectedItem), "'", "''") & "' AND [NIVEAU]='" & Replace(CStr(CBX_Niveau.SelectedItem), "'", "''") & "' AND [ZONE]='" & Replace(CStr(CBX_Zone.SelectedItem), "'", "''") & "' ORDER BY [LIEU] ASC"
             End If
 
             If db.ExecuteSimpleSQL(strQuery) IsNot Nothing Then

@@ -66,6 +66,7 @@ Partial Public Class FrmMain
             Me.hwb4.AssociatedControl = Me
             Me.hwb5.AssociatedControl = Me
             Me.hwb6.AssociatedControl = Me
+            hwb1.HardwareKey = HardwareKeys.ApplicationKey1
             hwb2.HardwareKey = HardwareKeys.ApplicationKey2
             hwb3.HardwareKey = HardwareKeys.ApplicationKey3
             hwb4.HardwareKey = HardwareKeys.ApplicationKey4

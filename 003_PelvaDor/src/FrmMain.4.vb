@@ -158,7 +158,7 @@ Partial Public Class FrmMain
                 If strTemp <> "" Then
                     mysql = "SELECT [" & Join(DBChamps, "],[") & "] from [ELEMENTS] WHERE  " & strTemp & strWhereTourRond & "  ORDER BY [NUM] ASC LIMIT 1"
                 Else
-                    mysql = "SELECT [" & Join(DBChamps, "],[") & "] from [ELEMENTS] ORDER BY [NUM] ASC LIMIT 1"
+                    mysql = "SELECT [" & Join(DBChamps, "],[") & "] from [ELEMENTS] WHERE 1=1" & strWhereTourRond & " ORDER BY [NUM] ASC LIMIT 1"
                 End If
                 If Not MyDBLocal.ExecuteSimpleSQL(mysql) Is Nothing Then
                     If MyDBLocal.dr.Read Then

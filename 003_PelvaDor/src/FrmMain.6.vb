@@ -435,6 +435,7 @@ Partial Public Class FrmMain
         End If
 
         CtrlPBX_Familles.Clear()
+        CtrlPBX_Familles.Visible = True
         ' This branches on the array length, not the count of non-null images. Two or more entries
         ' add a "Tout" item at index 0, one entry shows a disabled control, and none hides it.
         If ImageFamilles.Length > 1 Then
@@ -544,6 +545,7 @@ Partial Public Class FrmMain
         End If
 
         Select Case e.KeyCode
+            ' Keys.A Or Keys.F17 is 0xC1, the code of the first application key (hwb1).
             Case Keys.A Or Keys.F17
                 e.Handled = False
                 Me.TXT_Search.Focus()

@@ -286,6 +286,8 @@ Public Class PPCTelvitiaConfigFile
             If xinf.MDCD("option") Then
                 xinf.MD("superviseur", "0")
                 xinf.MD("synchro", "0")
+                optSuperviseur = "0"
+                optSynchro = "0"
                 xinf.up()
             End If
         End If
@@ -344,7 +346,6 @@ Public Class PPCTelvitiaConfigFile
         Dim ret As Boolean = False
         xinf = New VBNorvato.XmlInfo
         sect = Split(section, "/")
-        pLoaded = False
         If IO.File.Exists(fileINI) = False Then Return False
         If xinf.OpenFile(fileINI) = False Then Return False
         ' Split of "" gives one empty element, so this guard makes an empty section write at

@@ -172,7 +172,7 @@ Module WebPlateforme
 		Try
 
 			Dim sPars As String = ""
-			If login = "" Or login.IndexOfAny(badChars) > 0 Then
+			If login = "" Or login.IndexOfAny(badChars) >= 0 Then
 				If msgAlert Then
 					MsgBox("Identifiant manquant ou caractères interdits")
 				End If
@@ -181,7 +181,7 @@ Module WebPlateforme
 			Else
 				sPars = "l=" & login
 			End If
-			If pwd = "" Or pwd.IndexOfAny(badChars) > 0 Then
+			If pwd = "" Or pwd.IndexOfAny(badChars) >= 0 Then
 				If msgAlert Then
 					MsgBox("Mot de passe manquant")
 				End If

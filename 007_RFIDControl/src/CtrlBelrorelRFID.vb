@@ -310,7 +310,7 @@ Partial Public Class CtrlBelrorelRFID
                             Return False
                         End If
                     Else
-                        If actionWriteData(writeBytesData, readStartPosition, readNbCaracteres) Then
+                        If actionWriteData(writeBytesData, writeStartPosition, writeNbCaracteres) Then
                             stopRFIDReadScanTimer()
                             Return True
                         Else

@@ -142,8 +142,9 @@ Public Class CTRLcaract
                 Try
                     NUD.Value = CInt(v)
                 Catch ex As Exception
-                    ' Non-numeric text sets the number box to 0.
-                    NUD.Value = 0
+                    ' Non-numeric or out-of-range text sets the number box to 0, or to the bound
+                    ' nearest 0 when the range leaves it out.
+                    NUD.Value = Math.Max(NUD.Minimum, Math.Min(0, NUD.Maximum))
                 End Try
             Case "J", "D"
                 Dim dtemp As Date
@@ -217,8 +218,8 @@ Public Class CTRLcaract
     Private Sub TXT_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TXT.KeyDown
         Select Case pType
             Case "F"
-                If Not IsNumeric(e.ToString) Then
-                    If e.ToString = "." Then
+                If Not IsNumeric(ChrW(e.KeyValue)) Then
+                    If e.KeyCode = Keys.OemPeriod Or e.KeyCode = Keys.Decimal Then
                         If TXT.Text.IndexOf(".") > -1 Then e.Handled = True
                     ElseIf e.KeyData = Keys.Back Then
                         e.Handled = False
@@ -227,7 +228,7 @@ Public Class CTRLcaract
                     End If
                 End If
             Case "I"
-                If Not IsNumeric(e.ToString) Then
+                If Not IsNumeric(ChrW(e.KeyValue)) Then
                     If e.KeyData = Keys.Back Then
                         e.Handled = False
                     Else

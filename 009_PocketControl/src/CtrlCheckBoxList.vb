@@ -101,9 +101,12 @@ Public Class CtrlCheckBoxList
     ''' <returns>true si succes sinon false</returns>
     Public Function Delete(ByVal i As Integer) As Boolean
         Try
-            ' A bad index throws here and is reported as False; the remaining boxes keep their
-            ' position, name and index.
+            ' A bad index throws here and is reported as False; the boxes below move up one row
+            ' and keep their name.
             PNL.Controls.RemoveAt(i)
+            For j As Integer = i To PNL.Controls.Count - 1
+                PNL.Controls(j).Top = lineHeight * j
+            Next
             Return True
         Catch ex As Exception
             Return False
@@ -127,9 +130,10 @@ Public Class CtrlCheckBoxList
             ' Once the first control is a CheckBox, lineHeight stays 21 for every later Add and
             ' layout.
             If PNL.Controls(0).GetType.Name.ToLower = "checkbox" Then lineHeight = 21
-            ' mise à jour de la largeur lors d'un resize
+            ' mise à jour de la largeur et de la position lors d'un resize
             For I = 0 To PNL.Controls.Count - 1
                 PNL.Controls(I).Width = PNL.Width
+                PNL.Controls(I).Top = lineHeight * I
             Next
             VSB.Minimum = 0
             If (lineHeight * PNL.Controls.Count - Me.Height) > 5 Then ' important de garder un seuil
@@ -192,7 +196,6 @@ Public Class CtrlCheckBoxList
                 gKeyPressSearchCurrent = -1
                 If IsNumeric(sOP) Then
                     'on recherche l'element sur lequel cliquer et tester donc code temps
-                    MsgBox(sOP)
                     checkUncheckItem(CInt(sOP))
                 End If
             End If

@@ -19,6 +19,7 @@ Public Class PlaySound
     Private m_soundBytes As Byte()
     Private m_fileName As String
     Private m_nosound As Boolean
+    Private m_pinned As GCHandle
 
     Private Enum Flags
         SND_SYNC = &H0       ' play synchronously (default) 
@@ -70,7 +71,9 @@ Public Class PlaySound
             WCE_PlaySound(m_fileName, Nothing, Fix(Flags.SND_FILENAME Or Flags.SND_ASYNC))
         Else
             ' SND_MEMORY makes PlaySound treat the array contents as the sound data instead of a
-            ' name.
+            ' name. The asynchronous sound reads the array after the call returns, so it stays
+            ' pinned from the first Play on.
+            If Not m_pinned.IsAllocated Then m_pinned = GCHandle.Alloc(m_soundBytes, GCHandleType.Pinned)
             WCE_PlaySoundBytes(m_soundBytes, Nothing, Fix(Flags.SND_ASYNC Or Flags.SND_MEMORY))
         End If
     End Sub

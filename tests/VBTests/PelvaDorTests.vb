@@ -167,6 +167,22 @@ Public Class PelvaDorTests
         Assert.IsType(Of DBNull)(Valeur(db, "SELECT VALID FROM ELEMENTS WHERE CODE='C1'"))
     End Sub
 
+    ' TOUREFF B : hors tournée, ni affiché au départ ni par Début
+    <Fact>
+    Public Sub P5_DebutSauteLesElementsHorsTournee()
+        Dim d As String = Tournee("r.db", False)
+        Sql(d & "db/r.db", "UPDATE ELEMENTS SET TOUREFF='B' WHERE CODE='C1'")
+        Dim codes As New List(Of String)
+        Lancer(d,
+            Sub(f)
+                codes.Add(f.TXT_Code.Text)
+                f.PCB_Suivant.PerformClick() : codes.Add(f.TXT_Code.Text)
+                f.PCB_Debut.PerformClick() : codes.Add(f.TXT_Code.Text)
+                f.IMNU_Quitter.PerformClick()
+            End Sub)
+        Assert.Equal({"C2", "C3", "C2"}, codes.ToArray())
+    End Sub
+
     <Fact>
     Public Sub P19_QuitterFermeLApplication()
         Dim r As DialogResult = Lancer(Tournee("r.db", False), Sub(f) f.IMNU_Quitter.PerformClick())

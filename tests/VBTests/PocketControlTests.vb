@@ -91,6 +91,36 @@ Public Class PocketControlTests
             Assert.False(l.Delete(20))
             Assert.True(l.Delete(0))
             Assert.Equal(9, l.PNL.Controls.Count)
+            Assert.Equal(48, l.PNL.Controls(2).Top)
+            l.Width += 10
+            l.Add("op10")
+            Assert.Equal(21 * 8, l.PNL.Controls(8).Top)
+            Assert.Equal(21 * 9, l.PNL.Controls(9).Top)
+        End Using
+    End Sub
+
+    ' un code lu (numéro puis suffixe) coche la ligne sans ouvrir de fenêtre
+    <Fact>
+    Public Sub CheckBoxListTogglesTheScannedItemWithoutADialog()
+        Dim l As New CtrlCheckBoxList()
+        Using f As Form = Afficher(l)
+            For i As Integer = 0 To 3
+                l.Add("op" & i)
+            Next
+            Dim fenetres As Integer = 0
+            Dim t As New Timer() With {.Interval = 200}
+            AddHandler t.Tick, Sub()
+                                   For i As Integer = Application.OpenForms.Count - 1 To 0 Step -1
+                                       If Application.OpenForms(i) IsNot f Then fenetres += 1 : Application.OpenForms(i).Close()
+                                   Next
+                               End Sub
+            t.Start()
+            For Each k As Char In "3@€@"
+                GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(l.PNL.Controls(0), New Object() {New KeyPressEventArgs(k)})
+            Next
+            t.Dispose()
+            Assert.Equal(0, fenetres)
+            Assert.True(CType(l.PNL.Controls(3), CheckBox).Checked)
         End Using
     End Sub
 
@@ -110,6 +140,9 @@ Public Class PocketControlTests
             Assert.Equal("5", c.getValue())
             c.SetValue("x")
             Assert.Equal("0", c.getValue())
+            c.Initialise("Nb", "E", "5:10", False, "", 1)
+            c.SetValue("x")
+            Assert.Equal("5", c.getValue())
             c.Initialise("Niveau", "N", "0:100", False, "40", 2)
             Assert.Equal("40", c.TKBValeur.Text)
             c.SetValue("70")
