@@ -326,10 +326,10 @@ Public Class CaraDate
 
             If H = 0 And M = 0 Then
                 uH = "12"
-                uUnite = "PM"
+                uUnite = "AM"
             ElseIf H = 12 And M = 0 Then
                 uH = "12"
-                uUnite = "AM"
+                uUnite = "PM"
             ElseIf H = 12 And M > 0 Then
                 uUnite = "PM"
             ElseIf H = 0 And M > 0 Then
@@ -376,23 +376,22 @@ Public Class CaraDate
             End Try
 
 
+            ' sD(6) is "AM" also when the input has no marker: only a written AM turns 12 into 0.
             If sD(6) = "AM" Then
-                If H >= 12 And M > 0 Then
+                If H = 12 And d.IndexOf("AM") > 0 Then
                     H = 0
                 End If
             Else
                 If H >= 1 And H <= 11 Then
                     ' Example: 3 PM gives 15.
                     H = 12 + H
-                ElseIf H = 12 And M = 0 Then
-                    H = 0
                 End If
             End If
 
             ' Pads the hour to two digits, so 7 gives "07".
             Dim uH As String = "00" & CInt(H)
             uH = uH.Substring(uH.Length - 2)
-            Dim dtime As String = sD(1) & "/" & sD(0) & "/" & sD(2) & " " & uH & ":" & sD(4) & ":" & sD(5)
+            Dim dtime As String = sD(0) & "/" & sD(1) & "/" & sD(2) & " " & uH & ":" & sD(4) & ":" & sD(5)
 
             If Not IsDate(dtime) Then Return ""
             dt = CDate(dtime)
@@ -440,8 +439,9 @@ Public Class CaraDate
             If Not IsDate(d) Then Return ""
             dt = CDate(d)
         Else
-            'conversion en format systeme puis reconversion en format FR non AM/PM
-            Dim dtime As String = sD(1) & "/" & sD(0) & "/" & sD(2) & " " & sD(3) & ":" & sD(4) & ":" & sD(5)
+            'conversion en format systeme (marqueur AM/PM gardé s'il est écrit) puis reconversion en format FR non AM/PM
+            Dim dtime As String = sD(0) & "/" & sD(1) & "/" & sD(2) & " " & sD(3) & ":" & sD(4) & ":" & sD(5)
+            If d.IndexOf(sD(6)) > 0 Then dtime &= " " & sD(6)
             If Not IsDate(dtime) Then Return ""
             dt = CDate(dtime)
         End If
@@ -508,6 +508,7 @@ Public Class CaraDate
         sT = Nothing
 
 
+        If Not IsDate(d) Then Return Date.MinValue
         Dim dDate As Date = CDate(d)
 
         Try

@@ -15,19 +15,12 @@ Public Class CaraStream
             Return False
         End If
 
-        If System.IO.File.Exists(filename) Then
-            Try
-                System.IO.File.Delete(filename)
-            Catch ex As Exception
-                Return False
-            End Try
-        End If
-
         Try
-            If (System.IO.Directory.Exists(Path.GetDirectoryName(filename)) = False) Then
+            If Path.GetDirectoryName(filename) <> "" AndAlso (System.IO.Directory.Exists(Path.GetDirectoryName(filename)) = False) Then
                 System.IO.Directory.CreateDirectory(Path.GetDirectoryName(filename))
             End If
-            fs = System.IO.File.Create(filename)
+            ' written beside the file first, so an existing one is replaced only once the copy is whole
+            fs = System.IO.File.Create(filename & ".tmp")
             '2.0 function read on stream
             bytesRead = s.Read(buffer, 0, bytesToRead)
 
@@ -35,6 +28,9 @@ Public Class CaraStream
                 fs.Write(buffer, 0, bytesRead)
                 bytesRead = s.Read(buffer, 0, bytesToRead)
             End While
+            fs.Close()
+            If System.IO.File.Exists(filename) Then System.IO.File.Delete(filename)
+            System.IO.File.Move(filename & ".tmp", filename)
 
         Catch ex As Exception
             Return False

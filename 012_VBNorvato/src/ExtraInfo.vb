@@ -65,9 +65,9 @@ Public Class ExtraInfo
                 Dim mypos As Integer
                 Dim mypos2 As Integer
                 Dim mypos3 As Integer
-                mypos = EI_String.IndexOf(EI_Separator & keyword.Trim.ToUpper & EI_Affect)
+                mypos = EI_String.ToUpper.IndexOf(EI_Separator & keyword.Trim.ToUpper & EI_Affect)
                 If mypos = -1 Then
-                    mypos = EI_String.IndexOf(keyword.Trim.ToUpper & EI_Affect)
+                    mypos = EI_String.ToUpper.IndexOf(keyword.Trim.ToUpper & EI_Affect)
                     If mypos <> 0 Then mypos = -1
                 End If
                 If mypos = -1 Then
@@ -104,7 +104,7 @@ Public Class ExtraInfo
             Return EI_Affect
         End Get
         Set(ByVal value As String)
-            If Len(Trim(Affect)) > 1 Then Exit Property
+            If Len(Trim(value)) > 1 Then Exit Property
             EI_Affect = value.Trim
         End Set
     End Property

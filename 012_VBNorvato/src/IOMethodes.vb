@@ -94,9 +94,9 @@ Public Class IOMethodes
                 For i = 0 To tabsubDir.Length - 1
                     tabsubDir(i) = GetShortName(tabsubDir(i))
                     'on vérifie si c'est un répertoire
-                    If File.GetAttributes(str1 & "\" & tabsubDir(i)) = FileAttributes.Directory Then
+                    If (File.GetAttributes(str1 & "\" & tabsubDir(i)) And FileAttributes.Directory) = FileAttributes.Directory Then
 
-                        Dir_Copy(str1 & "\" & tabsubDir(i), str2 & "\" & tabsubDir(i))
+                        If Not Dir_Copy(str1 & "\" & tabsubDir(i), str2 & "\" & tabsubDir(i)) Then Return False
                     End If
                 Next
             End If

@@ -120,7 +120,7 @@ Public Class PPCTransfert
 
             fName = IO.Path.GetFileName(fEntries(i))
 
-            If fAttr = IO.FileAttributes.Directory Then 'on crée le sous dossier
+            If (fAttr And IO.FileAttributes.Directory) = IO.FileAttributes.Directory Then 'on crée le sous dossier
                 If gRapi.DeviceFileExists(dirDestination & fName) = False Then
                     gRapi.CreateDeviceDirectory(dirDestination & fName)
                 End If
@@ -196,8 +196,8 @@ Public Class PPCTransfert
             fAttr = liste.Item(i).FileAttributes
             fName = liste.Item(i).FileName.Substring(liste.Item(i).FileName.LastIndexOf("\") + 1)
 
-            ' 16 is the directory attribute. Entries with any other value are copied as files.
-            If fAttr = 16 Then
+            ' 16 is the directory attribute. Entries without it are copied as files.
+            If (fAttr And 16) = 16 Then
                 If IO.Directory.Exists(dirDestination & fName) = False Then
                     'Cree le répertoire
                     IO.Directory.CreateDirectory(dirDestination & fName)
@@ -256,7 +256,7 @@ Public Class PPCTransfert
             fAttr = liste.Item(i).FileAttributes
             fName = liste.Item(i).FileName.Substring(liste.Item(i).FileName.LastIndexOf("\") + 1)
 
-            If fAttr = 16 Then
+            If (fAttr And 16) = 16 Then
                 ' The recursive result is not checked, and removal of this folder at the end is
                 ' attempted regardless.
                 PPC_DeleteFolder(dirPath & fName & "\")
@@ -303,7 +303,8 @@ Public Class PPCTransfert
         If srcDir.LastIndexOf("\") < srcDir.Length - 1 Then srcDir = srcDir & "\"
 
 
-        If gRapi.DeviceFileExists(srcDir) = True Then
+        ' The existence check is made without the trailing backslash, as in the other methods.
+        If gRapi.DeviceFileExists(srcDir.Substring(0, srcDir.Length - 1)) = True Then
             Try
                 liste = gRapi.EnumFiles(srcDir & filtre)
             Catch ex As Exception

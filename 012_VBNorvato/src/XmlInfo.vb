@@ -18,6 +18,7 @@ Public Class XmlInfo
         ' The XML declaration is the document's first child, so LastChild is the root element; "\"
         ' in CD relies on the same position.
         NodeActuel = data.LastChild
+        iNode = -1
     End Sub
     ''' <summary>
     ''' Leaves saveFile False, so nothing is written until saveXInfo(fn) sets a file. strXml must
@@ -53,6 +54,7 @@ Public Class XmlInfo
         If FileExist And Save Then
             data.Save(fileName)
         End If
+        Return True
     End Function
     Public Function MD(ByVal TagName As String, ByVal tagValue As String, ByVal AttribName As String, ByVal AttribValue As String) As Boolean
         Return MD(TagName, tagValue, AttribName, AttribValue, True)
@@ -143,7 +145,7 @@ Public Class XmlInfo
         If NodeActuel.ChildNodes.Count > 0 Then
             For i As Integer = 0 To NodeActuel.ChildNodes.Count - 1
                 ' Moves into the first direct child whose attribute value equals keyword exactly.
-                If NodeActuel.ChildNodes.Item(i).Attributes.GetNamedItem(attrib) IsNot Nothing AndAlso NodeActuel.ChildNodes.Item(i).Attributes.GetNamedItem(attrib).InnerText.CompareTo(keyword) = 0 Then
+                If NodeActuel.ChildNodes.Item(i).Attributes IsNot Nothing AndAlso NodeActuel.ChildNodes.Item(i).Attributes.GetNamedItem(attrib) IsNot Nothing AndAlso NodeActuel.ChildNodes.Item(i).Attributes.GetNamedItem(attrib).InnerText.CompareTo(keyword) = 0 Then
                     NodeActuel = NodeActuel.ChildNodes(i)
                     iNode = -1
                     Return True
@@ -205,7 +207,8 @@ Public Class XmlInfo
     End Property
     Public Property Attribute(ByVal keyword As String) As String
         Get
-            If NodeActuel.Attributes.Count > 0 Then
+            ' The document node and text nodes have no attribute collection.
+            If NodeActuel.Attributes IsNot Nothing AndAlso NodeActuel.Attributes.Count > 0 Then
                 Dim i As Integer = 0
                 If NodeActuel.Attributes.GetNamedItem(keyword) IsNot Nothing Then
                     Return Trim(NodeActuel.Attributes.GetNamedItem(keyword).InnerText)
@@ -332,6 +335,8 @@ Public Class XmlInfo
                 NodeActuel = NodeActuel.ChildNodes(iNode)
                 Return iNode
             Else
+                ' Back on the parent: the next call starts over at child 0.
+                iNode = -1
                 Return -1
             End If
         Else

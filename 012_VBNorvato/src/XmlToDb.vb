@@ -177,6 +177,7 @@ Public Class XmlToDb
 
         Catch ex As Exception
             MsgBox("connexion à la base impossible")
+            Return False
         End Try
 
         If (ImportInfo.nbSource > 0) Then
@@ -190,6 +191,7 @@ Public Class XmlToDb
                 xToDb.ImportXml()
                 xToDb = Nothing
             Next
+            oconn.Close()
 
             Return True
         Else
@@ -213,7 +215,7 @@ Public Class XmlToDb
         Dim iRetour As Integer
 
         Dim aNewValue() As Long
-        Dim aOldValue() As Long
+        Dim aOldValue() As Long = New Long() {}
         Dim id, id2, sNumauto As String
         Dim ident As Integer
         Dim iconv As Integer

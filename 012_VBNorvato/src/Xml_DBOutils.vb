@@ -310,9 +310,10 @@ Public Class DBToXml
 
         Dim Index As Integer
 
-        ' Tables is Nothing when the export element has no tables attribute. Per-table results
-        ' are not checked, so a return of "" means only that Tables was non-empty.
-        If ExportInfo.Tables.Length > 0 Then
+        ' ExportInfo is Nothing when the configuration file did not open, and Tables is Nothing
+        ' when the export element has no tables attribute. Per-table results are not checked, so
+        ' a return of "" means only that Tables was non-empty.
+        If ExportInfo IsNot Nothing AndAlso ExportInfo.Tables IsNot Nothing AndAlso ExportInfo.Tables.Length > 0 Then
             For Index = 0 To ExportInfo.Tables.Length - 1
                 ExportTable(ExportInfo.Tables(Index))
             Next
@@ -405,12 +406,10 @@ Public Class DBToXml
                                 If myTableInfo.colXDossier(indTable) <> "" Then
                                     ' The column value is taken as a file name. It is looked
                                     ' up under localDossierExternes plus the column's folder
-                                    ' and copied into the table folder under the same name.
-                                    ' File.Copy does not overwrite, so an existing destination
-                                    ' throws, and the Catch below stops the remaining rows of
-                                    ' this table.
+                                    ' and copied into the table folder under the same name,
+                                    ' replacing the copy of an earlier run.
                                     If File.Exists(ExportInfo.localDossierExternes & myTableInfo.colXDossier(indTable) & myOleReader1(myTableInfo.colBName(indTable)).ToString) Then
-                                        File.Copy(ExportInfo.localDossierExternes & myTableInfo.colXDossier(indTable) & myOleReader1(myTableInfo.colBName(indTable)).ToString, myTableInfo.dossier & myOleReader1(myTableInfo.colBName(indTable)).ToString)
+                                        File.Copy(ExportInfo.localDossierExternes & myTableInfo.colXDossier(indTable) & myOleReader1(myTableInfo.colBName(indTable)).ToString, myTableInfo.dossier & myOleReader1(myTableInfo.colBName(indTable)).ToString, True)
                                     End If
                                 End If
                             Next
@@ -428,6 +427,8 @@ Public Class DBToXml
                     myXmlInfo.Attribute("numauto") = tmpInt.ToString
                 Catch ex As Exception
                     If myOleReader1 IsNot Nothing Then myOleReader1.Close()
+                    myConn.Close()
+                    Return False
                 End Try
             Else
                 myCommand1 = New OleDbCommand(StrSql, myConn)
@@ -443,7 +444,7 @@ Public Class DBToXml
                                 myXmlInfo.MD("col", myOleReader1(myTableInfo.colBName(indTable)).ToString, "name", myTableInfo.colXName(indTable), False)
                                 If myTableInfo.colXDossier(indTable) <> "" Then
                                     If File.Exists(ExportInfo.localDossierExternes & myTableInfo.colXDossier(indTable) & myOleReader1(myTableInfo.colBName(indTable)).ToString) Then
-                                        File.Copy(ExportInfo.localDossierExternes & myTableInfo.colXDossier(indTable) & myOleReader1(myTableInfo.colBName(indTable)).ToString, myTableInfo.dossier & myOleReader1(myTableInfo.colBName(indTable)).ToString)
+                                        File.Copy(ExportInfo.localDossierExternes & myTableInfo.colXDossier(indTable) & myOleReader1(myTableInfo.colBName(indTable)).ToString, myTableInfo.dossier & myOleReader1(myTableInfo.colBName(indTable)).ToString, True)
                                     End If
                                 End If
                             Next
@@ -457,6 +458,8 @@ Public Class DBToXml
                     myXmlInfo.Attribute("numauto") = tmpInt.ToString
                 Catch ex As Exception
                     If myOleReader1 IsNot Nothing Then myOleReader1.Close()
+                    myConn.Close()
+                    Return False
                 End Try
                 myXmlInfo = Nothing
             End If
@@ -513,16 +516,14 @@ Public Class DBToXml
                             tmpInfo2.CD("table")
                         End If
                         If tmpInfo2.MDCD("row", "", "numauto", myOleReader1("NUMAUTO").ToString) Then
-                            ' This keeps the last row's value, not the highest. With an empty
-                            ' order attribute the sort is group then numAuto ascending, so the
-                            ' last is also the highest. A configured order placed before
-                            ' numAuto can make it lower.
-                            tmpInt = Convert.ToInt32(myOleReader1("NUMAUTO"))
+                            ' This keeps the highest value of the group, whatever the configured
+                            ' order of the rows.
+                            tmpInt = Math.Max(tmpInt, Convert.ToInt32(myOleReader1("NUMAUTO")))
                             For indTable = 0 To myTableInfo.nbCols - 1
                                 tmpInfo2.MD("col", myOleReader1(myTableInfo.colBName(indTable)).ToString, "name", myTableInfo.colXName(indTable), True)
                                 If myTableInfo.colXDossier(indTable) <> "" Then
                                     If File.Exists(ExportInfo.localDossierExternes & myTableInfo.colXDossier(indTable) & myOleReader1(myTableInfo.colBName(indTable)).ToString) Then
-                                        File.Copy(ExportInfo.localDossierExternes & myTableInfo.colXDossier(indTable) & myOleReader1(myTableInfo.colBName(indTable)).ToString, myTableInfo.dossier & tmpGroup & "\" & myOleReader1(myTableInfo.colBName(indTable)).ToString)
+                                        File.Copy(ExportInfo.localDossierExternes & myTableInfo.colXDossier(indTable) & myOleReader1(myTableInfo.colBName(indTable)).ToString, myTableInfo.dossier & tmpGroup & "\" & myOleReader1(myTableInfo.colBName(indTable)).ToString, True)
                                     End If
                                 End If
                             Next
@@ -542,6 +543,8 @@ Public Class DBToXml
                     tmpInfo2 = Nothing
                 Catch ex As Exception
                     If myOleReader1 IsNot Nothing Then myOleReader1.Close()
+                    myConn.Close()
+                    Return False
                 End Try
             Else
                 myCommand1 = New OleDbCommand(StrSql, myConn)
@@ -582,7 +585,7 @@ Public Class DBToXml
                                 tmpInfo2.MD("col", myOleReader1(myTableInfo.colBName(indTable)).ToString, "name", myTableInfo.colXName(indTable), True)
                                 If myTableInfo.colXDossier(indTable) <> "" Then
                                     If File.Exists(ExportInfo.localDossierExternes & myTableInfo.colXDossier(indTable) & myOleReader1(myTableInfo.colBName(indTable)).ToString) Then
-                                        File.Copy(ExportInfo.localDossierExternes & myTableInfo.colXDossier(indTable) & myOleReader1(myTableInfo.colBName(indTable)).ToString, myTableInfo.dossier & tmpGroup & "\" & myOleReader1(myTableInfo.colBName(indTable)).ToString)
+                                        File.Copy(ExportInfo.localDossierExternes & myTableInfo.colXDossier(indTable) & myOleReader1(myTableInfo.colBName(indTable)).ToString, myTableInfo.dossier & tmpGroup & "\" & myOleReader1(myTableInfo.colBName(indTable)).ToString, True)
                                     End If
                                 End If
                             Next
@@ -605,6 +608,8 @@ Public Class DBToXml
                 Catch ex As Exception
                     MsgBox(ex.Message)
                     If myOleReader1 IsNot Nothing Then myOleReader1.Close()
+                    myConn.Close()
+                    Return False
                 End Try
             End If
             myCommand1 = Nothing
@@ -681,10 +686,9 @@ Public Class DBToXml
 
                 Dim tmpDirectory As String
                 ' The parent folders are built level by level. "C:\a\b\f.xml" gives root "C:\"
-                ' and remainder "a\b", then ensures "C:\a" and "C:\a\b" before writing. A dest
-                ' with no backslash makes Substring throw, which the outer Catch turns into
-                ' False.
-                tmpDirectory = dest.Substring(0, dest.LastIndexOf("\"))
+                ' and remainder "a\b", then ensures "C:\a" and "C:\a\b" before writing. A
+                ' relative dest is taken from the current folder.
+                tmpDirectory = Path.GetDirectoryName(Path.GetFullPath(dest))
                 If tmpDirectory.IndexOf("\\") = 0 Then
                     tmpDirSrv = "\\"
                 Else
@@ -751,7 +755,8 @@ Public Class DBToXml
         Dim tmpStr2 As String = ""
 
         Dim tmpDirectory As String
-        tmpDirectory = dir
+        ' A relative folder is taken from the current folder.
+        tmpDirectory = Path.GetFullPath(dir)
         If tmpDirectory.LastIndexOf("\") < tmpDirectory.Length - 1 Then
             tmpDirectory = tmpDirectory & "\"
         End If

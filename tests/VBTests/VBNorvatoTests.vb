@@ -46,6 +46,20 @@ Public Class VBNorvatoTests
         Assert.Equal(3000L, New FileInfo(f).Length)
         Assert.False(CaraStream.savefile(New MemoryStream(New Byte() {1}), f, False))
         Assert.Equal(3000L, New FileInfo(f).Length)
+        ' une copie qui échoue (flux fermé) laisse l'ancien fichier
+        Dim ferme As New MemoryStream(New Byte() {1})
+        ferme.Close()
+        Assert.False(CaraStream.savefile(ferme, f))
+        Assert.Equal(3000L, New FileInfo(f).Length)
+        ' un nom sans dossier s'écrit dans le dossier courant
+        Dim cwd As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = TempDir()
+        Try
+            Assert.True(CaraStream.savefile(New MemoryStream(New Byte() {1, 2}), "g.bin"))
+            Assert.Equal(2L, New FileInfo("g.bin").Length)
+        Finally
+            Environment.CurrentDirectory = cwd
+        End Try
     End Sub
 
     Private Shared Function NewDb(ByVal f As String, ByVal ParamArray sql() As String) As String
@@ -131,6 +145,28 @@ Public Class VBNorvatoTests
         Assert.Equal("25/12/2024 13:05:00", c.DATE_SYSToFR(New DateTime(2024, 12, 25, 13, 5, 0)))
     End Sub
 
+    ' CaraDate lit l'ordre du système dans la culture courante : jour d'abord (fr-FR), mois d'abord (en-US)
+    <Fact>
+    Public Sub CaraDateKeepsDayMonthAndHourOnBothSystemOrders()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("fr-FR")
+            Dim fr As New CaraDate()
+            Assert.Equal("25/12/2024 15:30:00", fr.DATE_UKToFR("12/25/2024 3:30:00 PM"))
+            Assert.Equal("25/12/2024 15:30:00", fr.DATE_UKToFR2("12/25/2024 3:30 PM"))
+            Assert.Equal("25/12/2024 12:00:00", fr.DATE_UKToFR2("12/25/2024 12:00 PM"))
+            Assert.Equal("25/12/2024 00:00:00", fr.DATE_UKToFR2("12/25/2024 12:00 AM"))
+            Assert.Equal("25/12/2024 13:05:00", fr.DATE_UKToFR2("12/25/2024 13:05:00"))
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            Dim uk As New CaraDate()
+            Assert.Equal("12/25/2024 00:00:00", uk.DATE_FRToUK2("25/12/24 00:00"))
+            Assert.Equal("12/25/2024 12:00:00", uk.DATE_FRToUK2("25/12/24 12:00"))
+            Assert.Equal(Date.MinValue, uk.MakeFRToDate("13/05/2024 10:00"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
     ' le fichier de config de PelvaDor : sections créées (MDCD, MD sans attribut), relues après up()
     <Fact>
     Public Sub XmlInfoBuildsSavesAndReadsAConfigFile()
@@ -166,6 +202,23 @@ Public Class VBNorvatoTests
     End Sub
 
     <Fact>
+    Public Sub XmlInfoWalksChildrenAndSkipsNodesWithoutAttributes()
+        Dim x As New XmlInfo()
+        Assert.True(x.MD("a", "1", "name", "k"))
+        x.MD("b", "2")
+        Assert.Equal(0, x.CDNextChild())
+        Assert.Equal(1, x.CDNextChild())
+        Assert.Equal(-1, x.CDNextChild())
+        Assert.Equal(0, x.CDNextChild())
+        Assert.Equal("1", x.Value(""))
+        Dim y As New XmlInfo("<r>texte<a name=""k"">1</a></r>")
+        Assert.True(y.FindTagWith("name", "k"))
+        y.CD("\")
+        y.up()
+        Assert.Equal("", y.Attribute("name"))
+    End Sub
+
+    <Fact>
     Public Sub ExtraInfoStoresKeywords()
         Dim e As New ExtraInfo()
         e.Value("path") = "C:\db"
@@ -174,6 +227,10 @@ Public Class VBNorvatoTests
         Assert.Equal("PATH=D:\x|FILENAME=r.db", e.Total)
         Assert.Equal("r.db", e("filename"))
         Assert.Equal("", e("absent"))
+        Dim lu As New ExtraInfo()
+        lu.Total = "path=C:\db|NOM=x"
+        lu.Value("PATH") = "D:\y"
+        Assert.Equal("path=D:\y|NOM=x", lu.Total)
         e.ID = "FILENAME"
         e.IDSecondaire = "PATH"
         Assert.Equal("r.db  (D:\x)", e.ToString())
@@ -203,6 +260,35 @@ Public Class VBNorvatoTests
         Assert.Equal("a", File.ReadAllText(d & "\dst\a.txt"))
         Assert.Equal("b", File.ReadAllText(d & "\dst\sub\b.txt"))
         Assert.False(io.DIR_Create("relatif\x"))
+        ' un sous-dossier en lecture seule est copié aussi
+        io.DIR_Create(d & "\src\ro")
+        File.WriteAllText(d & "\src\ro\c.txt", "c")
+        File.SetAttributes(d & "\src\ro", FileAttributes.Directory Or FileAttributes.ReadOnly)
+        Assert.True(io.Dir_Copy(d & "\src", d & "\dst2"))
+        Assert.Equal("c", File.ReadAllText(d & "\dst2\ro\c.txt"))
+        ' l'échec d'un sous-dossier (un fichier porte son nom dans la destination) est rendu
+        io.DIR_Create(d & "\dst3")
+        File.WriteAllText(d & "\dst3\sub", "")
+        Assert.False(io.Dir_Copy(d & "\src", d & "\dst3"))
+    End Sub
+
+    ' le Pocket PC est le dossier POCKETPC_DEVICE
+    <Fact>
+    Public Sub PPCTransfertCopiesAReadOnlySubfolderToTheDevice()
+        Dim dev As String = TempDir()
+        Dim src As String = WinPath(TempDir())
+        Directory.CreateDirectory(src & "\sub")
+        File.WriteAllText(src & "\sub\a.txt", "a")
+        File.SetAttributes(src & "\sub", FileAttributes.Directory Or FileAttributes.ReadOnly)
+        Environment.SetEnvironmentVariable("POCKETPC_DEVICE", dev)
+        Try
+            Dim p As New PPCTransfert()
+            Assert.True(p.connect())
+            Assert.True(p.PCtoPPC_CopyFolder(src & "\", "\docs"))
+            Assert.Equal("a", File.ReadAllText(Path.Combine(dev, "docs", "sub", "a.txt")))
+        Finally
+            Environment.SetEnvironmentVariable("POCKETPC_DEVICE", Nothing)
+        End Try
     End Sub
 
     <Fact>
