@@ -42,7 +42,7 @@ Public Class Form1
         Try
             cmdJet.ExecuteNonQuery()
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
     End Sub
 

@@ -16,7 +16,7 @@ Public Class AccessTools
                 ' cnx stays Nothing, so callers must check it before using the other methods.
                 Me.cnx = Nothing
             Else
-                Dim strCnx As String = adoCnxString.Replace("[DBNAME]", dbName)
+                Dim strCnx As String = oledbCnxString.Replace("[DBNAME]", dbName)
                 Dim cat As New ADOX.Catalog
                 cat.Create(strCnx)
                 cat = Nothing

@@ -203,7 +203,7 @@ Public Class PelvaDorTrans
 
             Try
                 dvskCMD = dC.CreateCommand
-                dvskCMD.CommandText = SQLCreateTable(tablename, "ACCESS")
+                dvskCMD.CommandText = SQLCreateTable(tablename, "SQLITE")
                 dvskCMD.ExecuteNonQuery()
             Catch ex As Exception
                 dvskCMD = Nothing
@@ -215,7 +215,7 @@ Public Class PelvaDorTrans
     End Function
 
     ''' <summary>
-    ''' Creates each Access table in SQLite and copies its rows. ELEMENTS is read without NUM.
+    ''' Creates each known Access table in SQLite and copies its rows. ELEMENTS is read without NUM.
     ''' </summary>
     Public Function datasetMDBToDB(ByVal mdb As OleDbConnection, ByVal db As SQLiteConnection) As Boolean
         Dim i As Integer
@@ -260,6 +260,7 @@ Public Class PelvaDorTrans
 
         For i = 0 To dt.Rows.Count - 1
             tables(i) = dt.Rows(i)("TABLE_NAME")
+            If SQLCreateTable(tables(i), "SQLITE").Length = 0 Then Continue For
             Try
                 sqlcommand = db.CreateCommand
                 sqlcommand.CommandText = SQLCreateTable(tables(i), "SQLITE")
@@ -482,7 +483,7 @@ Public Class PelvaDorTrans
 
             Cn.Open()
 
-            DBtoMDBODBC(sc, Cn)
+            Transforme2 = DBtoMDBODBC(sc, Cn) Is Nothing
 
             sc.Close()
             Cn.Close()
@@ -494,7 +495,7 @@ Public Class PelvaDorTrans
 
             sq = New SQLiteConnection("Data Source=" & dDBName & ";Version=3;Compress=True;UTF8Encoding=True;New=true;")
             sq.Open()
-            MDBtoDB(mdb, sq)
+            Transforme2 = MDBtoDB(mdb, sq)
             mdb.Close()
             sq.Close()
 
@@ -538,8 +539,8 @@ Public Class PelvaDorTrans
             dvskDBAdapt.Fill(vdsk, SrcFName)
             ds1 = New DataSet("DataDestination")
             ds1.Tables.Add(vdsk.Tables(0).Clone)
-            ' ELEMENTS is never copied by this method.
-            If SrcFName <> "ELEMENTS" Then
+            ' ELEMENTS and unknown tables are never copied by this method.
+            If SrcFName <> "ELEMENTS" And SQLCreateTable(SrcFName, "ACCESS").Length > 0 Then
 
                 Try
                     dvsklDBcmd = dC.CreateCommand
@@ -793,6 +794,9 @@ Public Class PelvaDorTrans
         ' Copy each table.
         For i = 0 To dtm.Rows.Count - 1
             SrcFName = dtm.Rows(i)("TABLE_NAME")
+            ' An unknown table gets no CREATE statement and is not copied.
+            If SQLCreateTable(SrcFName, "ACCESS").Length = 0 Then Continue For
+            If SrcFName = "ELEMENTS" Then initDBColsElement(sC)
 
             Try
                 dvsklDBcmd = dC.CreateCommand
@@ -853,6 +857,8 @@ Public Class PelvaDorTrans
                 j = dvsklDBdapt.Update(vdsk, SrcFName)
                 dvsklDBdapt = Nothing
             Catch ex2 As Exception
+                ' The message of the last failed table is returned; Nothing means every table was copied.
+                DBtoMDBODBC = ex2.Message
             End Try
 
             tgtTable = Nothing
@@ -862,7 +868,7 @@ Public Class PelvaDorTrans
 
     End Function
     ''' <summary>
-    ''' Copies every Access table into SQLite through adapters. Returns False and stops at the first
+    ''' Copies every known Access table into SQLite through adapters. Returns False and stops at the first
     ''' table whose Update fails.
     ''' </summary>
     Public Function MDBtoDB(ByVal sC As OleDbConnection, ByVal dC As SQLiteConnection) As Boolean
@@ -892,6 +898,8 @@ Public Class PelvaDorTrans
         ' Copy each table.
         For i = 0 To schemaTable.Rows.Count - 1
             SrcFName = schemaTable.Rows(i)("TABLE_NAME")
+            ' An unknown table gets no CREATE statement and is not copied.
+            If SQLCreateTable(SrcFName, "SQLITE").Length = 0 Then Continue For
 
             If SrcFName.CompareTo("ELEMENTS") = 0 Then
                 initDBColsElement(sC)
@@ -957,12 +965,12 @@ Public Class PelvaDorTrans
         Dim col As ADOX.Column
 
         Dim f() As String = {fS, fD}
-        ' The extension is taken from the first "." in the path. For example "base.db" gives
+        ' The extension is taken from the last "." in the path. For example "base.db" gives
         ' ".DB".
-        Dim ext As String = UCase(Mid(f(0), InStr(f(0), ".", CompareMethod.Binary)))
+        Dim ext As String = UCase(Mid(f(0), InStrRev(f(0), ".", -1, CompareMethod.Binary)))
 
         If ext = ".DB" Then
-            CnSk = New System.Data.Odbc.OdbcConnection("Driver=SQLite3 ODBC Driver;Database=" & f(0))
+            CnSk = New System.Data.Odbc.OdbcConnection("Provider=" & SQLiteProviderName & ";Driver=SQLite3 ODBC Driver;Database=" & f(0))
             CnSk.Open()
             CreateCat = New ADOX.Catalog
             CreateCat.Create("Provider=Microsoft.Jet.OLEDB.4.0;Data source=" & f(1))
@@ -971,15 +979,15 @@ Public Class PelvaDorTrans
             CnMSA = New System.Data.Odbc.OdbcConnection("Driver={Microsoft Access Driver (*.mdb)};DBQ=" & f(1))
             CnMSA.Open()
         Else
-            CnMSA = New System.Data.Odbc.OdbcConnection("Driver=SQLite3 ODBC Driver;Database=" & f(1))
+            CnMSA = New System.Data.Odbc.OdbcConnection("Provider=" & SQLiteProviderName & ";Driver=SQLite3 ODBC Driver;Database=" & f(1))
             CnMSA.Open()
 
-            CnSk = New System.Data.Odbc.OdbcConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data source=" & f(0))
+            CnSk = New System.Data.Odbc.OdbcConnection("Driver={Microsoft Access Driver (*.mdb)};DBQ=" & f(0))
             CnSk.Open()
         End If
 
         CreateCat = New ADOX.Catalog
-        CreateCat.ActiveConnection = CnSk
+        CreateCat.ActiveConnection = CnSk.ConnectionString
         CreateCat.Tables.Refresh()
 
 

@@ -40,13 +40,13 @@ namespace ADOX
     {
         public Catalog() { Tables = new Tables(); }
 
-        /// Creates the database file named by Data Source (or DBQ) of the connection string; an
-        /// existing file is an error, as with the real catalogue.
+        /// Creates the database file named by Data Source of the (OLE DB) connection string; an
+        /// existing file or a string without Data Source (an ODBC one) is an error, as with the real catalogue.
         public object Create(string connectString)
         {
             var b = new DbConnectionStringBuilder(true) { ConnectionString = connectString };
             object path;
-            if (!b.TryGetValue("Data Source", out path)) b.TryGetValue("DBQ", out path);
+            if (!b.TryGetValue("Data Source", out path)) throw new ArgumentException("No Data Source: " + connectString);
             using (new FileStream(path.ToString(), FileMode.CreateNew)) { }
             return null;
         }

@@ -76,4 +76,25 @@ Public Class TransDBTests
             p.WaitForExit(5000)
         End Try
     End Sub
+
+    ' DBtoMDBODBC écrit par ODBC : la destination est ici une base SQLite (pilote SQLite3 de unixODBC) dont
+    ' ELEMENTS existe déjà, comme un fichier Access gardé. Une table inconnue n'est pas copiée ; une copie
+    ' dans une base qu'un autre tient verrouillée échoue et le dit.
+    <Fact>
+    Public Sub DBtoMDBODBCCopiesElementsAndReportsAFailedUpdate()
+        Dim d As String = TempDir()
+        Dim t As New PelvaDorTrans(NewSource(d), Path.Combine(d, "dst.db"))
+        Using s As New SQLiteConnection("Data Source=" & t.sDBName), c As New Odbc.OdbcConnection("Driver=SQLite3;Timeout=100;Database=" & t.dDBName)
+            s.Open() : c.Open()
+            Call New SQLiteCommand("CREATE TABLE AUTRE(X VARCHAR(255))", s).ExecuteNonQuery()
+            Call New Odbc.OdbcCommand("CREATE TABLE ELEMENTS(NUM INTEGER PRIMARY KEY, CODE VARCHAR(255), OBSA VARCHAR(4000), DATE DATETIME)", c).ExecuteNonQuery()
+            Assert.Null(t.DBtoMDBODBC(s, c))
+            Assert.Equal("A1", New Odbc.OdbcCommand("SELECT CODE FROM ELEMENTS WHERE NUM = 1", c).ExecuteScalar())
+            Call New SQLiteCommand("DELETE FROM ELEMENTS; INSERT INTO PARAMS VALUES ('GENERAL', 'RPNNSNNN')", s).ExecuteNonQuery()
+            Using l As New SQLiteConnection("Data Source=" & t.dDBName)
+                l.Open() : Call New SQLiteCommand("BEGIN IMMEDIATE", l).ExecuteNonQuery()
+                Assert.NotNull(t.DBtoMDBODBC(s, c))
+            End Using
+        End Using
+    End Sub
 End Class
