@@ -70,8 +70,6 @@ Public Class CTRLPictureComboBox
             If LVW_Element.Items.Count > 1 Then Pic_Fleche.Visible = True
             Return True
         Catch ex As Exception
-            Dim pos As Integer = -1
-            Dim NewItem As ListViewItem = Nothing
             Return False
         End Try
     End Function
@@ -87,8 +85,6 @@ Public Class CTRLPictureComboBox
             If LVW_Element.Items.Count > 1 Then Pic_Fleche.Visible = True
             Return True
         Catch ex As Exception
-            Dim pos As Integer = -1
-            Dim NewItem As ListViewItem = Nothing
             Return False
         End Try
     End Function
@@ -107,8 +103,6 @@ Public Class CTRLPictureComboBox
             If LVW_Element.Items.Count > 1 Then Pic_Fleche.Visible = True
             Return True
         Catch ex As Exception
-            Dim pos As Integer = -1
-            Dim NewItem As ListViewItem = Nothing
             Return False
         End Try
     End Function
@@ -124,8 +118,6 @@ Public Class CTRLPictureComboBox
             If LVW_Element.Items.Count > 1 Then Pic_Fleche.Visible = True
             Return True
         Catch ex As Exception
-            Dim pos As Integer = -1
-            Dim NewItem As ListViewItem = Nothing
             Return False
         End Try
     End Function

@@ -132,7 +132,7 @@ Public Class CTRLcaract
         Me.Refresh()
     End Sub
 
-    Public Function SetValue(ByVal v As String, Optional ByVal o As String = "DD/MM/YY") As Boolean
+    Public Function SetValue(ByVal v As String, Optional ByVal formatDate As String = "DD/MM/YY") As Boolean
         Select Case pType
             Case "F", "S", "I"
                 TXT.Text = v
@@ -151,10 +151,10 @@ Public Class CTRLcaract
                 Dim dtempL() As String
                 ' Parsing "1/2/3" shows the culture's date order: Day > Month means the culture
                 ' read it as month first. The first two parts of v are swapped only when the
-                ' caller's format o differs from that order.
+                ' caller's formatDate differs from that order.
                 dtemp = CDate("1/2/3")
                 If dtemp.Day > dtemp.Month Then
-                    If o.CompareTo("MM/DD/YY") <> 0 Then
+                    If formatDate.CompareTo("MM/DD/YY") <> 0 Then
                         ' Extraction des différentes parties de la date
                         dtempL = Split(v, "/")
                         ' v must hold at least three parts split by "/" here. For example,
@@ -162,7 +162,7 @@ Public Class CTRLcaract
                         v = dtempL(1) & "/" & dtempL(0) & "/" & dtempL(2)
                     End If
                 Else
-                    If o.CompareTo("DD/MM/YY") <> 0 Then
+                    If formatDate.CompareTo("DD/MM/YY") <> 0 Then
                         ' Extraction des différentes parties de la date
                         dtempL = Split(v, "/")
                         v = dtempL(1) & "/" & dtempL(0) & "/" & dtempL(2)

@@ -19,11 +19,11 @@ Public Class CtrlCheckBoxList
         SuffixeScanSequence = "@ € @"
         VSB_PNL_Init()
     End Sub
-    Public Sub New(ByVal SSS As String)
+    Public Sub New(ByVal suffixeScan As String)
         ' ajout de l'appel requis par le concepteur.
         InitializeComponent()
         ' ajouter tout code d'initialisation après l'appel InitializeComponent().
-        SuffixeScanSequence = SSS
+        SuffixeScanSequence = suffixeScan
         VSB_PNL_Init()
     End Sub
     Private Sub VSB_PNL_Init()

@@ -53,7 +53,7 @@ Public Class PlaySound
     Public Sub New(ByVal stream As Stream)
         m_nosound = False
         ReDim m_soundBytes(stream.Length)
-        stream.Read(m_soundBytes, 0, Fix(stream.Length))
+        stream.Read(m_soundBytes, 0, stream.Length)
     End Sub
 
     Public Sub New(ByVal stream() As Byte)
@@ -68,13 +68,13 @@ Public Class PlaySound
         End If
         If Not (m_fileName Is Nothing) Then
             ' Asynchronous, so Play returns while the sound is still playing.
-            WCE_PlaySound(m_fileName, Nothing, Fix(Flags.SND_FILENAME Or Flags.SND_ASYNC))
+            WCE_PlaySound(m_fileName, Nothing, Flags.SND_FILENAME Or Flags.SND_ASYNC)
         Else
             ' SND_MEMORY makes PlaySound treat the array contents as the sound data instead of a
             ' name. The asynchronous sound reads the array after the call returns, so it stays
             ' pinned from the first Play on.
             If Not m_pinned.IsAllocated Then m_pinned = GCHandle.Alloc(m_soundBytes, GCHandleType.Pinned)
-            WCE_PlaySoundBytes(m_soundBytes, Nothing, Fix(Flags.SND_ASYNC Or Flags.SND_MEMORY))
+            WCE_PlaySoundBytes(m_soundBytes, Nothing, Flags.SND_ASYNC Or Flags.SND_MEMORY)
         End If
     End Sub
 
