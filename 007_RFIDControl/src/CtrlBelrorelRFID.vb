@@ -237,7 +237,7 @@ Partial Public Class CtrlBelrorelRFID
                 If c <> 0 Then
                     isDataNull = False
                 End If
-                l = l & Convert.ToChar(c).ToString()
+                l = l & Convert.ToChar(c)
             Next
         Catch ex As Exception
             ' Any pair that is not valid hex discards the whole result, not just that pair.
@@ -247,15 +247,12 @@ Partial Public Class CtrlBelrorelRFID
 
     End Function
     Public Function Data_Asc_Hex(ByVal source As String) As String
-        Dim l As String
-
         Dim m As String
         m = ""
         For j As Integer = 0 To source.Length - 1
             ' Asc uses the current ANSI code page, and Hex is unpadded. A tab (9) adds "9", not
             ' "09".
-            l = Hex(Asc(source.Substring(j, 1).ToString()))
-            m = m & l
+            m = m & Hex(Asc(source.Substring(j, 1)))
         Next
         Return m
     End Function
@@ -377,17 +374,17 @@ Partial Public Class CtrlBelrorelRFID
     Public Sub raiseReadEvent()
         ' These arrays have 4 elements, while failed reads pass 9-element arrays. Handlers should
         ' rely on Length.
-        Dim ta(3) As Byte
+        Dim serial(3) As Byte
         Dim daRead(3) As Byte
-        ta(0) = 84 '0x54
-        ta(1) = 69 '0x45
-        ta(2) = 83 '0x53
-        ta(3) = 84 '0x54
+        serial(0) = 84 '0x54
+        serial(1) = 69 '0x45
+        serial(2) = 83 '0x53
+        serial(3) = 84 '0x54
         daRead(0) = 84 '0x54
         daRead(1) = 69 '0x45
         daRead(2) = 83 '0x53
         daRead(3) = 84 '0x54
-        RaiseEvent onBelrorelTransponderRead(ta, daRead)
+        RaiseEvent onBelrorelTransponderRead(serial, daRead)
     End Sub
 
     Private Sub TimerReconnect_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles TimerReconnect.Tick
