@@ -323,36 +323,18 @@ public class RFIDTagIt
     /// </summary>
     public Boolean Inventory(StringBuilder strUID)
     {
-        Int32 nResult;
-        Boolean bResult;
-
         // Any nonzero native result counts as success.
-        nResult = RFID_TagItInventory(strUID);
-        bResult = Convert.ToBoolean(nResult);
-
-        return bResult;
+        return Convert.ToBoolean(RFID_TagItInventory(strUID));
     }
 
     public Boolean ReadBlock(Int32 nBlockNo, StringBuilder strBlockData)
     {
-        Int32 nResult;
-        Boolean bResult;
-
-        nResult = RFID_TagItReadBlock(nBlockNo, strBlockData);
-        bResult = Convert.ToBoolean(nResult);
-
-        return bResult;
+        return Convert.ToBoolean(RFID_TagItReadBlock(nBlockNo, strBlockData));
     }
 
     public Boolean WriteBlock(Int32 nBlockNo, String strWriteBlockData, StringBuilder strWriteResult)
     {
-        Int32 nResult;
-        Boolean bResult;
-
-        nResult = RFID_TagItWriteBlock(nBlockNo, strWriteBlockData, strWriteResult);
-        bResult = Convert.ToBoolean(nResult);
-
-        return bResult;
+        return Convert.ToBoolean(RFID_TagItWriteBlock(nBlockNo, strWriteBlockData, strWriteResult));
     }
     #endregion
 }
@@ -516,20 +498,17 @@ public class RFIDCommon
     /// </summary>
     public RFID_TYPE Open()
     {
-        Int32 tempType = RFID_Open();
-        return (RFID_TYPE)tempType;
+        return (RFID_TYPE)RFID_Open();
     }
 
     public RFID_TYPE GetRadioType()
     {
-        Int32 tempType = RFID_GetType();
-        return (RFID_TYPE)tempType;
+        return (RFID_TYPE)RFID_GetType();
     }
 
     public Boolean Close()
     {
-        Int32 nResult = RFID_Close();
-        return Convert.ToBoolean(nResult);
+        return Convert.ToBoolean(RFID_Close());
     }
 
     public Boolean PowerSupply(Boolean bOn)
@@ -556,14 +535,12 @@ public class RFIDCommon
 
     public Boolean SelectTag(StringBuilder strSerial)
     {
-		Int32	nResult = RFID_SelectTag(strSerial);
-		return Convert.ToBoolean(nResult);
+		return Convert.ToBoolean(RFID_SelectTag(strSerial));
     }
 	
 	public Boolean HighSelectTag(StringBuilder strSerial)
 	{
-		Int32	nResult = RFID_HighSelectTag(strSerial);
-		return Convert.ToBoolean(nResult);
+		return Convert.ToBoolean(RFID_HighSelectTag(strSerial));
 	}
     
 	/// <summary>
@@ -576,15 +553,13 @@ public class RFIDCommon
 
     public Boolean ReadBlock(String strBlock, StringBuilder strData)
     {
-        Int32 nResult = RFID_ReadBlock(strBlock, strData);
-        return Convert.ToBoolean(nResult);
+        return Convert.ToBoolean(RFID_ReadBlock(strBlock, strData));
     
     }
 
     public Boolean WriteBlock(String strBlock, String strInData, StringBuilder strOutData)
     {
-        Int32 nResult = RFID_WriteBlock(strBlock, strInData, strOutData);
-        return Convert.ToBoolean(nResult);
+        return Convert.ToBoolean(RFID_WriteBlock(strBlock, strInData, strOutData));
     }
 
     public void SetAntenna(Boolean bOn)
@@ -595,8 +570,7 @@ public class RFIDCommon
     public Int32 SetTagType(Int32 Type)
     {
         // The value is passed through unchanged. Which enum applies depends on the caller.
-        Int32 result = RFID_SetTagType(Convert.ToInt32(Type));
-        return result;
+        return RFID_SetTagType(Type);
     }
 
     public Int32 GetTagType()
@@ -606,8 +580,7 @@ public class RFIDCommon
 
     public Boolean GetVersion(StringBuilder strFwVersion, StringBuilder strReaderDllVersion, StringBuilder strRfidDllVersion)
     {
-        Int32 nResult = RFID_GetVersion(strFwVersion, strReaderDllVersion, strRfidDllVersion);
-        return Convert.ToBoolean(nResult);
+        return Convert.ToBoolean(RFID_GetVersion(strFwVersion, strReaderDllVersion, strRfidDllVersion));
     }
 
     public Boolean GetVersion2(StringBuilder strFwVersion, StringBuilder strReaderDllVersion, StringBuilder strRfidDllVersion, StringBuilder strRfidNetDllVersion)
@@ -617,7 +590,7 @@ public class RFIDCommon
 		// builder to get the version string alone.
 		strRfidNetDllVersion.Append(m_strNetVersion);
         // The result reflects only the native GetVersion call.
-        return Convert.ToBoolean(bRet);
+        return bRet;
     }
     
 	public Boolean EnableMultiTag(Boolean bEnable)
