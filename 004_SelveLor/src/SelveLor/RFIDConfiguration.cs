@@ -915,19 +915,19 @@ namespace SelveLor
 			// rejects that.
 			byte b = 0;
 			if (icode1)
-				b |= 0x02;
+				b |= (byte)TagTypeHigh.ICODE1;
 			if (st_M_Lri512)
-				b |= 0x04;
+				b |= (byte)TagTypeHigh.ST_M_LRI512;
 			if (tagit)
-				b |= 0x08;
+				b |= (byte)TagTypeHigh.TAGIT;
 			if (icode2)
-				b |= 0x10;
+				b |= (byte)TagTypeHigh.ICODE2_SLI;
 			if (infineonMyD)
-				b |= 0x20;
+				b |= (byte)TagTypeHigh.INFINEON_MY_D;
 			if (em4135)
-				b |= 0x40;
+				b |= (byte)TagTypeHigh.EM4135;
 			if (tagitHfi)
-				b |= 0x80;
+				b |= (byte)TagTypeHigh.TAGIT_HFI;
 			data[3] = b;
 		}	// End of ConfigTagType
 		
@@ -937,26 +937,26 @@ namespace SelveLor
 			// TM_HIGHLEVEL, the default, has no case and so contributes 0 to the low two bits.
 			switch (triggerMode) {
 				case RFIDTriggerMode.TM_RISINGEDGE:
-					b |= 0x01;
+					b |= (byte)SwitchingOutputTriggerMode.RISINGEDGE;
 					break;
 				case RFIDTriggerMode.TM_TRAILINGEDGE:
-					b |= 0x02;
+					b |= (byte)SwitchingOutputTriggerMode.TRAILINGEDGE;
 					break;
 				case RFIDTriggerMode.TM_ANTICOLLISION:
-					b |= 0x03;
+					b |= (byte)SwitchingOutputTriggerMode.ANTICOLLISION;
 					break;
 			}	// End of switch
 			// SO_RSOL, the default, has no case and contributes 0. SO_NROH's 0x28 combines the
 			// 0x08 and 0x20 bits used by the other two.
 			switch (switchingOutputMode) {
 				case RFIDSwitchingOutput.SO_NROL:
-					b |= 0x08;
+					b |= (byte)SwitchingOutputTriggerMode.NROL;
 					break;
 				case RFIDSwitchingOutput.SO_RSOH:
-					b |= 0x20;
+					b |= (byte)SwitchingOutputTriggerMode.RSOH;
 					break;
 				case RFIDSwitchingOutput.SO_NROH:
-					b |= 0x28;
+					b |= (byte)SwitchingOutputTriggerMode.NROH;
 					break;
 			}	// End of switch
 			data[5] = b;

@@ -1101,7 +1101,7 @@ namespace SelveLor
 			ExtractWriteAutomatically(data[14], data[15], data[16]);					// Automatic write
 
 			// Copy data for writing to buffer
-			for (int i = 0; i < 72; i++)
+			for (int i = 0; i < RFIDConfiguration.DEFAULT_DATA_TO_WRITE_SIZE; i++)
 			{
 				this.Config.DataToWrite[i] = data[i+17];
 			}
@@ -1236,7 +1236,7 @@ namespace SelveLor
 		/// <param name="register">Data of the register</param>
 		private void ExtractTagType(byte register)
 		{
-			if ((register & 0x02) != 0)
+			if ((register & (byte)TagTypeHigh.ICODE1) != 0)
 			{
 				this.Config.Icode1 = true;
 			}
@@ -1245,7 +1245,7 @@ namespace SelveLor
 				this.Config.Icode1 = false;
 			}
 
-			if ((register & 0x04) != 0)
+			if ((register & (byte)TagTypeHigh.ST_M_LRI512) != 0)
 			{
 				this.Config.St_M_Lri512 = true;
 			}
@@ -1254,7 +1254,7 @@ namespace SelveLor
 				this.Config.St_M_Lri512 = false;
 			}
 
-			if ((register & 0x08) != 0)
+			if ((register & (byte)TagTypeHigh.TAGIT) != 0)
 			{
 				this.Config.Tagit = true;
 			}
@@ -1263,7 +1263,7 @@ namespace SelveLor
 				this.Config.Tagit = false;
 			}
 
-			if ((register & 0x10) != 0)
+			if ((register & (byte)TagTypeHigh.ICODE2_SLI) != 0)
 			{
 				this.Config.Icode2 = true;
 			}
@@ -1272,7 +1272,7 @@ namespace SelveLor
 				this.Config.Icode2 = false;
 			}
 
-			if ((register & 0x20) != 0)
+			if ((register & (byte)TagTypeHigh.INFINEON_MY_D) != 0)
 			{
 				this.Config.InfineonMyD = true;
 			}
@@ -1281,7 +1281,7 @@ namespace SelveLor
 				this.Config.InfineonMyD = false;
 			}
 
-			if ((register & 0x40) != 0)
+			if ((register & (byte)TagTypeHigh.EM4135) != 0)
 			{
 				this.Config.Em4135 = true;
 			}
@@ -1290,7 +1290,7 @@ namespace SelveLor
 				this.Config.Em4135 = false;
 			}
 
-			if ((register & 0x80) != 0)
+			if ((register & (byte)TagTypeHigh.TAGIT_HFI) != 0)
 			{
 				this.Config.TagitHfi = true;
 			}
@@ -1308,15 +1308,15 @@ namespace SelveLor
 		private void ExtractSwitchingTrigger(byte register)
 		{
 			// The two low bits are compared as a whole, so 0x03 is anti-collision.
-			if ((register & 0x03) == 0x01)
+			if ((register & 0x03) == (byte)SwitchingOutputTriggerMode.RISINGEDGE)
 			{
 				this.Config.TriggerMode = RFIDTriggerMode.TM_RISINGEDGE;
 			}
-			else if ((register & 0x03) == 0x02)
+			else if ((register & 0x03) == (byte)SwitchingOutputTriggerMode.TRAILINGEDGE)
 			{
 				this.Config.TriggerMode = RFIDTriggerMode.TM_TRAILINGEDGE;
 			}
-			else if ((register & 0x03) == 0x03)
+			else if ((register & 0x03) == (byte)SwitchingOutputTriggerMode.ANTICOLLISION)
 			{
 				this.Config.TriggerMode = RFIDTriggerMode.TM_ANTICOLLISION;
 			}
@@ -1326,15 +1326,15 @@ namespace SelveLor
 			}
 
 			// As above, the 0x08 and 0x20 bits are compared together, so 0x28 is SO_NROH.
-			if ((register & 0x28) == 0x08)
+			if ((register & 0x28) == (byte)SwitchingOutputTriggerMode.NROL)
 			{
 				this.Config.SwitchingOutputMode = RFIDSwitchingOutput.SO_NROL;
 			}
-			else if ((register & 0x28) == 0x20)
+			else if ((register & 0x28) == (byte)SwitchingOutputTriggerMode.RSOH)
 			{
 				this.Config.SwitchingOutputMode = RFIDSwitchingOutput.SO_RSOH;
 			}
-			else if ((register & 0x28) == 0x28)
+			else if ((register & 0x28) == (byte)SwitchingOutputTriggerMode.NROH)
 			{
 				this.Config.SwitchingOutputMode = RFIDSwitchingOutput.SO_NROH;
 			}
@@ -1453,7 +1453,7 @@ namespace SelveLor
 		/// </summary>
 		private void ResetToDefaultConfiguration()
 		{
-			this.Config.Afi = 0x00;
+			this.Config.Afi = RFIDConfiguration.DEFAULT_AFI_ADDRESS;
 
 			this.Config.BusOperation = RFIDBusOperationMode.REPORT;
 			
@@ -1479,25 +1479,25 @@ namespace SelveLor
 			this.Config.TriggerMode = RFIDTriggerMode.TM_HIGHLEVEL;
 			this.Config.SwitchingOutputMode = RFIDSwitchingOutput.SO_RSOL;
 
-			this.Config.TriggerPeriod = 300;
-			this.Config.SwitchingOutputPeriod = 300;
+			this.Config.TriggerPeriod = RFIDConfiguration.DEFAULT_TRIGGER_PERIOD;
+			this.Config.SwitchingOutputPeriod = RFIDConfiguration.DEFAULT_SWITCHING_PERIOD;
 
 			this.Config.ReadNormalMode = true;
-			this.Config.StartAddressRead = 0x00;
-			this.Config.NumberBlocksRead = 0x01;
+			this.Config.StartAddressRead = RFIDConfiguration.DEFAULT_START_ADDRESS_READ;
+			this.Config.NumberBlocksRead = RFIDConfiguration.DEFAULT_NUMBER_BLOCKS_READ;
 
-			this.Config.StartAddressWrite = 0x05;
-			this.Config.NumberBlocksWrite = 0x01;
+			this.Config.StartAddressWrite = RFIDConfiguration.DEFAULT_START_ADDRESS_WRITE;
+			this.Config.NumberBlocksWrite = RFIDConfiguration.DEFAULT_NUMBER_BLOCKS_WRITE;
 
-			this.Config.DataToWrite = new byte[72];
+			this.Config.DataToWrite = new byte[RFIDConfiguration.DEFAULT_DATA_TO_WRITE_SIZE];
 
 			if(deviceType == RFIDDeviceType.DT_RDL_210)
 			{
-				this.Config.TransmissionPower = 4000;
-				this.Config.NetworkAddress = 0x00;
-				this.Config.EasLevel = 0xFF;
-				this.Config.DataRate = 0x01;
-				this.Config.TranspondersInRange = 0x20;
+				this.Config.TransmissionPower = RFIDConfiguration.DEFAULT_TRANSMISSION_POWER;
+				this.Config.NetworkAddress = RFIDConfiguration.DEFAULT_NETWORK_ADRESS;
+				this.Config.EasLevel = RFIDConfiguration.DEFAULT_EASLEVEL;
+				this.Config.DataRate = RFIDConfiguration.DEFAULT_DATA_RATE;
+				this.Config.TranspondersInRange = RFIDConfiguration.DEFAULT_TRANSPONDERS_IN_RANGE;
 
 				this.Config.FastCoding = true;
 				this.Config.ModulationIndex = RFIDModulationIndex.MI_10;
@@ -1914,16 +1914,16 @@ namespace SelveLor
 					{
 						// Code 260 is dropped silently and also does not tear down a connection in
 						// progress.
-						case 260:
+						case (int)RFIDErrorCodes.ERR_RESPONSE_IGNORED:
 							ignoreError = true;
 							// port to ignore the CE frame(if any )
 							break;
-						case 256:
-						case 257:
+						case (int)RFIDErrorCodes.ERR_INVALID_RESPONSE_FORMAT:
+						case (int)RFIDErrorCodes.ERR_CRC_FAILED:
 							filteredError = new RFIDError ( (RFIDErrorCodes) errorCode );
 							break;
-						case 258:
-						case 259:
+						case (int)RFIDErrorCodes.ERR_COMM:
+						case (int)RFIDErrorCodes.ERR_CHG_BAUDRATE_PORT:
 						// 258, 259 and any unlisted code are all reported as ERR_UNKNOWN.
 						default:				// treat it as UNKNOWN ERROR
 							filteredError = new RFIDError(RFIDErrorCodes.ERR_UNKNOWN);
