@@ -366,7 +366,7 @@ namespace SelveLor
 			// This busy-wait polls receiveVersRequest, which is set on the receive path; up to 10
 			// requests are sent, each waited on for 300 ms, so there is about 3 s in total before
 			// giving up.
-			int times = (int)System.Environment.TickCount;
+			int times = System.Environment.TickCount;
 			receiveVersRequest = false;
 			int count = 0;
 			do{
@@ -419,7 +419,7 @@ namespace SelveLor
 					throw new RFIDException("Device not found!");
 				}
 
-				times = (int)System.Environment.TickCount;
+				times = System.Environment.TickCount;
 				do
 				{
 					t2 = System.Environment.TickCount;
@@ -427,7 +427,7 @@ namespace SelveLor
 					// the difference never goes negative and the wait cannot hang.
 					if(t2<times)
 					{
-						times = (int) t2;
+						times = t2;
 					}
 				}
 				while ( (t2 - times) < 300 && !receiveVersRequest);
@@ -1897,8 +1897,7 @@ namespace SelveLor
 						{
 							// The raw code, which is 32 or higher, is cast directly to
 							// RFIDErrorCodes.
-							RFIDError error = new RFIDError((RFIDErrorCodes)errorCode);
-							OnHardwareError(error);
+							OnHardwareError(new RFIDError((RFIDErrorCodes)errorCode));
 						}
 					}
 				}
@@ -2007,8 +2006,7 @@ namespace SelveLor
 				}
 
 				// extract device type
-				int deviceType = 256*data[5]+data[4];
-				switch ((RFIDDeviceType) deviceType )
+				switch ((RFIDDeviceType)(256*data[5]+data[4]))
 				{
 					case RFIDDeviceType.DT_RDL_30:
 						this.deviceType = RFIDDeviceType.DT_RDL_30;

@@ -154,8 +154,7 @@ namespace SelveLor
         /// <param name="next">The next byte</param>
         private void CheckShiftSequence(ref byte first, byte next)
         {
-            byte second = next;
-            switch (second)
+            switch (next)
             {
                 // Escape pairs 0xF8 followed by 0x00, 0x01, 0x02 or 0x03 stand for 0xF8, 0xFB,
                 // 0xFD and 0xFE, the reserved marker values.
@@ -376,7 +375,7 @@ namespace SelveLor
             // Fixed frame offsets: 3 is destination, 4 is source, 5 is command, 6 is the reader's
             // error code, and the payload starts at 7.
             cmdType = (SelveLor.CommandType)data[5];
-            error = (int)(data[6]);
+            error = data[6];
             if (firstTime)
             {
                 // While a ping is awaited, the replying reader's source address becomes the bus
