@@ -167,13 +167,13 @@ namespace SelveLor
         /// byte that needed an escape, so at most 4, which is why lData has 4 slots. Example: 0xFD,
         /// 0x12 becomes F8 02 12 (length 3).
         /// </summary>
-        private void CalculateCrcLength(byte crcL, byte crcH, out byte[] crcData)
+        private void CalculateCrcLength(byte crcFirst, byte crcSecond, out byte[] crcData)
         {
             int index = 2;
             byte[] lData = new byte[4];
             int indexLData = 0;
 
-            switch (crcL)
+            switch (crcFirst)
             {
                 case 0xF8:
                     lData[indexLData++] = 0xF8;
@@ -196,10 +196,10 @@ namespace SelveLor
                     index++;
                     break;
                 default:
-                    lData[indexLData++] = crcL;
+                    lData[indexLData++] = crcFirst;
                     break;
             }
-            switch (crcH)
+            switch (crcSecond)
             {
                 case 0xF8:
                     lData[indexLData++] = 0xF8;
@@ -222,7 +222,7 @@ namespace SelveLor
                     index++;
                     break;
                 default:
-                    lData[indexLData++] = crcH;
+                    lData[indexLData++] = crcSecond;
                     break;
             }
 

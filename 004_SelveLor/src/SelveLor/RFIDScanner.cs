@@ -362,11 +362,11 @@ namespace SelveLor
 
 			// send a VersionRequest command (it will help to ensure that the device is in ready state )
 			// 
-			int t2;
+			int now;
 			// This busy-wait polls receiveVersRequest, which is set on the receive path; up to 10
 			// requests are sent, each waited on for 300 ms, so there is about 3 s in total before
 			// giving up.
-			int times = System.Environment.TickCount;
+			int start = System.Environment.TickCount;
 			receiveVersRequest = false;
 			int count = 0;
 			do{
@@ -419,18 +419,18 @@ namespace SelveLor
 					throw new RFIDException("Device not found!");
 				}
 
-				times = System.Environment.TickCount;
+				start = System.Environment.TickCount;
 				do
 				{
-					t2 = System.Environment.TickCount;
+					now = System.Environment.TickCount;
 					// TickCount wraps around; when it goes backwards, the start is rebased so that
 					// the difference never goes negative and the wait cannot hang.
-					if(t2<times)
+					if(now<start)
 					{
-						times = t2;
+						start = now;
 					}
 				}
-				while ( (t2 - times) < 300 && !receiveVersRequest);
+				while ( (now - start) < 300 && !receiveVersRequest);
 			
 			}while(count<10 && !receiveVersRequest);
 			
@@ -1371,12 +1371,12 @@ namespace SelveLor
 		/// <summary>
 		/// Extracts the values for the automatic read
 		/// </summary>
-		/// <param name="high">High byte</param>
-		/// <param name="low">Low byte</param>
+		/// <param name="mode">Mode byte</param>
+		/// <param name="startAddress">Start address</param>
 		/// <param name="numberBlocks">Number of blocks</param>
-		private void ExtractReadAutomatically(byte high, byte low, byte numberBlocks)
+		private void ExtractReadAutomatically(byte mode, byte startAddress, byte numberBlocks)
 		{
-			if (high == 0x40)
+			if (mode == 0x40)
 			{
 				this.Config.ReadNormalMode = true;
 			}
@@ -1385,7 +1385,7 @@ namespace SelveLor
 				this.Config.ReadNormalMode = false;
 			}
 
-			this.Config.StartAddressRead = low;
+			this.Config.StartAddressRead = startAddress;
 			this.Config.NumberBlocksRead = numberBlocks;
 		}	// ExtractReadAutomatically
 
@@ -1393,12 +1393,12 @@ namespace SelveLor
 		/// <summary>
 		/// Extracts the values for the automatic write
 		/// </summary>
-		/// <param name="high">High byte</param>
-		/// <param name="low">Low byte</param>
+		/// <param name="mode">Mode byte</param>
+		/// <param name="startAddress">Start address</param>
 		/// <param name="numberBlocks">Number of blocks</param>
-		private void ExtractWriteAutomatically(byte high, byte low, byte numberBlocks)
+		private void ExtractWriteAutomatically(byte mode, byte startAddress, byte numberBlocks)
 		{
-			this.Config.StartAddressWrite = low;
+			this.Config.StartAddressWrite = startAddress;
 			this.Config.NumberBlocksWrite = numberBlocks;
 		}	// ExtractWriteAutomatically
 

@@ -157,10 +157,10 @@ namespace SelveLor
             byte[] command = null;
             // Block size is sent as 4 unless the configuration says BS_8, so any other setting is
             // treated as 4-byte blocks.
-            int socketSize = 4;
+            int blockSize = 4;
             if (rfidScanner.Config.BlockSize == RFIDBlockSize.BS_8)
             {
-                socketSize = 8;
+                blockSize = 8;
             }
             try
             {
@@ -173,7 +173,7 @@ namespace SelveLor
                     command[0] = (byte)(count);
                     command[1] = tagType;
                     command[2] = (byte)start;
-                    command[3] = (byte)socketSize;
+                    command[3] = (byte)blockSize;
                     int index = 0;
                     for (index = 0; index < 8; index++)
                     {
@@ -192,7 +192,7 @@ namespace SelveLor
                     command[0] = (byte)(count);
                     command[1] = tagType;
                     command[2] = (byte)start;
-                    command[3] = (byte)socketSize;
+                    command[3] = (byte)blockSize;
                     for (int index = 0; index < data.Length; index++)
                     {
                         command[4 + index] = data[index];
