@@ -389,7 +389,7 @@ Public Class CaraDate
             End If
 
             ' Pads the hour to two digits, so 7 gives "07".
-            Dim uH As String = "00" & CInt(H)
+            Dim uH As String = "00" & H
             uH = uH.Substring(uH.Length - 2)
             Dim dtime As String = sD(0) & "/" & sD(1) & "/" & sD(2) & " " & uH & ":" & sD(4) & ":" & sD(5)
 

@@ -35,16 +35,16 @@ Public Class Convertisseur
     End Enum
 
     Public Function VOL(ByVal v As Double, ByVal UniteSource As volume, ByVal UniteDestination As volume) As Double
-        Dim oni() As String = Split(volumeRapport, ",")
+        Dim rapports() As String = Split(volumeRapport, ",")
         ' Example: 2 l to cl = 2 × 1000 / 10 = 200.
-        Return v * CDbl(oni(UniteSource)) / CDbl(oni(UniteDestination))
+        Return v * CDbl(rapports(UniteSource)) / CDbl(rapports(UniteDestination))
     End Function
 
 
     Public Function Metre(ByVal v As Double, ByVal UniteSource As longueur, ByVal UniteDestination As longueur) As Double
 
-        Dim oni() As String = Split(longueurRapport, ",")
-        Return v * CDbl(oni(UniteSource)) / CDbl(oni(UniteDestination))
+        Dim rapports() As String = Split(longueurRapport, ",")
+        Return v * CDbl(rapports(UniteSource)) / CDbl(rapports(UniteDestination))
     End Function
 
     Public Function DegreeTemperature(ByVal v As Double, ByVal UniteSource As Temperature, ByVal UniteDestination As Temperature) As Double
@@ -52,28 +52,28 @@ Public Class Convertisseur
             Case Temperature.Celcius
                 If UniteDestination = Temperature.Farenheit Then
                     ' 100 °C gives 1.8 × 100 + 32 = 212 °F.
-                    Return 1.8 * CDbl(v) + 32
+                    Return 1.8 * v + 32
                 ElseIf UniteDestination = Temperature.Kelvin Then
                     ' The Kelvin offset 273.16 appears in every Kelvin branch, so any change must
                     ' be made in all of them.
-                    Return CDbl(v) + 273.16
+                    Return v + 273.16
                 Else
                     Return v
                 End If
             Case Temperature.Farenheit
                 If UniteDestination = Temperature.Celcius Then
                     ' This is (F − 32) × 5/9 written as 5/9 × F − 160/9, so 212 °F gives 100 °C.
-                    Return 0.5555555555555556 * CDbl(v) - 17.77777777777778
+                    Return 0.5555555555555556 * v - 17.77777777777778
                 ElseIf UniteDestination = Temperature.Kelvin Then
-                    Return 0.5555555555555556 * CDbl(v) - 17.77777777777778 + 273.16
+                    Return 0.5555555555555556 * v - 17.77777777777778 + 273.16
                 Else
                     Return v
                 End If
             Case Temperature.Kelvin
                 If UniteDestination = Temperature.Celcius Then
-                    Return CDbl(v) - 273.16
+                    Return v - 273.16
                 ElseIf UniteDestination = Temperature.Farenheit Then
-                    Return (CDbl(v) - 273.16) * 1.8 + 32
+                    Return (v - 273.16) * 1.8 + 32
                 Else
                     Return v
                 End If

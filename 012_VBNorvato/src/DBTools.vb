@@ -65,7 +65,6 @@ Public Class DBTools
         Select Case ConnexionIsOpen()
             Case -1 : Try
                     cnx = New OdbcConnection(cnxStr)
-                    Dim str As String = cnx.ConnectionString
                     cnx.Open()
                     If Not cnx.State = ConnectionState.Open Then
                         lastError = "fermeture juste après ouverture!"
@@ -77,7 +76,6 @@ Public Class DBTools
                 End Try
                 Return True
             Case 0 : Try
-                    Dim str As String = cnx.ConnectionString
                     cnx.Open()
                     If Not cnx.State = ConnectionState.Open Then
                         lastError = "fermeture juste après ouverture!"
@@ -100,8 +98,7 @@ Public Class DBTools
 
         ' Always returns True and always drops cnx, even when Close throws. The next OpenConnexion
         ' then builds a fresh connection.
-        Dim connexionStatus As Integer = ConnexionIsOpen()
-        If connexionStatus = 1 Then
+        If ConnexionIsOpen() = 1 Then
             Try
                 cnx.Close()
                 cnx = Nothing
@@ -186,8 +183,7 @@ Public Class DBTools
                 If Not dr Is Nothing AndAlso Not dr.IsClosed Then dr.Close()
                 ' This command is neither attached to trx nor stored in the cmd field, so
                 ' AddParameter and ExecuteCommand do not act on it.
-                Dim cmd As OdbcCommand = New OdbcCommand(SQL, cnx)
-                Return cmd
+                Return New OdbcCommand(SQL, cnx)
             Catch ex As Exception
                 lastError = SQL & vbCrLf & ex.Message
                 Return Nothing

@@ -57,7 +57,7 @@ Public Class DbLog
     Public Function dblog_write(Optional ByVal dbname As String = "", Optional ByVal famille As String = "", Optional ByVal code As String = "", Optional ByVal locSite As String = "", Optional ByVal locBatiment As String = "", Optional ByVal locNiveau As String = "", Optional ByVal locZone As String = "", Optional ByVal locLieu As String = "", Optional ByVal action As String = "", Optional ByVal details As String = "", Optional ByVal userName As String = "", Optional ByVal ronde As String = "", Optional ByVal delai As String = "") As Boolean
         If actif = False Then Return False
         Dim Str As String = "INSERT INTO LOGS (DBNAME,CODE,FAM,SITE,BATIMENT,NIVEAU,ZONE,LIEU,DATEEVENT,ACTION,DETAILS,UTILISATEUR,VALID,VALIDDATE,RONDE,DELAI) values ('$DBNAME$','$CODE$','$FAM$','$SITE$','$BATIMENT$','$NIVEAU$','$ZONE$','$LIEU$','$DATEEVENT$','$ACTION$','$DETAILS$','$UTILISATEUR$',0,null,'$RONDE$','$DELAI$')"
-        Dim ladate As Date = New DateTime(Now.Ticks)
+        Dim ladate As Date = Now
         Str = Str.Replace("$DBNAME$", dbname.Replace("'", "''"))
         Str = Str.Replace("$CODE$", code.Replace("'", "''"))
         Str = Str.Replace("$FAM$", famille.Replace("'", "''"))
@@ -81,7 +81,7 @@ Public Class DbLog
 
     Public Function dblog_SysWrite(Optional ByVal action As String = "", Optional ByVal valeur As String = "", Optional ByVal commentaire As String = "") As Boolean
         Dim Str As String = "INSERT INTO SYSLOGS (DATEEVENT,ACTION,VALEUR,COMMENTAIRE) values ('$DATEEVENT$','$ACTION$','$VALEUR$','$COMMENTAIRE$')"
-        Dim ladate As Date = New DateTime(Now.Ticks)
+        Dim ladate As Date = Now
         Str = Str.Replace("$ACTION$", action.Replace("'", "''"))
         Str = Str.Replace("$VALEUR$", valeur.Replace("'", "''"))
         Str = Str.Replace("$DATEEVENT$", ladate.ToString("yyyy-MM-dd HH:mm:ss"))
@@ -96,7 +96,7 @@ Public Class DbLog
 
     Public Function dblog_SysWritePurgeOld() As Boolean
         Dim Str As String = "DELETE FROM SYSLOGS WHERE DATEEVENT<'$DATEEVENT$'"
-        Dim ladate As Date = New DateTime(Now.Ticks)
+        Dim ladate As Date = Now
         Str = Str.Replace("$DATEEVENT$", DateAdd(DateInterval.Month, -1, ladate).ToString("yyyy-MM-dd HH:mm:ss"))
         If CLng(_dbt.ExecuteSimpleSQL(Str)) > 0 Then
             Return True
@@ -106,12 +106,10 @@ Public Class DbLog
     End Function
 
     Public Function dblog_SysReadLastAction(Optional ByVal action As String = "") As SQLiteDataReader
-        Dim reader As SQLiteDataReader
         Dim Str As String = "SELECT * from SYSLOGS WHERE ACTION Like '$ACTION$%' ORDER BY DATEEVENT DESC LIMIT 1"
         Try
             Str = Str.Replace("$ACTION$", action.Replace("'", "''"))
-            reader = _dbt.ExecuteSimpleSQL(Str)
-            Return reader
+            Return _dbt.ExecuteSimpleSQL(Str)
         Catch ex As Exception
             Return Nothing
         End Try
@@ -119,11 +117,9 @@ Public Class DbLog
     End Function
 
     Public Function dblog_read() As SQLiteDataReader
-        Dim reader As SQLiteDataReader
         Dim Str As String = "SELECT * from LOGS WHERE VALID=0 AND strftime('%Y-%m-%d %H:%M:%S',DATEEVENT) < '" + Now.ToString("yyyy-MM-dd HH:mm:ss") + "' ORDER BY ID ASC LIMIT 100"
         Try
-            reader = _dbt.ExecuteSimpleSQL(Str)
-            Return reader
+            Return _dbt.ExecuteSimpleSQL(Str)
         Catch ex As Exception
             Return Nothing
         End Try

@@ -18,7 +18,6 @@ Public Class DbToXml
         Dim con As SQLiteConnection = New SQLiteConnection(cnx)
 
         Dim table As String = "tournee"
-        Dim sTable As String = "line"
 
         Try
             ds = New DataSet("_" + Path.GetFileNameWithoutExtension(dbFileName))

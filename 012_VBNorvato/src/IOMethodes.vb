@@ -75,38 +75,38 @@ Public Class IOMethodes
         Dim tabsubDir() As String
         Dim tabsubFile() As String
         Dim i As Integer
-        Dim str1 As String
-        Dim str2 As String
+        Dim dirSource As String
+        Dim dirDestination As String
 
-        str1 = DelLastSlash(srcDir)
-        str2 = DelLastSlash(destDir)
+        dirSource = DelLastSlash(srcDir)
+        dirDestination = DelLastSlash(destDir)
 
 
         Try
             'on créer le répertoire 
-            DIR_Create(str2)
+            DIR_Create(dirDestination)
 
             'on récupère la liste des sous répertoires 
 
-            tabsubDir = Directory.GetDirectories(str1)
+            tabsubDir = Directory.GetDirectories(dirSource)
 
             If tabsubDir IsNot Nothing AndAlso tabsubDir.Length > 0 Then
                 For i = 0 To tabsubDir.Length - 1
                     tabsubDir(i) = GetShortName(tabsubDir(i))
                     'on vérifie si c'est un répertoire
-                    If (File.GetAttributes(str1 & "\" & tabsubDir(i)) And FileAttributes.Directory) = FileAttributes.Directory Then
+                    If (File.GetAttributes(dirSource & "\" & tabsubDir(i)) And FileAttributes.Directory) = FileAttributes.Directory Then
 
-                        If Not Dir_Copy(str1 & "\" & tabsubDir(i), str2 & "\" & tabsubDir(i)) Then Return False
+                        If Not Dir_Copy(dirSource & "\" & tabsubDir(i), dirDestination & "\" & tabsubDir(i)) Then Return False
                     End If
                 Next
             End If
 
-            tabsubFile = Directory.GetFiles(str1)
+            tabsubFile = Directory.GetFiles(dirSource)
             If tabsubFile IsNot Nothing Then
                 If tabsubFile.Length > 0 Then
                     For i = 0 To tabsubFile.Length - 1
                         tabsubFile(i) = GetShortName(tabsubFile(i))
-                        File.Copy(str1 & "\" & tabsubFile(i), str2 & "\" & tabsubFile(i), True)
+                        File.Copy(dirSource & "\" & tabsubFile(i), dirDestination & "\" & tabsubFile(i), True)
                     Next
                 Else
                     Return True

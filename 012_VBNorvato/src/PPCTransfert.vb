@@ -10,16 +10,12 @@ Public Class PPCTransfert
     Public gErreur As String
 
     Public Function connect() As Boolean
-        Dim result As Boolean = True
-
         ' gErreur stays empty when no device is present. It is set only when a present device
         ' refuses the connection.
         gErreur = ""
 
         'tester si present
-        result = gRapi.DevicePresent
-
-        If result Then
+        If gRapi.DevicePresent Then
             Try
                 'connexion au PPC
                 gRapi.Connect(True)
@@ -69,7 +65,6 @@ Public Class PPCTransfert
     End Function
     Public Function PCtoPPC_CopyFolder(ByVal srcDir As String, ByVal destDir As String, Optional ByVal delSrc As Boolean = False) As Boolean
         Dim fEntries() As String
-        Dim vI As Integer
         Dim vFilter As String = "*"
         Dim i As Integer
         Dim fAttr As Integer
@@ -112,10 +107,9 @@ Public Class PPCTransfert
             Return False
         End Try
 
-        vI = fEntries.GetLength(0)
         ' An empty source folder counts as a successful copy.
         If fEntries.GetLength(0) = 0 Then Return True
-        For i = 0 To vI - 1
+        For i = 0 To fEntries.GetLength(0) - 1
             fAttr = IO.File.GetAttributes(fEntries(i))
 
             fName = IO.Path.GetFileName(fEntries(i))
@@ -143,7 +137,6 @@ Public Class PPCTransfert
 
     Public Function PPCtoPC_CopyFolder(ByVal srcDir As String, ByVal destDir As String) As Boolean
         Dim liste As FileList
-        Dim vI As Integer
         Dim vFilter As String = "*"
         Dim i As Integer
         Dim fAttr As Integer
@@ -197,7 +190,7 @@ Public Class PPCTransfert
             fName = liste.Item(i).FileName.Substring(liste.Item(i).FileName.LastIndexOf("\") + 1)
 
             ' 16 is the directory attribute. Entries without it are copied as files.
-            If (fAttr And 16) = 16 Then
+            If (fAttr And IO.FileAttributes.Directory) = IO.FileAttributes.Directory Then
                 If IO.Directory.Exists(dirDestination & fName) = False Then
                     'Cree le répertoire
                     IO.Directory.CreateDirectory(dirDestination & fName)
@@ -256,7 +249,7 @@ Public Class PPCTransfert
             fAttr = liste.Item(i).FileAttributes
             fName = liste.Item(i).FileName.Substring(liste.Item(i).FileName.LastIndexOf("\") + 1)
 
-            If (fAttr And 16) = 16 Then
+            If (fAttr And IO.FileAttributes.Directory) = IO.FileAttributes.Directory Then
                 ' The recursive result is not checked, and removal of this folder at the end is
                 ' attempted regardless.
                 PPC_DeleteFolder(dirPath & fName & "\")

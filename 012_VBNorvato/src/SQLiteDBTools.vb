@@ -53,10 +53,7 @@ Public Class SQLiteDBTools
         Select Case ConnexionIsOpen()
             Case -1  ' cnx nothing
                 Try
-                    Dim myStr As String
-
                     cnx = New SQLiteConnection(cnxStr)
-                    myStr = cnx.ConnectionString
                     cnx.Open()
 
                     If cnx.State <> ConnectionState.Open Then
@@ -71,8 +68,6 @@ Public Class SQLiteDBTools
 
             Case 0  ' not open
                 Try
-                    Dim myStr As String
-                    myStr = cnx.ConnectionString
                     cnx.Open()
                     If cnx.State <> ConnectionState.Open Then
                         ret = False
@@ -102,11 +97,7 @@ Public Class SQLiteDBTools
     ''' connection.
     ''' </summary>
     Public Function CloseConnexion() As Boolean
-        Dim cnxState As Integer
-
-        cnxState = ConnexionIsOpen()
-
-        Select Case cnxState
+        Select Case ConnexionIsOpen()
 
             Case 1
                 Try
@@ -235,8 +226,6 @@ Public Class SQLiteDBTools
     End Function
 
     Public Function GetCommandSQL(ByVal SQL As String) As SQLiteCommand
-        Dim cmd As SQLiteCommand
-
         If OpenConnexion() Then
             Try
 
@@ -244,9 +233,7 @@ Public Class SQLiteDBTools
                     If Not dr.IsClosed Then dr.Close()
                 End If
 
-                cmd = New SQLiteCommand(SQL, cnx)
-
-                Return cmd
+                Return New SQLiteCommand(SQL, cnx)
 
             Catch ex As Exception
                 Return Nothing

@@ -209,7 +209,6 @@ Public Class XmlInfo
         Get
             ' The document node and text nodes have no attribute collection.
             If NodeActuel.Attributes IsNot Nothing AndAlso NodeActuel.Attributes.Count > 0 Then
-                Dim i As Integer = 0
                 If NodeActuel.Attributes.GetNamedItem(keyword) IsNot Nothing Then
                     Return Trim(NodeActuel.Attributes.GetNamedItem(keyword).InnerText)
                 End If
@@ -219,7 +218,6 @@ Public Class XmlInfo
         Set(ByVal Va As String)
             Dim att As XmlAttribute = Nothing
             If NodeActuel.Attributes.Count > 0 Then
-                Dim i As Integer = 0
                 ' Overwrites an existing attribute's value. Otherwise a new attribute is added
                 ' below.
                 If NodeActuel.Attributes.GetNamedItem(keyword) IsNot Nothing Then

@@ -54,14 +54,11 @@ Public Class XmlToDb
     'les données seront localisées par rapport au dossier contenant le fichier LOCAL
     Public Sub New(ByVal file As String)
         Dim mypos As Integer
-        Dim mystring As String
         Dim fileRoot As String
         Dim myXInfo As New XmlInfo
         If myXInfo.OpenFile(file) = True Then
-            fileRoot = file
-            mystring = fileRoot
             'recherche du dernier blackslash
-            fileRoot = mystring.Substring(0, mystring.LastIndexOf("\") + 1)
+            fileRoot = file.Substring(0, file.LastIndexOf("\") + 1)
             If myXInfo.CD("import") = True Then
                 ImportInfo = New XmlImportInfo(myXInfo.OuterXmlValue(""))
                 If ImportInfo.DataSourceRelative Then

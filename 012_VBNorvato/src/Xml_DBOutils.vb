@@ -370,7 +370,7 @@ Public Class DBToXml
         If myTableInfo.groupBy = "" Then
             tmpCode = myTableInfo.dossier & myTableInfo.XmlFile
             If ExportInfo.DossierModeles = "" Or myTableInfo.modele = "" Then
-                PC_CreateFile("<?xml version=""1.0"" encoding=""utf-8""?><root>" & _
+                PC_CreateFile(infos & "<root>" & _
                                 "<table name=""" & Nom & """></table></root>", "text", tmpCode, True)
             Else
                 PC_CreateFile(ExportInfo.DossierModeles & myTableInfo.modele, "fichier", tmpCode, True)
@@ -506,7 +506,7 @@ Public Class DBToXml
                             ' that folder when the file does not exist yet.
                             tmpCode = myTableInfo.dossier & tmpGroup & "\" & myTableInfo.XmlFile
                             If ExportInfo.DossierModeles = "" Or myTableInfo.modele = "" Then
-                                PC_CreateFile("<?xml version=""1.0"" encoding=""utf-8""?><root>" & _
+                                PC_CreateFile(infos & "<root>" & _
                                               "<table name=""" & Nom & """></table></root>", "text", tmpCode, True)
                             Else
                                 PC_CreateFile(ExportInfo.DossierModeles & myTableInfo.modele, "fichier", tmpCode, True)
@@ -568,7 +568,7 @@ Public Class DBToXml
                             tmpGroup = tmpString
                             tmpCode = myTableInfo.dossier & tmpGroup & "\" & myTableInfo.XmlFile
                             If ExportInfo.DossierModeles = "" Or myTableInfo.modele = "" Then
-                                PC_CreateFile("<?xml version=""1.0"" encoding=""utf-8""?><root>" & _
+                                PC_CreateFile(infos & "<root>" & _
                                               "<table name=""" & Nom & """></table></root>", "text", tmpCode, True)
                             Else
                                 PC_CreateFile(ExportInfo.DossierModeles & myTableInfo.modele, "fichier", tmpCode, True)
