@@ -7,15 +7,12 @@ Public Class DbToXml
 
     Public Shared Function genFile(ByVal dbFileName As String, ByVal xFileName As String) As Integer
         Dim fields() As String = New String() {Nothing, Nothing, Nothing, "Table"}
-        Dim cnx As String = Nothing
         Dim cmd As String = Nothing
         Dim da As SQLiteDataAdapter
         Dim ds As DataSet
         Dim dsDbs As DataTable = Nothing
 
-        cnx = DbToXml.cnxSqlite.Replace("[DBNAME]", dbFileName)
-
-        Dim con As SQLiteConnection = New SQLiteConnection(cnx)
+        Dim con As SQLiteConnection = New SQLiteConnection(cnxSqlite.Replace("[DBNAME]", dbFileName))
 
         Dim table As String = "tournee"
 
