@@ -20,28 +20,28 @@ Partial Class FrmMaintenance
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FrmMaintenance))
-        Me.Panel1 = New System.Windows.Forms.Panel
+        Me.PNL_EnCours = New System.Windows.Forms.Panel
         Me.PCB_DelEnCours = New System.Windows.Forms.Button
         Me.LBX_EnCours = New System.Windows.Forms.ListBox
         Me.LBL_EnCours = New System.Windows.Forms.Label
-        Me.Panel2 = New System.Windows.Forms.Panel
+        Me.PNL_Retour = New System.Windows.Forms.Panel
         Me.PCB_DelRetour = New System.Windows.Forms.Button
         Me.LBX_Retour = New System.Windows.Forms.ListBox
         Me.LBL_Retour = New System.Windows.Forms.Label
         Me.PCB_Fermer = New System.Windows.Forms.Button
-        Me.Panel1.SuspendLayout()
-        Me.Panel2.SuspendLayout()
+        Me.PNL_EnCours.SuspendLayout()
+        Me.PNL_Retour.SuspendLayout()
         Me.SuspendLayout()
         '
-        'Panel1
+        'PNL_EnCours
         '
-        Me.Panel1.Controls.Add(Me.PCB_DelEnCours)
-        Me.Panel1.Controls.Add(Me.LBX_EnCours)
-        Me.Panel1.Controls.Add(Me.LBL_EnCours)
-        Me.Panel1.Location = New System.Drawing.Point(3, 4)
-        Me.Panel1.Name = "Panel1"
-        Me.Panel1.Size = New System.Drawing.Size(233, 182)
-        Me.Panel1.TabIndex = 0
+        Me.PNL_EnCours.Controls.Add(Me.PCB_DelEnCours)
+        Me.PNL_EnCours.Controls.Add(Me.LBX_EnCours)
+        Me.PNL_EnCours.Controls.Add(Me.LBL_EnCours)
+        Me.PNL_EnCours.Location = New System.Drawing.Point(3, 4)
+        Me.PNL_EnCours.Name = "PNL_EnCours"
+        Me.PNL_EnCours.Size = New System.Drawing.Size(233, 182)
+        Me.PNL_EnCours.TabIndex = 0
         '
         'PCB_DelEnCours
         '
@@ -76,15 +76,15 @@ Partial Class FrmMaintenance
         Me.LBL_EnCours.TabIndex = 0
         Me.LBL_EnCours.Text = "Bases en cours :"
         '
-        'Panel2
+        'PNL_Retour
         '
-        Me.Panel2.Controls.Add(Me.PCB_DelRetour)
-        Me.Panel2.Controls.Add(Me.LBX_Retour)
-        Me.Panel2.Controls.Add(Me.LBL_Retour)
-        Me.Panel2.Location = New System.Drawing.Point(238, 4)
-        Me.Panel2.Name = "Panel2"
-        Me.Panel2.Size = New System.Drawing.Size(236, 182)
-        Me.Panel2.TabIndex = 1
+        Me.PNL_Retour.Controls.Add(Me.PCB_DelRetour)
+        Me.PNL_Retour.Controls.Add(Me.LBX_Retour)
+        Me.PNL_Retour.Controls.Add(Me.LBL_Retour)
+        Me.PNL_Retour.Location = New System.Drawing.Point(238, 4)
+        Me.PNL_Retour.Name = "PNL_Retour"
+        Me.PNL_Retour.Size = New System.Drawing.Size(236, 182)
+        Me.PNL_Retour.TabIndex = 1
         '
         'PCB_DelRetour
         '
@@ -135,25 +135,25 @@ Partial Class FrmMaintenance
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(478, 214)
         Me.Controls.Add(Me.PCB_Fermer)
-        Me.Controls.Add(Me.Panel2)
-        Me.Controls.Add(Me.Panel1)
+        Me.Controls.Add(Me.PNL_Retour)
+        Me.Controls.Add(Me.PNL_EnCours)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.Name = "FrmMaintenance"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "Pocket Maintenance"
-        Me.Panel1.ResumeLayout(False)
-        Me.Panel1.PerformLayout()
-        Me.Panel2.ResumeLayout(False)
-        Me.Panel2.PerformLayout()
+        Me.PNL_EnCours.ResumeLayout(False)
+        Me.PNL_EnCours.PerformLayout()
+        Me.PNL_Retour.ResumeLayout(False)
+        Me.PNL_Retour.PerformLayout()
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents PNL_EnCours As System.Windows.Forms.Panel
     Friend WithEvents LBX_EnCours As System.Windows.Forms.ListBox
     Friend WithEvents LBL_EnCours As System.Windows.Forms.Label
     Friend WithEvents PCB_DelEnCours As System.Windows.Forms.Button
-    Friend WithEvents Panel2 As System.Windows.Forms.Panel
+    Friend WithEvents PNL_Retour As System.Windows.Forms.Panel
     Friend WithEvents PCB_DelRetour As System.Windows.Forms.Button
     Friend WithEvents LBX_Retour As System.Windows.Forms.ListBox
     Friend WithEvents LBL_Retour As System.Windows.Forms.Label

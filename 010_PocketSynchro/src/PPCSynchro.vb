@@ -573,9 +573,7 @@ Module PPCSynchro
 
             Select Case sortieType
                 Case "listbox"
-                    Dim locLb As ListBox = Sortie
-                    locLb.Items.Clear()
-                    Sortie = locLb
+                    CType(Sortie, ListBox).Items.Clear()
             End Select
 
             'On synchronise le ppcsys.db

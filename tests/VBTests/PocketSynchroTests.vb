@@ -100,7 +100,7 @@ Public Class PocketSynchroTests
     End Sub
 
     <Fact>
-    Public Sub S1_UploadSendsDocsSysDbAndIdFolder()
+    Public Sub UploadSendsDocsSysDbAndIdFolder()
         File.WriteAllText(P("upload/7/B.db"), "b")
         Directory.CreateDirectory(P("Docs"))
         File.WriteAllText(P("Docs/d.txt"), "d")
@@ -115,7 +115,7 @@ Public Class PocketSynchroTests
     End Sub
 
     <Fact>
-    Public Sub S2_DownloadMergesValidRowsCopiesNewAndFetchesPhotos()
+    Public Sub DownloadMergesValidRowsCopiesNewAndFetchesPhotos()
         Base(P("download/7/R1.db"), "3", "1, 'Y'")
         Base(D("App/retour/R1.db"), "3", "2, 'Y'", "102, 'N'")
         Base(D("App/retour/R2.db"), "3", "5, 'N'")
@@ -131,7 +131,7 @@ Public Class PocketSynchroTests
     End Sub
 
     <Fact>
-    Public Sub S3_BothDownloadsThenUploads()
+    Public Sub BothDownloadsThenUploads()
         Base(D("App/retour/R1.db"), "3", "1, 'Y'")
         File.WriteAllText(P("upload/A.db"), "a")
         File.WriteAllText(P("upload/B.db"), "b")
@@ -144,7 +144,7 @@ Public Class PocketSynchroTests
     End Sub
 
     <Fact>
-    Public Sub S4_ModelFoldersAreMirrored()
+    Public Sub ModelFoldersAreMirrored()
         Directory.CreateDirectory(P("modelsr"))
         Directory.CreateDirectory(P("modelsm"))
         File.WriteAllText(P("modelsr/m1"), "1")
@@ -158,7 +158,7 @@ Public Class PocketSynchroTests
     End Sub
 
     <Fact>
-    Public Sub S5_WindowImportsThenExports()
+    Public Sub WindowImportsThenExports()
         Base(D("App/retour/R3.db"), "3", "1, 'Y'")
         File.WriteAllText(P("upload/X.db"), "x")
         Lancer("fenetre")
@@ -171,7 +171,7 @@ Public Class PocketSynchroTests
     End Sub
 
     <Fact>
-    Public Sub S6_MaintenanceDeletesTheSelectedDeviceBase()
+    Public Sub MaintenanceDeletesTheSelectedDeviceBase()
         File.WriteAllText(D("App/data/A.db"), "a")
         File.WriteAllText(D("App/data/X.db"), "x")
         Lancer("maint")
@@ -185,7 +185,7 @@ Public Class PocketSynchroTests
     End Sub
 
     <Fact>
-    Public Sub S7_PermanentAndNonPermanentRewriteSynchro()
+    Public Sub PermanentAndNonPermanentRewriteSynchro()
         Executer("permanent")
         Assert.Equal("both", Ini.GetCle("SYNCHRO", "type"))
         Assert.Equal("-1", Ini.GetCle("SYNCHRO", "synchro"))
@@ -195,7 +195,7 @@ Public Class PocketSynchroTests
     End Sub
 
     <Fact>
-    Public Sub S8_AutoTakesModeFromIniAndFilterFromF()
+    Public Sub AutoTakesModeFromIniAndFilterFromF()
         Ini.SetCle("SYNCHRO", "type", "upload")
         Ini.SetCle("FILTRE", "type", "3")
         Base(P("upload/A.db"), "3")
@@ -207,7 +207,7 @@ Public Class PocketSynchroTests
     End Sub
 
     <Fact>
-    Public Sub S8_WebSynchroRunsAndResultIsShown()
+    Public Sub WebSynchroRunsAndResultIsShown()
         File.WriteAllText(P("web.sh"), "#!/bin/sh" & vbLf & "echo ok > web.txt" & vbLf)
         Process.Start("chmod", "+x " & P("web.sh")).WaitForExit()
         Ini.SetCle("PARAM", "WEBSYNCHRO", "web.sh")
@@ -221,7 +221,7 @@ Public Class PocketSynchroTests
     End Sub
 
     <Fact>
-    Public Sub S9_NoDeviceAndNoIni()
+    Public Sub NoDeviceAndNoIni()
         File.WriteAllText(P("upload/A.db"), "a")
         Executer("upload", False)
         Assert.Equal("0", Ini.GetCle("RET", "ISDONE"))
