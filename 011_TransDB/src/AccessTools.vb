@@ -32,21 +32,17 @@ Public Class AccessTools
     End Sub
 
     Public Function GetTables() As DataTable
-        Dim tb As DataTable
         ' Restriction slot 3 is the table type, so only user tables are listed.
         Dim restrictions() As String = New String(3) {}
         restrictions(3) = "Table"
-        tb = Me.cnx.GetSchema("Tables", restrictions)
-        Return tb
+        Return Me.cnx.GetSchema("Tables", restrictions)
     End Function
 
     Public Function GetTableColumns(ByVal TBName As String) As DataTable
-        Dim tb As DataTable
         Dim restrictions() As String = New String(3) {}
         ' Slot 2 is the table name; other slots stay unrestricted.
         restrictions(2) = TBName
-        tb = Me.cnx.GetSchema("Columns", restrictions)
-        Return tb
+        Return Me.cnx.GetSchema("Columns", restrictions)
     End Function
 
     Public Function GetTableColumns2(ByVal TBName As String) As DataTable

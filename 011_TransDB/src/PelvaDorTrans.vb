@@ -602,7 +602,7 @@ Public Class PelvaDorTrans
         Dim dvskDBAdapt As SQLiteDataAdapter
         Dim restrictions(3) As String
         Dim SrcFName As String
-        Dim tgtTable As DataTable
+        Dim srcTable As DataTable
         Dim vdsk As DataSet
         Dim olecb As OleDbCommandBuilder
         Dim SQLText As String
@@ -650,9 +650,9 @@ Public Class PelvaDorTrans
                 End Try
                 dvsklDBcmd = Nothing
 
-                tgtTable = New DataTable(SrcFName)
+                srcTable = New DataTable(SrcFName)
                 dvskDBAdapt = New SQLiteDataAdapter("SELECT " & SQLSelect(SrcFName, "SQLITE") & " from [" & SrcFName & "]", sC)
-                dvskDBAdapt.Fill(tgtTable)
+                dvskDBAdapt.Fill(srcTable)
                 vdsk = New DataSet("Data")
                 dvsklDBdapt = New OleDbDataAdapter("SELECT " & SQLSelect(SrcFName, "ACCESS") & " from [" & SrcFName & "]", dC)
                 olecb = New OleDbCommandBuilder(dvsklDBdapt)
@@ -666,13 +666,13 @@ Public Class PelvaDorTrans
                     initDBColsElement(sC)
                     ' NUM is in the column list, so the source numbers are written explicitly into
                     ' the COUNTER column.
-                    tgtTable.Columns(0).AutoIncrement = True
-                    tgtTable.Columns(0).AutoIncrementSeed = 1
-                    tgtTable.Columns(0).AutoIncrementStep = 1
+                    srcTable.Columns(0).AutoIncrement = True
+                    srcTable.Columns(0).AutoIncrementSeed = 1
+                    srcTable.Columns(0).AutoIncrementStep = 1
 
                     ELEMENTSSQLelm = ""
 
-                    For j = 0 To tgtTable.Rows.Count - 1
+                    For j = 0 To srcTable.Rows.Count - 1
 
                         ' The template is rebuilt for every row because each Replace consumes its
                         ' $NAME$ placeholder. For example, the list "NUM,CODE" gives "INSERT INTO
@@ -680,42 +680,42 @@ Public Class PelvaDorTrans
                         ELEMENTSSQLelm = "INSERT INTO ELEMENTS ([" & lDBColsElment.Replace(",", "],[") & "]) VALUES ($" & lDBColsElment.Replace(",", "$,$") & "$)"
 
 
-                        For m = 0 To tgtTable.Columns.Count - 1
+                        For m = 0 To srcTable.Columns.Count - 1
 
                             ' This is the .NET type name of the filled column, such as "Int64",
                             ' "String" or "DateTime", upper-cased to match the cases below.
-                            tp = tgtTable.Columns(m).DataType.Name.ToUpper
+                            tp = srcTable.Columns(m).DataType.Name.ToUpper
                             Select Case tp
                                 Case "INT16", "INT32", "INT64"
 
                                     ' DBNull.ToString returns an empty string, so a NULL source
                                     ' value takes this branch's second path.
-                                    If Not tgtTable.Rows(j)(m).ToString = "" Then
+                                    If Not srcTable.Rows(j)(m).ToString = "" Then
                                         ' Integers are written without quotes. Doubling any single
                                         ' quote keeps the literal closed.
-                                        ELEMENTSSQLelm = ELEMENTSSQLelm.Replace("$" & tgtTable.Columns(m).ColumnName.ToUpper & "$", tgtTable.Rows(j)(m).ToString.Replace("'", "''"))
+                                        ELEMENTSSQLelm = ELEMENTSSQLelm.Replace("$" & srcTable.Columns(m).ColumnName.ToUpper & "$", srcTable.Rows(j)(m).ToString.Replace("'", "''"))
                                     Else
-                                        ELEMENTSSQLelm = ELEMENTSSQLelm.Replace("$" & tgtTable.Columns(m).ColumnName.ToUpper & "$", "")
+                                        ELEMENTSSQLelm = ELEMENTSSQLelm.Replace("$" & srcTable.Columns(m).ColumnName.ToUpper & "$", "")
                                     End If
 
                                 Case "DATE", "DATETIME", "TIME"
 
-                                    If Not tgtTable.Rows(j)(m).ToString = "" Then
+                                    If Not srcTable.Rows(j)(m).ToString = "" Then
                                         ' Dates are passed as quoted text through Jet's CDate. A
                                         ' missing date becomes NULL.
-                                        ELEMENTSSQLelm = ELEMENTSSQLelm.Replace("$" & tgtTable.Columns(m).ColumnName.ToUpper & "$", "cdate('" & tgtTable.Rows(j)(m).ToString.Replace("'", "''") & "')")
+                                        ELEMENTSSQLelm = ELEMENTSSQLelm.Replace("$" & srcTable.Columns(m).ColumnName.ToUpper & "$", "cdate('" & srcTable.Rows(j)(m).ToString.Replace("'", "''") & "')")
                                     Else
-                                        ELEMENTSSQLelm = ELEMENTSSQLelm.Replace("$" & tgtTable.Columns(m).ColumnName.ToUpper & "$", "NULL")
+                                        ELEMENTSSQLelm = ELEMENTSSQLelm.Replace("$" & srcTable.Columns(m).ColumnName.ToUpper & "$", "NULL")
                                     End If
 
                                 Case "STRING", "VARCHAR"
 
-                                    If Not tgtTable.Rows(j)(m).ToString = "" Then
+                                    If Not srcTable.Rows(j)(m).ToString = "" Then
                                         ' An empty or NULL string is written as '' (a zero-length
                                         ' string), not as NULL.
-                                        ELEMENTSSQLelm = ELEMENTSSQLelm.Replace("$" & tgtTable.Columns(m).ColumnName.ToUpper & "$", "'" & tgtTable.Rows(j)(m).ToString.Replace("'", "''") & "'")
+                                        ELEMENTSSQLelm = ELEMENTSSQLelm.Replace("$" & srcTable.Columns(m).ColumnName.ToUpper & "$", "'" & srcTable.Rows(j)(m).ToString.Replace("'", "''") & "'")
                                     Else
-                                        ELEMENTSSQLelm = ELEMENTSSQLelm.Replace("$" & tgtTable.Columns(m).ColumnName.ToUpper & "$", "''")
+                                        ELEMENTSSQLelm = ELEMENTSSQLelm.Replace("$" & srcTable.Columns(m).ColumnName.ToUpper & "$", "''")
                                     End If
                             End Select
 
@@ -738,9 +738,9 @@ Public Class PelvaDorTrans
                 Else
                     table = vdsk.Tables(0)
 
-                    For j = 0 To tgtTable.Rows.Count - 1
+                    For j = 0 To srcTable.Rows.Count - 1
 
-                        table.ImportRow(tgtTable.Rows(j))
+                        table.ImportRow(srcTable.Rows(j))
                         ' Same rule: the imported row must be marked Added, or Update ignores it.
                         table.Rows(table.Rows.Count - 1).SetAdded()
                     Next
@@ -757,7 +757,7 @@ Public Class PelvaDorTrans
 
                 End If
 
-                tgtTable = Nothing
+                srcTable = Nothing
                 table = Nothing
                 dvsklDBdapt = Nothing
                 dvskDBAdapt = Nothing
@@ -778,7 +778,7 @@ Public Class PelvaDorTrans
         Dim dvskDBAdapt As SQLiteDataAdapter
         Dim restrictions(3) As String
         Dim SrcFName As String
-        Dim tgtTable As DataTable
+        Dim srcTable As DataTable
         Dim vdsk As DataSet
         Dim olecb As Odbc.OdbcCommandBuilder
         Dim ELEMENTSSQLelm As String
@@ -809,9 +809,9 @@ Public Class PelvaDorTrans
 
             dvsklDBcmd = Nothing
 
-            tgtTable = New DataTable(SrcFName)
+            srcTable = New DataTable(SrcFName)
             dvskDBAdapt = New SQLiteDataAdapter("SELECT " & SQLSelect(SrcFName, "SQLITE") & " from [" & SrcFName & "]", sC)
-            dvskDBAdapt.Fill(tgtTable)
+            dvskDBAdapt.Fill(srcTable)
             vdsk = New DataSet("Data")
             dvsklDBdapt = New Odbc.OdbcDataAdapter("SELECT " & SQLSelect(SrcFName, "ACCESS") & " from [" & SrcFName & "]", dC)
             olecb = New Odbc.OdbcCommandBuilder(dvsklDBdapt)
@@ -828,15 +828,15 @@ Public Class PelvaDorTrans
                 table.Columns(0).AutoIncrement = True
                 table.Columns(0).AutoIncrementSeed = 1
                 table.Columns(0).AutoIncrementStep = 1
-                tgtTable.Columns(0).AutoIncrement = True
-                tgtTable.Columns(0).AutoIncrementSeed = 1
-                tgtTable.Columns(0).AutoIncrementStep = 1
+                srcTable.Columns(0).AutoIncrement = True
+                srcTable.Columns(0).AutoIncrementSeed = 1
+                srcTable.Columns(0).AutoIncrementStep = 1
 
                 ELEMENTSSQLelm = ""
 
-                For j = 0 To tgtTable.Rows.Count - 1
+                For j = 0 To srcTable.Rows.Count - 1
 
-                    table.ImportRow(tgtTable.Rows(j))
+                    table.ImportRow(srcTable.Rows(j))
                     table.Rows(table.Rows.Count - 1).SetAdded()
                 Next
 
@@ -844,8 +844,8 @@ Public Class PelvaDorTrans
             Else
                 table = vdsk.Tables(0)
 
-                For j = 0 To tgtTable.Rows.Count - 1
-                    table.ImportRow(tgtTable.Rows(j))
+                For j = 0 To srcTable.Rows.Count - 1
+                    table.ImportRow(srcTable.Rows(j))
 
                     table.Rows(table.Rows.Count - 1).SetAdded()
                 Next
@@ -861,7 +861,7 @@ Public Class PelvaDorTrans
                 DBtoMDBODBC = ex2.Message
             End Try
 
-            tgtTable = Nothing
+            srcTable = Nothing
             table = Nothing
         Next
         dtm = Nothing
@@ -999,7 +999,7 @@ Public Class PelvaDorTrans
 
                     ' Each column adds four fields: name, size, an empty slot and a type code. For
                     ' example "CODE,255,,S,". SQLite columns longer than 255 become "M".
-                    table_name = table_name & col.Name & "," & col.DefinedSize & ",," & IIf(ext = ".DB" And col.DefinedSize > 255, "M", FieldType2(col.Type)) & ","
+                    table_name = table_name & col.Name & "," & col.DefinedSize & ",," & IIf(ext = ".DB" And col.DefinedSize > DBTableStructure.VarcharToStringLimit, "M", FieldType2(col.Type)) & ","
 
                 Next
 
@@ -1104,13 +1104,13 @@ Public Class PelvaDorTrans
     ''' adDate, 135 adDBTimeStamp, 128 adBinary and 203 adLongVarWChar. Any other code returns
     ''' Nothing.
     ''' </summary>
-    Public Function FieldType2(ByVal tstring As Integer) As String
-        Select Case tstring
-            Case 202 : FieldType2 = "S"
-            Case 3 : FieldType2 = "I"
-            Case 5 : FieldType2 = "F"
-            Case 7, 135 : FieldType2 = "D"
-            Case 128, 203 : FieldType2 = "M"
+    Public Function FieldType2(ByVal tcode As Integer) As String
+        Select Case tcode
+            Case ADOX.DataTypeEnum.adVarWChar : FieldType2 = "S"
+            Case ADOX.DataTypeEnum.adInteger : FieldType2 = "I"
+            Case ADOX.DataTypeEnum.adDouble : FieldType2 = "F"
+            Case ADOX.DataTypeEnum.adDate, 135 : FieldType2 = "D"
+            Case 128, ADOX.DataTypeEnum.adLongVarWChar : FieldType2 = "M"
         End Select
     End Function
 

@@ -86,7 +86,7 @@ namespace ADOX
         private readonly List<Column> list = new List<Column>();
 
         /// Adds the column; type is the type of a column given by name, a Column keeps its own.
-        public void Append(Column k, DataTypeEnum type) { list.Add(k); }
+        public void Append(Column column, DataTypeEnum type) { list.Add(column); }
         public void Refresh() { }
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
     }

@@ -51,7 +51,7 @@ Public Class TransDBTests
         c.cDB.cnx.Close()
     End Sub
 
-    ' T1 : PocketTrans.exe src.db dst.mdb lit la source SQLite, recrée le fichier Access (ADOX) puis
+    ' PocketTrans.exe src.db dst.mdb lit la source SQLite, recrée le fichier Access (ADOX) puis
     ' s'arrête sur OleDb, absent sous Mono, avec son propre message : le processus attend sur ce message.
     <Fact>
     Public Sub PocketTransReachesTheAccessStep()
