@@ -225,12 +225,10 @@ Module PPCSynchro
             frm.InitProgressBar(1)
             frm.Text = "Synchronisation Web : le délai peut être très long, veuillez patienter!"
             frm.Show()
-            Dim proc As Process = Nothing
             Try
                 ' Blocks until the external program exits. Start errors are shown and then
                 ' ignored, so synchronisation continues.
-                proc = Process.Start(webSynchroApp)
-                proc.WaitForExit()
+                Process.Start(webSynchroApp).WaitForExit()
             Catch ex As Exception
                 MsgBox(ex.Message)
             End Try

@@ -333,7 +333,6 @@ Public Class PelvaDorTrans
         Dim t As String()
         Dim CreateCat As ADOX.Catalog
         Dim oTable As ADOX.Table
-        Dim TableName As String
 
         restrictions(0) = Nothing
         restrictions(1) = Nothing
@@ -376,11 +375,9 @@ Public Class PelvaDorTrans
         For i = 0 To UBound(t)
 
             If t(i) <> "" Then
-                TableName = t(i)
-
                 oTable = New ADOX.Table
                 oTable.ParentCatalog = CreateCat
-                oTable.Name = TableName
+                oTable.Name = t(i)
                 ' Each table is a link to the remote table, not a local copy.
                 oTable.Properties("Jet OLEDB:Create Link").Value = True
                 oTable.Properties("Jet OLEDB:Exclusive Link").Value = False
@@ -608,7 +605,6 @@ Public Class PelvaDorTrans
         Dim SQLText As String
         Dim ELEMENTSSQLelm As String
         Dim m As Integer
-        Dim tp As String
 
         DBtoMDB = True
         restrictions(0) = Nothing
@@ -684,8 +680,7 @@ Public Class PelvaDorTrans
 
                             ' This is the .NET type name of the filled column, such as "Int64",
                             ' "String" or "DateTime", upper-cased to match the cases below.
-                            tp = srcTable.Columns(m).DataType.Name.ToUpper
-                            Select Case tp
+                            Select Case srcTable.Columns(m).DataType.Name.ToUpper
                                 Case "INT16", "INT32", "INT64"
 
                                     ' DBNull.ToString returns an empty string, so a NULL source

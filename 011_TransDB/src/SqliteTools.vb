@@ -49,8 +49,7 @@ Public Class SqliteTools
         Dim tbs As New DBTableStructure(TBName)
         If dt IsNot Nothing Then
             For i As Integer = 0 To dt.Rows.Count - 1
-                Dim colname As String = dt.Rows(i).Item("COLUMN_NAME")
-                tbs.addColumn(colname, dt.Rows(i).Item("ORDINAL_POSITION"), UCase(dt.Rows(i).Item("DATA_TYPE")), Val(dt.Rows(i).Item("CHARACTER_MAXIMUM_LENGTH").ToString), dt.Rows(i).Item("IS_NULLABLE"), dt.Rows(i).Item("PRIMARY_KEY"))
+                tbs.addColumn(dt.Rows(i).Item("COLUMN_NAME"), dt.Rows(i).Item("ORDINAL_POSITION"), UCase(dt.Rows(i).Item("DATA_TYPE")), Val(dt.Rows(i).Item("CHARACTER_MAXIMUM_LENGTH").ToString), dt.Rows(i).Item("IS_NULLABLE"), dt.Rows(i).Item("PRIMARY_KEY"))
             Next
             res = tbs
         End If
