@@ -225,12 +225,10 @@ Module PPCSynchro
             frm.InitProgressBar(1)
             frm.Text = "Synchronisation Web : le délai peut être très long, veuillez patienter!"
             frm.Show()
-            Dim proc As Process = Nothing
             Try
                 ' Blocks until the external program exits. Start errors are shown and then
                 ' ignored, so synchronisation continues.
-                proc = Process.Start(webSynchroApp)
-                proc.WaitForExit()
+                Process.Start(webSynchroApp).WaitForExit()
             Catch ex As Exception
                 MsgBox(ex.Message)
             End Try
@@ -573,9 +571,7 @@ Module PPCSynchro
 
             Select Case sortieType
                 Case "listbox"
-                    Dim locLb As ListBox = Sortie
-                    locLb.Items.Clear()
-                    Sortie = locLb
+                    CType(Sortie, ListBox).Items.Clear()
             End Select
 
             'On synchronise le ppcsys.db
