@@ -1,6 +1,5 @@
 Imports Managed.Adb
 Imports System.IO
-Imports TELBEVAN
 Imports System.Threading
 
 
@@ -627,7 +626,7 @@ Module Module1
             If File.Exists(src) Then
                 If File.Exists(dst) Then
                     Thread.Sleep(1000)
-                    dst = dst.Substring(0, dst.LastIndexOf(".db")) & "_" & TELBEVAN.Unic.GetUnicName6 & ".db"
+                    dst = dst.Substring(0, dst.LastIndexOf(".db")) & "_" & VBNorvato.Unic.GetUnicName6 & ".db"
                 End If
                 File.Copy(src, dst)
 

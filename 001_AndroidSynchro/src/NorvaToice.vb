@@ -1,4 +1,3 @@
-Imports CARA
 Imports System.Text
 Imports Newtonsoft.Json
 Imports Managed.Adb
