@@ -2,7 +2,7 @@ Imports VBNorvato
 
 ' AndroidSynchro.exe copié dans un dossier temporaire (app\), l'appareil Android est le dossier dev\
 ' servi par le remplaçant d'adb (stubs/adb). Chaque théorie passe par les commandes adb shell
-' (ADBSHELL=1) et par la bibliothèque Managed.Adb (ADBSHELL=0 : job A8). Fenêtres pilotées par xdotool.
+' (ADBSHELL=1) et par la bibliothèque Managed.Adb (ADBSHELL=0). Fenêtres pilotées par xdotool.
 Public Class AndroidSynchroTests
     Implements IDisposable
 
@@ -67,9 +67,9 @@ Public Class AndroidSynchroTests
         End Using
     End Function
 
-    ' A1 : retour\ copié dans download\M1\ (renommé si une copie existe), photos dans photosDownload\, effacés de l'appareil
+    ' retour\ copié dans download\M1\ (renommé si une copie existe), photos dans photosDownload\, effacés de l'appareil
     <Theory, InlineData("1"), InlineData("0")>
-    Public Sub A1_Download(ByVal shell As String)
+    Public Sub Download(ByVal shell As String)
         Put(R("retour/T1.db"), "neuf")
         Put(R("photos/T1/p.png"))
         Put(A("download/M1/T1.db"), "ancien")
@@ -82,9 +82,9 @@ Public Class AndroidSynchroTests
         Assert.False(Directory.Exists(R("photos/T1")))
     End Sub
 
-    ' A2 : upload\*.db et upload\M1\*.db envoyés dans BDD/ (nom avec espace compris), puis effacés du PC
+    ' upload\*.db et upload\M1\*.db envoyés dans BDD/ (nom avec espace compris), puis effacés du PC
     <Theory, InlineData("1"), InlineData("0")>
-    Public Sub A2_Upload(ByVal shell As String)
+    Public Sub Upload(ByVal shell As String)
         Put(A("upload/a b.db"))
         Put(A("upload/M1/b.db"))
         Run(shell, "upload")
@@ -94,7 +94,7 @@ Public Class AndroidSynchroTests
     End Sub
 
     <Theory, InlineData("1"), InlineData("0")>
-    Public Sub A3_Both(ByVal shell As String)
+    Public Sub Both(ByVal shell As String)
         Put(R("retour/T2.db"))
         Put(A("upload/a.db"))
         Run(shell, "both")
@@ -103,9 +103,9 @@ Public Class AndroidSynchroTests
         Assert.Equal("-1", Lire("RET", "ISDONE"))
     End Sub
 
-    ' A4 : modelsr\ et modelsm\ recopiés à l'identique, ppcsysm.db et ppcsysr.db envoyés
+    ' modelsr\ et modelsm\ recopiés à l'identique, ppcsysm.db et ppcsysr.db envoyés
     <Theory, InlineData("1"), InlineData("0")>
-    Public Sub A4_Modeles(ByVal shell As String)
+    Public Sub Modeles(ByVal shell As String)
         Put(R("modelsr/ancien.db"))
         Put(A("modelsr/m.db"))
         Put(A("modelsm/n.db"))
@@ -117,10 +117,10 @@ Public Class AndroidSynchroTests
         Assert.Equal({"ppcsysm.db", "ppcsysr.db"}, Directory.GetFiles(R("ppcsys")).Select(AddressOf Path.GetFileName).OrderBy(Function(f) f))
     End Sub
 
-    ' A5 : FrmMaintenance, T1.db choisi dans les bases de retour puis supprimé avec son dossier photos ;
+    ' FrmMaintenance, T1.db choisi dans les bases de retour puis supprimé avec son dossier photos ;
     ' puis T2.db, dont les photos restent car T2.db est encore dans BDD/
     <Theory, InlineData("1"), InlineData("0")>
-    Public Sub A5_Maintenance(ByVal shell As String)
+    Public Sub Maintenance(ByVal shell As String)
         Put(R("retour/T1.db"))
         Put(R("retour/T2.db"))
         Put(R("BDD/T2.db"))
@@ -133,9 +133,9 @@ Public Class AndroidSynchroTests
         Assert.True(File.Exists(R("photos/T2/p.png")))
     End Sub
 
-    ' A6 : permanent / nonpermanent réécrivent [SYNCHRO] sans toucher à l'appareil
+    ' permanent / nonpermanent réécrivent [SYNCHRO] sans toucher à l'appareil
     <Fact>
-    Public Sub A6_Permanent()
+    Public Sub Permanent()
         Put(R("retour/T1.db"))
         Run("1", "permanent")
         Assert.Equal("both|-1", Lire("SYNCHRO", "type") & "|" & Lire("SYNCHRO", "synchro"))
@@ -145,9 +145,9 @@ Public Class AndroidSynchroTests
         Assert.False(Directory.Exists(A("download")))
     End Sub
 
-    ' A7 : auto prend le mode dans ppcsync.ini ; WEBSYNCHRO lancé avant l'envoi et attendu
+    ' auto prend le mode dans ppcsync.ini ; WEBSYNCHRO lancé avant l'envoi et attendu
     <Fact>
-    Public Sub A7_AutoWebSynchro()
+    Public Sub AutoWebSynchro()
         Dim ini As New INIFile(A("ppcsync.ini"))
         ini.SetCle("SYNCHRO", "type", "upload")
         ini.SetCle("PARAM", "WEBSYNCHRO", "web.sh")
@@ -159,9 +159,9 @@ Public Class AndroidSynchroTests
         Assert.True(File.Exists(R("BDD/a.db")))
     End Sub
 
-    ' A9 : sans config.ini sur l'appareil, sans appareil : message du code, ISDONE=0 ; sans ppcsync.ini : fin muette
+    ' sans config.ini sur l'appareil, sans appareil : message du code, ISDONE=0 ; sans ppcsync.ini : fin muette
     <Theory, InlineData("1"), InlineData("0")>
-    Public Sub A9_Erreurs(ByVal shell As String)
+    Public Sub Erreurs(ByVal shell As String)
         File.Delete(Path.Combine(dev, "sdcard/Cara/config.ini"))
         Run(shell, "upload", "c OK 10 10")
         Assert.Contains("fichier config introuvable", Log())
