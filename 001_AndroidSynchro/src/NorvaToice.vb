@@ -303,7 +303,6 @@ Public Class NorvaToice
         If Not isConnected() Then
             Return _initialized
         End If
-        Dim fs As FileSystem = adbDevice.FileSystem
         Dim fsPathConfig As String, dosPathConfig As String
         Dim sync As SyncService = adbDevice.SyncService
         Try
@@ -321,13 +320,13 @@ Public Class NorvaToice
             Dim result As SyncResult
             result = sync.PullFile(fsPathConfig, dosPathConfig, New NullSyncProgressMonitor)
             If result.Code = 0 And IO.File.Exists(dosPathConfig) Then
-                Dim aa As ClsAndroidConfig = JsonConvert.DeserializeObject(Of ClsAndroidConfig)(IO.File.ReadAllText(dosPathConfig))
-                remotePath = aa.DATADIR & cSepPathRemote
+                Dim conf As ClsAndroidConfig = JsonConvert.DeserializeObject(Of ClsAndroidConfig)(IO.File.ReadAllText(dosPathConfig))
+                remotePath = conf.DATADIR & cSepPathRemote
                 If isLegacyMode Then
                     remotePath = remotePath.Replace("/emulated/0/", "/emulated/legacy/")
                 End If
-                _mobileID = aa.MOBILEID
-                aa = Nothing
+                _mobileID = conf.MOBILEID
+                conf = Nothing
                 IO.File.Delete(dosPathConfig)
             Else
                 lastError = "NorvaToice init - récupération de config.ini impossible " & result.Message
@@ -426,11 +425,11 @@ Public Class NorvaToice
             End If
             If modeShell Then
                 Dim rep As String = shellADBDirect("shell ls " & """" & fsFolder & """")
-                Dim tmp() As String = rep.Split(vbCrLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-                If tmp.Length > 0 Then
-                    If tmp(0) <> "" Then
-                        For i As Integer = 0 To tmp.Length - 1
-                            liste.Add(tmp(i))
+                Dim lignes() As String = rep.Split(vbCrLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+                If lignes.Length > 0 Then
+                    If lignes(0) <> "" Then
+                        For i As Integer = 0 To lignes.Length - 1
+                            liste.Add(lignes(i))
                         Next
                     End If
                 End If
@@ -478,7 +477,6 @@ Public Class NorvaToice
         Dim dosPath As String = dosFolder & filename
 
         Try
-            Dim fs As FileSystem = adbDevice.FileSystem
             If Not adbFileExists("""" & fsPath & """") Then
                 lastError = "copyFile_RemoteToPC - error " & fsPath & " introuvable"
                 Throw New SystemException("copyFile_RemoteToPC - error " & fsPath & " introuvable")
@@ -620,7 +618,6 @@ Public Class NorvaToice
 
             Try
                 Dim modifName As String = folderName.Replace(" ", ".")
-                Dim fs As FileSystem = adbDevice.FileSystem
                 If Not adbFileExists("""" & fsFolderSource & modifName & "/""") Then
                     lastError = "copyFolder_RemoteToPC - error " & fsFolderSource & modifName & " introuvable"
                     Throw New SystemException("copyFolder_RemoteToPC - error " & fsFolderSource & modifName & " introuvable")
@@ -654,13 +651,13 @@ Public Class NorvaToice
 
                 Else
 
-                    Dim st2 As SyncService
+                    Dim sync As SyncService
                     Dim fe As FileEntry
                     '# cas deux : on récupère un répertoire de folder et on le bascule dans la racine
                     fe = adbDevice.FileListingService.FindFileEntry(fsFolderSource & modifName)
-                    st2 = adbDevice.SyncService
-                    Dim ress() As FileEntry = {fe}
-                    Dim result As SyncResult = st2.Pull(ress.AsEnumerable(), dosFolderDest, New NullSyncProgressMonitor)
+                    sync = adbDevice.SyncService
+                    Dim entries() As FileEntry = {fe}
+                    Dim result As SyncResult = sync.Pull(entries, dosFolderDest, New NullSyncProgressMonitor)
                     If result.Code <> 0 Then
                         lastError = "copyFolder_RemoteToPC - error " & fsFolderSource & folderName & " vers " & dosFolderDest & " : " & result.Message
                         Throw New SystemException("copyFolder_RemoteToPC - error " & fsFolderSource & folderName & " vers " & dosFolderDest & " : " & result.Message)
@@ -690,7 +687,6 @@ Public Class NorvaToice
             End If
             Try
                 Dim modifName As String = folderName.Replace(" ", ".")
-                Dim fs As FileSystem = adbDevice.FileSystem
                 If Not adbFileExists("""" & fsFolderSource & modifName & "/""") Then
                     Return False
                 Else
@@ -766,8 +762,7 @@ Public Class NorvaToice
     End Function
 
     Private Function adbDeleteFile(ByVal fPath As String) As Boolean
-        Dim directPath As String = fPath
-        Dim rep As String = shellADBDirect("shell rm -f """ & directPath & """")
+        Dim rep As String = shellADBDirect("shell rm -f """ & fPath & """")
         If rep.Length > 0 Then
             Return False
         Else
@@ -776,8 +771,7 @@ Public Class NorvaToice
     End Function
 
     Private Function adbDeleteFolder(ByVal fPath As String) As Boolean
-        Dim directPath As String = fPath
-        Dim rep As String = shellADBDirect("shell rm -r """ & directPath & """")
+        Dim rep As String = shellADBDirect("shell rm -r """ & fPath & """")
         If rep.Length > 0 Then
             Return False
         Else
@@ -795,7 +789,6 @@ Public Class NorvaToice
             End If
 
             Try
-                Dim fs As FileSystem = adbDevice.FileSystem
                 If adbFileExists("""" & fsFolderSource & fileName & """") Then
                     If modeShell Then
                         Dim rep As String = shellADBDirect("shell rm -f """ & fsFolderSource.Replace(" ", "\ ") & fileName.Replace(" ", "\ ") & """")
