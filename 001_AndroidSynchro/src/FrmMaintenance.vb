@@ -45,19 +45,19 @@ Public Class FrmMaintenance
     '<summary> Click du bouton SUPPRIMER - demande de suppression des bases présentes dans le répertoire de données </summary>
     Private Sub PCB_DelEnCours_Click(sender As Object, e As EventArgs) Handles PCB_DelEnCours.Click
         If LBX_EnCours.SelectedIndex > -1 Then
-            Dim res As Integer
+            Dim i As Integer
             Dim bRes As Boolean = False
             If MsgBox("Confirmez-vous la suppression?", vbOKCancel) = MsgBoxResult.Ok Then
                 ' SelectedItems stays unchanged during the loop because the list is only reloaded
                 ' after it.
-                For res = 0 To LBX_EnCours.SelectedItems.Count - 1
+                For i = 0 To LBX_EnCours.SelectedItems.Count - 1
                     'Supprimer les fichiers sélectionnés
-                    If PPC.deleteFile(LBX_EnCours.SelectedItems(res), NorvaToice.RemoteFolderEnum.DATA) Then
+                    If PPC.deleteFile(LBX_EnCours.SelectedItems(i), NorvaToice.RemoteFolderEnum.DATA) Then
                         ' The photo folder is the file name without ".db", e.g. "T12.db" gives
                         ' "T12"; it is removed only when no file of that name remains in the
                         ' return folder.
-                        If (Not (PPC.isFileExist(LBX_EnCours.SelectedItems(res), NorvaToice.RemoteFolderEnum.RETOUR)) AndAlso PPC.isFolderExist(LBX_EnCours.SelectedItems(res).replace(".db", ""), NorvaToice.RemoteFolderEnum.PHOTOS)) Then
-                            PPC.deleteFolder(LBX_EnCours.SelectedItems(res).replace(".db", ""), NorvaToice.RemoteFolderEnum.PHOTOS)
+                        If (Not (PPC.isFileExist(LBX_EnCours.SelectedItems(i), NorvaToice.RemoteFolderEnum.RETOUR)) AndAlso PPC.isFolderExist(LBX_EnCours.SelectedItems(i).replace(".db", ""), NorvaToice.RemoteFolderEnum.PHOTOS)) Then
+                            PPC.deleteFolder(LBX_EnCours.SelectedItems(i).replace(".db", ""), NorvaToice.RemoteFolderEnum.PHOTOS)
                         End If
                         ' Set when at least one file was deleted; failures on other files are not
                         ' reported.
@@ -97,16 +97,16 @@ Public Class FrmMaintenance
     '<summary> Click du bouton SUPPRIMER - demande de suppression des bases présentes dans le répertoire de retour </summary>
     Private Sub PCB_DelRetour_Click(sender As Object, e As EventArgs) Handles PCB_DelRetour.Click
         If LBX_Retour.SelectedIndex > -1 Then
-            Dim res As Integer
+            Dim i As Integer
             Dim bRes As Boolean = False
             If MsgBox("Confirmez-vous la suppression?", vbOKCancel) = MsgBoxResult.Ok Then
-                For res = 0 To LBX_Retour.SelectedItems.Count - 1
+                For i = 0 To LBX_Retour.SelectedItems.Count - 1
                     'Supprimer les fichiers sélectionnés
-                    If PPC.deleteFile(LBX_Retour.SelectedItems(res), NorvaToice.RemoteFolderEnum.RETOUR) Then
+                    If PPC.deleteFile(LBX_Retour.SelectedItems(i), NorvaToice.RemoteFolderEnum.RETOUR) Then
                         ' Same rule as for current databases, with the data folder as the
                         ' remaining copy.
-                        If (Not (PPC.isFileExist(LBX_Retour.SelectedItems(res), NorvaToice.RemoteFolderEnum.DATA)) AndAlso PPC.isFolderExist(LBX_Retour.SelectedItems(res).replace(".db", ""), NorvaToice.RemoteFolderEnum.PHOTOS)) Then
-                            PPC.deleteFolder(LBX_Retour.SelectedItems(res).replace(".db", ""), NorvaToice.RemoteFolderEnum.PHOTOS)
+                        If (Not (PPC.isFileExist(LBX_Retour.SelectedItems(i), NorvaToice.RemoteFolderEnum.DATA)) AndAlso PPC.isFolderExist(LBX_Retour.SelectedItems(i).replace(".db", ""), NorvaToice.RemoteFolderEnum.PHOTOS)) Then
+                            PPC.deleteFolder(LBX_Retour.SelectedItems(i).replace(".db", ""), NorvaToice.RemoteFolderEnum.PHOTOS)
                         End If
                         bRes = True
                     End If

@@ -253,36 +253,36 @@ Module Module1
         End If
 
         'Envoi des modèles modelsr
-        Dim fileListR0 As String()
+        Dim fileListModelsR As String()
         Dim k As Integer
         ' The remote models folder is not cleared on this path before pushing.
         If (System.IO.Directory.Exists(appPath & cModelsR)) Then
-            fileListR0 = Directory.GetFiles(appPath & cModelsR, "*.db", SearchOption.TopDirectoryOnly)
-            For k = 0 To fileListR0.Length - 1
-                Console.Out.WriteLine("push " & Chr(34) & fileListR0(k).Replace("\", "/") & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemoteModelsR.Replace("\", "/") & Chr(34))
-                adb_cmd("push", Chr(34) & fileListR0(k).Replace("\", "/") & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemoteModelsR.Replace("\", "/") & Chr(34))
+            fileListModelsR = Directory.GetFiles(appPath & cModelsR, "*.db", SearchOption.TopDirectoryOnly)
+            For k = 0 To fileListModelsR.Length - 1
+                Console.Out.WriteLine("push " & Chr(34) & fileListModelsR(k).Replace("\", "/") & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemoteModelsR.Replace("\", "/") & Chr(34))
+                adb_cmd("push", Chr(34) & fileListModelsR(k).Replace("\", "/") & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemoteModelsR.Replace("\", "/") & Chr(34))
             Next
         End If
 
         'Envoi des modèles modelsm
         If (System.IO.Directory.Exists(appPath & cModelsM)) Then
-            Dim fileListR1 As String()
+            Dim fileListModelsM As String()
             Dim l As Integer
-            fileListR1 = Directory.GetFiles(appPath & cModelsM, "*.db", SearchOption.TopDirectoryOnly)
-            For l = 0 To fileListR1.Length - 1
-                Console.Out.WriteLine("push " & Chr(34) & fileListR1(l).Replace("\", "/") & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemoteModelsM.Replace("\", "/") & Chr(34))
-                adb_cmd("push", Chr(34) & fileListR1(l).Replace("\", "/") & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemoteModelsM.Replace("\", "/") & Chr(34))
+            fileListModelsM = Directory.GetFiles(appPath & cModelsM, "*.db", SearchOption.TopDirectoryOnly)
+            For l = 0 To fileListModelsM.Length - 1
+                Console.Out.WriteLine("push " & Chr(34) & fileListModelsM(l).Replace("\", "/") & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemoteModelsM.Replace("\", "/") & Chr(34))
+                adb_cmd("push", Chr(34) & fileListModelsM(l).Replace("\", "/") & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemoteModelsM.Replace("\", "/") & Chr(34))
             Next
         End If
 
         'Envoi du fichier ppcsysm.db
         If (System.IO.File.Exists(appPath & cPpcsysM)) Then
-            Console.Out.WriteLine("push " & Chr(34) & appPath.Replace("\", "/") & "ppcsysm.db" & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemotePpcsysFolder.Replace("\", "/") & Chr(34))
-            adb_cmd("push", Chr(34) & appPath.Replace("\", "/") & "ppcsysm.db" & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemotePpcsysFolder.Replace("\", "/") & Chr(34))
+            Console.Out.WriteLine("push " & Chr(34) & appPath.Replace("\", "/") & cPpcsysM & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemotePpcsysFolder.Replace("\", "/") & Chr(34))
+            adb_cmd("push", Chr(34) & appPath.Replace("\", "/") & cPpcsysM & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemotePpcsysFolder.Replace("\", "/") & Chr(34))
         End If
         If (System.IO.File.Exists(appPath & cPpcsysR)) Then
-            Console.Out.WriteLine("push " & Chr(34) & appPath.Replace("\", "/") & "ppcsysr.db" & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemotePpcsysFolder.Replace("\", "/") & Chr(34))
-            adb_cmd("push", Chr(34) & appPath.Replace("\", "/") & "ppcsysr.db" & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemotePpcsysFolder.Replace("\", "/") & Chr(34))
+            Console.Out.WriteLine("push " & Chr(34) & appPath.Replace("\", "/") & cPpcsysR & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemotePpcsysFolder.Replace("\", "/") & Chr(34))
+            adb_cmd("push", Chr(34) & appPath.Replace("\", "/") & cPpcsysR & Chr(34) & " " & Chr(34) & "/" & remoteDataPath & cRemotePpcsysFolder.Replace("\", "/") & Chr(34))
         End If
     End Sub
 
@@ -473,8 +473,7 @@ Module Module1
             For Each kp In devices(0).Properties
                 logme(String.Format("Propriétés du périphérique : {0} Key {1} : {2}", devices(0).SerialNumber, kp.Key, kp.Value))
             Next
-            Dim map As Dictionary(Of String, String) = devices(0).EnvironmentVariables
-            For Each item In map
+            For Each item In devices(0).EnvironmentVariables
                 logme(String.Format("Environnement variables du périphérique : {0} Key {1} : {2}", devices(0).SerialNumber, item.Key, item.Value))
             Next
 
@@ -605,9 +604,8 @@ Module Module1
     ''' </summary>
     Private Function adb_cmd(ByVal cmd, ByVal prm) As String
         Dim iReturn As String
-        Dim adbMode As String = ""
-        Dim cpt As New ProcessThreading(adbExe, cmd & " " & prm & adbMode)
-        System.IO.File.WriteAllText(myApp.appDir & myApp.appLogFile, adbExe & " " & cmd & " " & prm & adbMode)
+        Dim cpt As New ProcessThreading(adbExe, cmd & " " & prm)
+        System.IO.File.WriteAllText(myApp.appDir & myApp.appLogFile, adbExe & " " & cmd & " " & prm)
         If cpt.launch(3000) Then
             iReturn = cpt.pid.ToString
         Else
@@ -655,19 +653,19 @@ Module Module1
     ''' The wait form is shown only on the very first call.
     ''' </summary>
     Private Function initDevice() As Boolean
-        Dim ia As Boolean
+        Dim ok As Boolean
         If myDevice Is Nothing Then
             If firstTimeInit Then PatienceMsg("Connexion au périphérique. Veuillez patienter...", 1)
             myDevice = New NorvaToice(appPath, adbExe, False)
-            ia = myDevice.init()
+            ok = myDevice.init()
             If firstTimeInit Then fPatience.closeMe()
         Else
             If firstTimeInit Then PatienceMsg("Connexion au périphérique. Veuillez patienter...", 1)
-            ia = myDevice.isInitialized
+            ok = myDevice.isInitialized
             If firstTimeInit Then fPatience.closeMe()
         End If
         firstTimeInit = False
-        Return ia
+        Return ok
     End Function
 
     ''' <summary>
@@ -679,35 +677,35 @@ Module Module1
         If Not initDevice() Then Return False
 
         PatienceMsg("Récupération de la liste des fichiers à récupérer du périphérique.", 1)
-        Dim lf As List(Of String) = myDevice.getRemoteFolderListFiles(NorvaToice.RemoteFolderEnum.RETOUR)
+        Dim files As List(Of String) = myDevice.getRemoteFolderListFiles(NorvaToice.RemoteFolderEnum.RETOUR)
         fPatience.closeMe()
         ' Empty names are removed walking backwards, so RemoveAt does not shift indices still to
         ' be visited.
-        For i As Integer = lf.Count - 1 To 0 Step -1
-            If lf(i).Length <= 0 Then lf.RemoveAt(i)
+        For i As Integer = files.Count - 1 To 0 Step -1
+            If files(i).Length <= 0 Then files.RemoveAt(i)
         Next
 
-        PatienceMsg("Nombre de fichier à récupérer : " & lf.Count, lf.Count)
-        For i As Integer = 0 To lf.Count - 1
+        PatienceMsg("Nombre de fichier à récupérer : " & files.Count, files.Count)
+        For i As Integer = 0 To files.Count - 1
             Dim tourid As String
-            tourid = myDevice.copyFile_RemoteToPC(lf(i), NorvaToice.RemoteFolderEnum.RETOUR, NorvaToice.LocalFolderEnum.DOWNLOAD)
+            tourid = myDevice.copyFile_RemoteToPC(files(i), NorvaToice.RemoteFolderEnum.RETOUR, NorvaToice.LocalFolderEnum.DOWNLOAD)
             If tourid <> "" Then
-                If myDevice.isFolderExist(lf(i).Replace(".db", ""), NorvaToice.RemoteFolderEnum.PHOTOS) Then
+                If myDevice.isFolderExist(files(i).Replace(".db", ""), NorvaToice.RemoteFolderEnum.PHOTOS) Then
                     ' Photos are stored under the local name returned by the copy, which may
                     ' differ from the remote name.
-                    If myDevice.copyFolder_RemoteToPC(lf(i).Replace(".db", ""), NorvaToice.RemoteFolderEnum.PHOTOS, NorvaToice.LocalFolderEnum.PHOTOS, tourid.Replace(".db", "")) Then
-                        myDevice.deleteFolder(lf(i).Replace(".db", ""), NorvaToice.RemoteFolderEnum.PHOTOS)
-                        myDevice.deleteFile(lf(i), NorvaToice.RemoteFolderEnum.RETOUR)
+                    If myDevice.copyFolder_RemoteToPC(files(i).Replace(".db", ""), NorvaToice.RemoteFolderEnum.PHOTOS, NorvaToice.LocalFolderEnum.PHOTOS, tourid.Replace(".db", "")) Then
+                        myDevice.deleteFolder(files(i).Replace(".db", ""), NorvaToice.RemoteFolderEnum.PHOTOS)
+                        myDevice.deleteFile(files(i), NorvaToice.RemoteFolderEnum.RETOUR)
                     End If
                 Else
-                    myDevice.deleteFile(lf(i), NorvaToice.RemoteFolderEnum.RETOUR)
+                    myDevice.deleteFile(files(i), NorvaToice.RemoteFolderEnum.RETOUR)
                 End If
             Else
                 Return False
             End If
             fPatience.SetProgressBarValue(i + 1)
         Next
-        fPatience.setMsg(lf.Count & " fichiers récupérés")
+        fPatience.setMsg(files.Count & " fichiers récupérés")
         fPatience.closeMe()
         Return True
     End Function
