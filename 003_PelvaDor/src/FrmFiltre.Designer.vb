@@ -25,7 +25,7 @@ Partial Class FrmFiltre
     Friend WithEvents MNU_Filtre As System.Windows.Forms.MainMenu
     Friend WithEvents PIC_SetLocal As System.Windows.Forms.PictureBox
     Friend WithEvents CHK_NonVu As System.Windows.Forms.CheckBox
-    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents LBL_Element As System.Windows.Forms.Label
     Friend WithEvents CHK_vu As System.Windows.Forms.CheckBox
     Friend WithEvents PCB_OK As System.Windows.Forms.Button
     Friend WithEvents PCB_Cancel As System.Windows.Forms.Button
@@ -54,7 +54,7 @@ Partial Class FrmFiltre
         Me.MNU_Filtre = New System.Windows.Forms.MainMenu
         Me.PIC_SetLocal = New System.Windows.Forms.PictureBox
         Me.CHK_NonVu = New System.Windows.Forms.CheckBox
-        Me.Label1 = New System.Windows.Forms.Label
+        Me.LBL_Element = New System.Windows.Forms.Label
         Me.CHK_vu = New System.Windows.Forms.CheckBox
         Me.PCB_OK = New System.Windows.Forms.Button
         Me.PCB_Cancel = New System.Windows.Forms.Button
@@ -195,13 +195,13 @@ Partial Class FrmFiltre
         Me.CHK_NonVu.TabIndex = 19
         Me.CHK_NonVu.Text = "Non vu"
         '
-        'Label1
+        'LBL_Element
         '
-        Me.Label1.Font = New System.Drawing.Font("Tahoma", 10.0!, System.Drawing.FontStyle.Bold)
-        Me.Label1.Location = New System.Drawing.Point(9, 28)
-        Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(64, 20)
-        Me.Label1.Text = "Elément :"
+        Me.LBL_Element.Font = New System.Drawing.Font("Tahoma", 10.0!, System.Drawing.FontStyle.Bold)
+        Me.LBL_Element.Location = New System.Drawing.Point(9, 28)
+        Me.LBL_Element.Name = "LBL_Element"
+        Me.LBL_Element.Size = New System.Drawing.Size(64, 20)
+        Me.LBL_Element.Text = "Elément :"
         '
         'CHK_vu
         '
@@ -247,7 +247,7 @@ Partial Class FrmFiltre
         Me.Controls.Add(Me.PCB_OK)
         Me.Controls.Add(Me.PCB_Cancel)
         Me.Controls.Add(Me.CHK_vu)
-        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.LBL_Element)
         Me.Controls.Add(Me.CHK_NonVu)
         Me.Controls.Add(Me.PIC_SetLocal)
         Me.Controls.Add(Me.LBL_Lieu)

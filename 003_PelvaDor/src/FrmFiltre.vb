@@ -91,7 +91,7 @@ Public Class FrmFiltre
             resizeControl(LBL_Zone)
             resizeControl(LBL_Lieu)
 
-            resizeControl(Label1)
+            resizeControl(LBL_Element)
 
             resizeControl(CBX_Famille)
             resizeControl(CBX_Type)
@@ -157,7 +157,7 @@ Public Class FrmFiltre
 
             CBX_Site.Items.Clear()
             ' The blank first entry means "no site". Selecting index 0 clears the lower levels,
-            ' and getFiltre2 only filters on an index above 0.
+            ' and getFiltreSelection only filters on an index above 0.
             CBX_Site.Items.Add("")
 
             CBX_Famille.Items.Clear()
@@ -289,7 +289,7 @@ Public Class FrmFiltre
     ''' item is ignored. TYPE is considered only when a family is selected. Quotes are doubled, so
     ''' O'Neil becomes 'O''Neil'.
     ''' </summary>
-    Function getFiltre2() As String
+    Function getFiltreSelection() As String
         Dim valideFiltre As String = ""
 
         'verifie si une famille de type est renseigné
@@ -564,7 +564,7 @@ Public Class FrmFiltre
 
             ' on retire tout les types qui ne sont pas issus de la famille 
             CBX_Type.Items.Clear()
-            ' The blank first entry means "no type", consistent with getFiltre2 testing
+            ' The blank first entry means "no type", consistent with getFiltreSelection testing
             ' SelectedIndex > 0.
             CBX_Type.Items.Add("")
 

@@ -429,7 +429,7 @@ Partial Public Class FrmMain
     ''' <summary>
     ''' Rafraichir l'affichage après filtre
     ''' </summary>
-    Private Sub rafraichirApresFiltre2(Optional ByVal move As Integer = 0)
+    Private Sub rafraichirApresFiltre(Optional ByVal move As Integer = 0)
 
 
         ' Handles only moves 0 and -2. It applies neither the TOUREFF B exclusion nor VALID,

@@ -36,14 +36,14 @@ Partial Class FrmMain
         Me.IMNU_Options = New System.Windows.Forms.MenuItem
         Me.IMNU_LocalDefaut = New System.Windows.Forms.MenuItem
         Me.MNUI_DateAlarmes = New System.Windows.Forms.MenuItem
-        Me.MenuItem1 = New System.Windows.Forms.MenuItem
+        Me.IMNU_Actions = New System.Windows.Forms.MenuItem
         Me.IMNU_NextNoValid = New System.Windows.Forms.MenuItem
         Me.IMNU_PrevValid = New System.Windows.Forms.MenuItem
         Me.MenuItem4 = New System.Windows.Forms.MenuItem
         Me.IMNU_Stats = New System.Windows.Forms.MenuItem
         Me.MNU_Mode = New System.Windows.Forms.MenuItem
         Me.MNU_BigButton = New System.Windows.Forms.MenuItem
-        Me.MenuItem5 = New System.Windows.Forms.MenuItem
+        Me.MNU_Affectation = New System.Windows.Forms.MenuItem
         Me.IMGL_Recherche = New System.Windows.Forms.ImageList
         Me.IMGL_Filtre = New System.Windows.Forms.ImageList
         Me.KBD_Main = New Microsoft.WindowsCE.Forms.InputPanel
@@ -57,8 +57,8 @@ Partial Class FrmMain
         Me.PCB_Filtre = New System.Windows.Forms.Button
         Me.PCB_Recherche = New System.Windows.Forms.Button
         Me.PCB_Document = New System.Windows.Forms.Button
-        Me.WebBrowser1 = New System.Windows.Forms.WebBrowser
-        Me.Button1 = New System.Windows.Forms.Button
+        Me.WEB_Document = New System.Windows.Forms.WebBrowser
+        Me.PCB_Signature = New System.Windows.Forms.Button
         Me.MsgBox_Panel = New System.Windows.Forms.Panel
         Me.MsgBox_Titre = New System.Windows.Forms.Label
         Me.MsgBox_Text = New System.Windows.Forms.TextBox
@@ -252,7 +252,7 @@ Partial Class FrmMain
         '
         Me.MNU_main.MenuItems.Add(Me.IMNU_Fichier)
         Me.MNU_main.MenuItems.Add(Me.IMNU_Options)
-        Me.MNU_main.MenuItems.Add(Me.MenuItem1)
+        Me.MNU_main.MenuItems.Add(Me.IMNU_Actions)
         Me.MNU_main.MenuItems.Add(Me.MNU_Mode)
         '
         'IMNU_Fichier
@@ -313,13 +313,13 @@ Partial Class FrmMain
         '
         Me.MNUI_DateAlarmes.Text = "Alarmes sur défauts"
         '
-        'MenuItem1
+        'IMNU_Actions
         '
-        Me.MenuItem1.MenuItems.Add(Me.IMNU_NextNoValid)
-        Me.MenuItem1.MenuItems.Add(Me.IMNU_PrevValid)
-        Me.MenuItem1.MenuItems.Add(Me.MenuItem4)
-        Me.MenuItem1.MenuItems.Add(Me.IMNU_Stats)
-        Me.MenuItem1.Text = "Actions"
+        Me.IMNU_Actions.MenuItems.Add(Me.IMNU_NextNoValid)
+        Me.IMNU_Actions.MenuItems.Add(Me.IMNU_PrevValid)
+        Me.IMNU_Actions.MenuItems.Add(Me.MenuItem4)
+        Me.IMNU_Actions.MenuItems.Add(Me.IMNU_Stats)
+        Me.IMNU_Actions.Text = "Actions"
         '
         'IMNU_NextNoValid
         '
@@ -340,16 +340,16 @@ Partial Class FrmMain
         'MNU_Mode
         '
         Me.MNU_Mode.MenuItems.Add(Me.MNU_BigButton)
-        Me.MNU_Mode.MenuItems.Add(Me.MenuItem5)
+        Me.MNU_Mode.MenuItems.Add(Me.MNU_Affectation)
         Me.MNU_Mode.Text = "Mode"
         '
         'MNU_BigButton
         '
         Me.MNU_BigButton.Text = "Boutons Larges"
         '
-        'MenuItem5
+        'MNU_Affectation
         '
-        Me.MenuItem5.Text = "Mode Affectation activé"
+        Me.MNU_Affectation.Text = "Mode Affectation activé"
         '
         'IMGL_Recherche
         '
@@ -446,21 +446,21 @@ Partial Class FrmMain
         Me.PCB_Document.TabIndex = 153
         Me.PCB_Document.Text = "doc"
         '
-        'WebBrowser1
+        'WEB_Document
         '
-        Me.WebBrowser1.Location = New System.Drawing.Point(252, 18)
-        Me.WebBrowser1.Name = "WebBrowser1"
-        Me.WebBrowser1.Size = New System.Drawing.Size(197, 230)
-        Me.WebBrowser1.Visible = False
+        Me.WEB_Document.Location = New System.Drawing.Point(252, 18)
+        Me.WEB_Document.Name = "WEB_Document"
+        Me.WEB_Document.Size = New System.Drawing.Size(197, 230)
+        Me.WEB_Document.Visible = False
         '
-        'Button1
+        'PCB_Signature
         '
-        Me.Button1.Location = New System.Drawing.Point(252, 254)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(37, 15)
-        Me.Button1.TabIndex = 158
-        Me.Button1.Text = "Sign."
-        Me.Button1.Visible = False
+        Me.PCB_Signature.Location = New System.Drawing.Point(252, 254)
+        Me.PCB_Signature.Name = "PCB_Signature"
+        Me.PCB_Signature.Size = New System.Drawing.Size(37, 15)
+        Me.PCB_Signature.TabIndex = 158
+        Me.PCB_Signature.Text = "Sign."
+        Me.PCB_Signature.Visible = False
         '
         'MsgBox_Panel
         '
@@ -527,8 +527,8 @@ Partial Class FrmMain
         Me.ClientSize = New System.Drawing.Size(640, 480)
         Me.ControlBox = False
         Me.Controls.Add(Me.MsgBox_Cadre)
-        Me.Controls.Add(Me.Button1)
-        Me.Controls.Add(Me.WebBrowser1)
+        Me.Controls.Add(Me.PCB_Signature)
+        Me.Controls.Add(Me.WEB_Document)
         Me.Controls.Add(Me.PCB_Document)
         Me.Controls.Add(Me.PCB_Entite)
         Me.Controls.Add(Me.PCB_Caract)

@@ -363,7 +363,7 @@ Partial Public Class FrmMain
     ''' <summary>
     ''' Focus is moved back by timerTxtSearchSetFocus rather than directly inside this handler.
     ''' </summary>
-    Private Sub TXT_GotFocus2(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.GotFocus, PCB_Maintenance.GotFocus, CHK_Supprimer.GotFocus, PCB_Debut.GotFocus, PCB_Precedent.GotFocus, PCB_Suivant.GotFocus, PCB_Fin.GotFocus, IMG_Valid.GotFocus, CtrlPBX_Familles.GotFocus
+    Private Sub PCB_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.GotFocus, PCB_Maintenance.GotFocus, CHK_Supprimer.GotFocus, PCB_Debut.GotFocus, PCB_Precedent.GotFocus, PCB_Suivant.GotFocus, PCB_Fin.GotFocus, IMG_Valid.GotFocus, CtrlPBX_Familles.GotFocus
         Me.timerTxtSearchSetFocus.Enabled = True
     End Sub
 
@@ -556,10 +556,10 @@ Partial Public Class FrmMain
 
     End Sub
 
-    Private Sub MenuItem5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem5.Click
-        Me.MenuItem5.Checked = Not Me.MenuItem5.Checked
+    Private Sub MNU_Affectation_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MNU_Affectation.Click
+        Me.MNU_Affectation.Checked = Not Me.MNU_Affectation.Checked
 
-        ModeAffectation = Me.MenuItem5.Checked
+        ModeAffectation = Me.MNU_Affectation.Checked
         If ModeAffectation Then
             ' The password is asked only when one is set and has not yet been accepted. A correct
             ' entry sets passwordOK, so later toggles skip the prompt.
@@ -571,18 +571,18 @@ Partial Public Class FrmMain
                 fMsgBox.TXT_Msg.Text = ""
                 If fMsgBox.ShowDialog() = Windows.Forms.DialogResult.OK Then
                     If fMsgBox.TXT_Msg.Text = gParametres.password Then
-                        Me.MenuItem5.Checked = True
+                        Me.MNU_Affectation.Checked = True
                         ModeAffectation = True
                         gParametres.passwordOK = True
                     Else
-                        Me.MenuItem5.Checked = False
+                        Me.MNU_Affectation.Checked = False
                         ModeAffectation = False
                         MsgBox("Mot de passe erroné")
                         gParametres.passwordOK = False
                     End If
                 Else
                     ' Cancelling leaves affectation mode off, the same as a wrong password.
-                    Me.MenuItem5.Checked = False
+                    Me.MNU_Affectation.Checked = False
                     ModeAffectation = False
                 End If
 
@@ -717,7 +717,7 @@ Partial Public Class FrmMain
     End Sub
 
 
-    Public WithEvents MenuItem5 As System.Windows.Forms.MenuItem
+    Public WithEvents MNU_Affectation As System.Windows.Forms.MenuItem
     Public WithEvents TxtAction As System.Windows.Forms.TextBox
     Public WithEvents timerSCan As System.Windows.Forms.Timer
     Private timerOnScanRepeatMax As Integer

@@ -9,7 +9,7 @@ Partial Public Class FrmMain
     Public WithEvents myRFID As RFIDControl.CtrlBelrorelRFID
     Public WithEvents APropos As System.Windows.Forms.MenuItem
     Public WithEvents MNU_Mode As System.Windows.Forms.MenuItem
-    Public WithEvents Button1 As System.Windows.Forms.Button
+    Public WithEvents PCB_Signature As System.Windows.Forms.Button
 
     Private reloadFilter As Boolean
     Private lastEchangeFamille As String

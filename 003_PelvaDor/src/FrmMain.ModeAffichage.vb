@@ -16,7 +16,7 @@ Partial Public Class FrmMain
 
     Friend WithEvents PCB_Recherche As System.Windows.Forms.Button
     Friend WithEvents MNU_BigButton As System.Windows.Forms.MenuItem
-    Friend WithEvents WebBrowser1 As System.Windows.Forms.WebBrowser
+    Friend WithEvents WEB_Document As System.Windows.Forms.WebBrowser
 
 #End Region
 
@@ -183,17 +183,17 @@ Partial Public Class FrmMain
 #End Region
 
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_Document.Click
+    Private Sub PCB_Document_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_Document.Click
         ' An empty DOCUMENT field leaves the browser where it is instead of pointing it at the
         ' documents directory itself.
         If element(GetIndexOfChamps("DOCUMENT")) <> "" Then
-            WebBrowser1.Url = New System.Uri("file://" & gPPCTelvitia.dirDocuments.Replace("\", "/") & element(GetIndexOfChamps("DOCUMENT")))
+            WEB_Document.Url = New System.Uri("file://" & gPPCTelvitia.dirDocuments.Replace("\", "/") & element(GetIndexOfChamps("DOCUMENT")))
         End If
     End Sub
 
-    Private Sub Button1_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        Dim FrmSignature As New FrmSignature
-        FrmSignature.ShowDialog()
+    Private Sub PCB_Signature_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PCB_Signature.Click
+        Dim fSignature As New FrmSignature
+        fSignature.ShowDialog()
     End Sub
 
     Private Sub MNUI_DateAlarmes_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MNUI_DateAlarmes.Click
@@ -255,11 +255,11 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub MNU_Superviseur_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MNU_Superviseur.Click
-        Dim FrmSuperviseur As New FrmSuperviseur
+        Dim fSuperviseur As New FrmSuperviseur
         ' The mode must be set before ShowDialog, since the dialog is modal and starts using it as
         ' soon as it opens.
-        FrmSuperviseur.mode = FrmSuperviseur.cModeSuperviseur
-        FrmSuperviseur.ShowDialog()
+        fSuperviseur.mode = FrmSuperviseur.cModeSuperviseur
+        fSuperviseur.ShowDialog()
     End Sub
 
     Private Sub CMsgBox_Main_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)

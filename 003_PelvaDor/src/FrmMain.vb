@@ -68,7 +68,7 @@ Partial Public Class FrmMain
     Public WithEvents IMG_Valid As System.Windows.Forms.PictureBox
     Public WithEvents KBD_Main As Microsoft.WindowsCE.Forms.InputPanel
     Public WithEvents IMNU_FinTravail As System.Windows.Forms.MenuItem
-    Public WithEvents MenuItem1 As System.Windows.Forms.MenuItem
+    Public WithEvents IMNU_Actions As System.Windows.Forms.MenuItem
     Public WithEvents IMNU_NextNoValid As System.Windows.Forms.MenuItem
     Public WithEvents IMNU_PrevValid As System.Windows.Forms.MenuItem
     Public WithEvents IMNU_LocalDefaut As System.Windows.Forms.MenuItem

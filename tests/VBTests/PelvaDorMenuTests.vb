@@ -205,8 +205,8 @@ Public Class PelvaDorMenuTests
         Dim d As String = PelvaDorTests.Tournee("r.db", False)
         PelvaDorTests.Lancer(d,
             Sub(f)
-                f.Button1.Visible = True
-                f.Button1.PerformClick()
+                f.PCB_Signature.Visible = True
+                f.PCB_Signature.PerformClick()
             End Sub,
             Sub(f) PelvaDorTests.Ouverte(Of FrmSignature)().PCB_OK.PerformClick(),
             AddressOf Quitter)
@@ -260,7 +260,7 @@ Public Class PelvaDorMenuTests
         Try
             PelvaDorTests.Lancer(d,
                 Sub(f)
-                    mnu = f.MenuItem5
+                    mnu = f.MNU_Affectation
                     mnu.PerformClick()
                 End Sub,
                 Sub(f) saisie("xx"),
