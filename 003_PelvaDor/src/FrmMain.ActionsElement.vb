@@ -1,8 +1,6 @@
 Imports System.Data.SQLite
 Imports VBNorvato
 
-Imports VBNorvato.ConstantesGlobales
-Imports VBNorvato.Constantes_Reseaux
 Imports PocketControl
 
 Partial Public Class FrmMain

@@ -1,10 +1,5 @@
 #Region "Imports"
-Imports PocketControl.GestionTerminal
-Imports PocketControl.Scanette
-Imports PocketControl.Utilities.XML
-Imports PocketControl.Global.Storage
 Imports System.Data.SQLite
-Imports PocketControl.Module_Notification
 
 #End Region
 

@@ -1,4 +1,4 @@
-Imports VBNorvaTo
+Imports VBNorvato
 Imports System.Data.Common
 
 Imports System.Data.SQLite
@@ -61,11 +61,11 @@ Public Class ScanDBProperties
 	End Function
 
 	Public Function getTableColumns(ByVal tbName As String) As String
-		Dim ei As VBNorvaTo.ExtraInfo = New VBNorvaTo.ExtraInfo()
+		Dim ei As VBNorvato.ExtraInfo = New VBNorvato.ExtraInfo()
 		' "|" is the separator loadInfos puts between tables, so tbName must match a TABLE_NAME
 		' exactly as GetSchema reported it.
 		ei.Separator = "|"
-		ei.Total = ppcsys_cols
+		ei.Total = PPCSYS_COLS
 		getTableColumns = ei.Value(tbName)
 		ei = Nothing
 	End Function

@@ -1,6 +1,6 @@
 Imports System.Net
-Imports VBNorvaTo
-Imports VBNorvaTo.TelbevanWebReadFiles
+Imports VBNorvato
+Imports VBNorvato.TelbevanWebReadFiles
 
 Imports System.Data.Common
 Imports System.Data.SQLite
@@ -333,7 +333,7 @@ Module WebPlateforme
 					Return ""
 				End Try
 
-				If TelbevanStream.savefile(oStream, saveFile, False) Then
+				If CaraStream.savefile(oStream, saveFile, False) Then
 					' Returns the path actually written, which may differ from the saveFile passed
 					' in.
 					Return saveFile
