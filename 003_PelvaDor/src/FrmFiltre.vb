@@ -216,15 +216,15 @@ Public Class FrmFiltre
                 ' sits at index 0, getFiltre adds no family condition for it.
                 CBX_Famille.SelectedIndex = 0
                 infoSelected = CType(CBX_Famille.SelectedItem, ExtraInfo)
-                Dim strQuery2 As String
+                Dim strQueryTypes As String
 
                 If ValidOnly Then
-                    strQuery2 = "SELECT DISTINCT [TYPE] FROM [ELEMENTS] WHERE [TYPE] NOT NULL AND [VALID]='Y' AND [FAM]='" & Replace(infoSelected.Value("TAG"), "'", "''") & "' ORDER BY [TYPE] ASC"
+                    strQueryTypes = "SELECT DISTINCT [TYPE] FROM [ELEMENTS] WHERE [TYPE] NOT NULL AND [VALID]='Y' AND [FAM]='" & Replace(infoSelected.Value("TAG"), "'", "''") & "' ORDER BY [TYPE] ASC"
                 Else
-                    strQuery2 = "SELECT DISTINCT [TYPE] FROM [ELEMENTS] WHERE [TYPE] NOT NULL AND [FAM]='" & Replace(infoSelected.Value("TAG"), "'", "''") & "' ORDER BY [TYPE] ASC"
+                    strQueryTypes = "SELECT DISTINCT [TYPE] FROM [ELEMENTS] WHERE [TYPE] NOT NULL AND [FAM]='" & Replace(infoSelected.Value("TAG"), "'", "''") & "' ORDER BY [TYPE] ASC"
                 End If
 
-                If db.ExecuteSimpleSQL(strQuery2) IsNot Nothing Then
+                If db.ExecuteSimpleSQL(strQueryTypes) IsNot Nothing Then
 
                     Do While db.dr.Read
                         CBX_Type.Items.Add(CStr(db.dr.Item(0)))
@@ -239,16 +239,16 @@ Public Class FrmFiltre
                 CBX_Type.Visible = False
             End If
 
-            Dim strQuery4 As String
+            Dim strQuerySites As String
 
             If ValidOnly Then
                 ' NOTNULL is SQLite's alternate spelling of NOT NULL.
-                strQuery4 = "SELECT DISTINCT [SITE] FROM [ELEMENTS] WHERE [VALID]='Y' AND [SITE] NOTNULL ORDER BY [SITE] ASC"
+                strQuerySites = "SELECT DISTINCT [SITE] FROM [ELEMENTS] WHERE [VALID]='Y' AND [SITE] NOTNULL ORDER BY [SITE] ASC"
             Else
-                strQuery4 = "SELECT DISTINCT [SITE] FROM [ELEMENTS] WHERE [SITE] NOT NULL ORDER BY [SITE] ASC"
+                strQuerySites = "SELECT DISTINCT [SITE] FROM [ELEMENTS] WHERE [SITE] NOT NULL ORDER BY [SITE] ASC"
             End If
 
-            If db.ExecuteSimpleSQL(strQuery4) IsNot Nothing Then
+            If db.ExecuteSimpleSQL(strQuerySites) IsNot Nothing Then
 
                 Do While db.dr.Read
                     CBX_Site.Items.Add(CStr(db.dr.Item(0)))

@@ -21,15 +21,15 @@ Public Class FrmLogin
         Me.FormBorderStyle = FormBorderStyle.FixedDialog
         Me.ControlBox = False
         Me.ClientSize = New Size(240, 150)
-        Dim lbl1 As New Label, lbl2 As New Label
-        lbl1.Text = "Login :" : lbl1.SetBounds(8, 14, 80, 20)
-        lbl2.Text = "Mot de passe :" : lbl2.SetBounds(8, 50, 90, 20)
+        Dim lblLogin As New Label, lblPWD As New Label
+        lblLogin.Text = "Login :" : lblLogin.SetBounds(8, 14, 80, 20)
+        lblPWD.Text = "Mot de passe :" : lblPWD.SetBounds(8, 50, 90, 20)
         TXT_Login = New TextBox : TXT_Login.SetBounds(100, 12, 130, 22) : TXT_Login.Text = login
         TXT_PWD = New TextBox : TXT_PWD.SetBounds(100, 48, 130, 22) : TXT_PWD.PasswordChar = "*"c
         PCB_OK = New Button : PCB_OK.Text = "OK" : PCB_OK.SetBounds(30, 100, 80, 30)
         PCB_Annuler = New Button : PCB_Annuler.Text = "Annuler" : PCB_Annuler.SetBounds(130, 100, 80, 30)
         PCB_Annuler.Visible = annulable
-        Me.Controls.AddRange(New Control() {lbl1, lbl2, TXT_Login, TXT_PWD, PCB_OK, PCB_Annuler})
+        Me.Controls.AddRange(New Control() {lblLogin, lblPWD, TXT_Login, TXT_PWD, PCB_OK, PCB_Annuler})
         Me.AcceptButton = PCB_OK
     End Sub
 

@@ -38,7 +38,7 @@ Partial Public Class FrmMain
         ' and alarm dialogs, -1 previous, 1 next, -2 first, 2 last. Only -1, 1, -2 and 2 skip rows
         ' whose TOUREFF contains B.
         Dim mysql As String
-        Dim myChaine As String
+        Dim myInfos As String
         Dim strTemp As String
         ' NULL NOT LIKE '%B%' yields NULL, so without the IS NULL test rows with no TOUREFF would
         ' be skipped. SQLite LIKE ignores ASCII case, so b is excluded too.
@@ -228,15 +228,15 @@ Partial Public Class FrmMain
 
         ' AfficheLocalisation clears TXT_Localisation, so INFOS must be appended after it.
         AfficheLocalisation()
-        myChaine = element(GetIndexOfChamps("INFOS")).Trim
-        If myChaine.Length > 0 Then
+        myInfos = element(GetIndexOfChamps("INFOS")).Trim
+        If myInfos.Length > 0 Then
             ' A leading ! marks a message for round mode; the text after it is displayed like any
             ' other, and a lone ! shows nothing. "$" separates lines and trailing "$" are dropped:
             ' "!A$B$$" shows "A" and "B" on two lines.
-            If myChaine.Substring(0, 1) = "!" And myChaine.Length > 1 Then
-                TXT_Localisation.Text = TXT_Localisation.Text & vbCrLf & retireLastDollars(myChaine.Substring(1)).Replace("$", vbCrLf)
-            ElseIf Not myChaine.Substring(0, 1) = "!" Then
-                TXT_Localisation.Text = TXT_Localisation.Text & vbCrLf & retireLastDollars(myChaine).Replace("$", vbCrLf)
+            If myInfos.Substring(0, 1) = "!" And myInfos.Length > 1 Then
+                TXT_Localisation.Text = TXT_Localisation.Text & vbCrLf & retireLastDollars(myInfos.Substring(1)).Replace("$", vbCrLf)
+            ElseIf Not myInfos.Substring(0, 1) = "!" Then
+                TXT_Localisation.Text = TXT_Localisation.Text & vbCrLf & retireLastDollars(myInfos).Replace("$", vbCrLf)
             End If
         End If
 
@@ -289,10 +289,10 @@ Partial Public Class FrmMain
 
             'Info texte
             If gParametres.isRonde() Then
-                If myChaine.Length > 0 Then
-                    If myChaine.Substring(0, 1) = "!" And myChaine.Length > 1 Then
+                If myInfos.Length > 0 Then
+                    If myInfos.Substring(0, 1) = "!" And myInfos.Length > 1 Then
                         ' Shows the raw text after the !, with any "$" left as is.
-                        MsgBox(myChaine.Substring(1))
+                        MsgBox(myInfos.Substring(1))
                     End If
                 End If
             End If
@@ -322,7 +322,6 @@ Partial Public Class FrmMain
         End If
         ' With an empty family or type no lookup is made and the button is disabled.
         If Not element(GetIndexOfChamps("FAM")) = "" And Not element(GetIndexOfChamps("TYPE")) = "" Then
-            Dim resultatDB As Object
             Dim mysql As String
             Dim MyDBLocal As VBNorvato.SQLiteDBTools
 
@@ -335,8 +334,7 @@ Partial Public Class FrmMain
 
             MyDBLocal = New VBNorvato.SQLiteDBTools(gPPCTelvitia.sysDBName)
 
-            resultatDB = MyDBLocal.ExecuteSimpleSQL(mysql)
-            If Not resultatDB Is Nothing Then
+            If Not MyDBLocal.ExecuteSimpleSQL(mysql) Is Nothing Then
                 If MyDBLocal.dr.Read Then
                     If Not Convert.IsDBNull(MyDBLocal.dr("MULTI")) Then
                         If MyDBLocal.dr("MULTI").ToString.CompareTo("1") = 0 Then
@@ -657,8 +655,6 @@ Partial Public Class FrmMain
     Private Sub Gestion_TOUREFF()
 
 
-        'Revision 1.7.5 
-        'ajette du controle en reliation avec Supprimer élément et famille/type
         If element(GetIndexOfChamps("TOUREFF")).IndexOf("S") >= 0 Then
             ' In TOUREFF, S ticks CHK_Supprimer and A enables PCB_FamilleType. This A is unrelated
             ' to the A in OPAUTOR. TOUREFF also drives the B exclusion and the X test in

@@ -16,7 +16,6 @@ Partial Public Class FrmMain
         '-------------------------
         'Affiche la date de vérif si elle existe
         Dim dt As SQLiteDBTools = Nothing
-        Dim Chaine As String = ""
         Dim DateV As String = ""
         Dim DateA As String = ""
         Dim DateP As String = ""
@@ -39,8 +38,7 @@ Partial Public Class FrmMain
                     ' this kind".
                     If Convert.IsDBNull(dt.dr("OPV")) = False AndAlso CType(dt.dr("OPV"), String) <> "" AndAlso CType(dt.dr("OPV"), String) <> "//" Then
                         If gParametres.dateMaintenance.IndexOf("V") > -1 Then
-                            ' In this method the OPV label is carried in Chaine, not DateV.
-                            Chaine = CType(dt.dr("OPV"), String)
+                            DateV = CType(dt.dr("OPV"), String)
                         End If
                     End If
                     If Convert.IsDBNull(dt.dr("OPA")) = False AndAlso CType(dt.dr("OPA"), String) <> "" AndAlso CType(dt.dr("OPA"), String) <> "//" Then
@@ -76,7 +74,7 @@ Partial Public Class FrmMain
                         TypeExiste = True
                         If Convert.IsDBNull(dt.dr("OPV")) = False AndAlso CType(dt.dr("OPV"), String) <> "" AndAlso CType(dt.dr("OPV"), String) <> "//" Then
                             If gParametres.dateMaintenance.IndexOf("V") > -1 Then
-                                Chaine = CType(dt.dr("OPV"), String)
+                                DateV = CType(dt.dr("OPV"), String)
                             End If
                         End If
                         If Convert.IsDBNull(dt.dr("OPA")) = False AndAlso CType(dt.dr("OPA"), String) <> "" AndAlso CType(dt.dr("OPA"), String) <> "//" Then
@@ -111,7 +109,7 @@ Partial Public Class FrmMain
         If TypeExiste = True Then
             Dim xt As ExtraInfo = New ExtraInfo
             xt.Total = ""
-            xt.Value("OPV") = Chaine
+            xt.Value("OPV") = DateV
             xt.Value("OPA") = DateA
             xt.Value("OPP") = DateP
             xt.Value("OPQ") = DateQ

@@ -591,15 +591,10 @@ Partial Public Class FrmMain
     End Sub
 
     Public Function LaunchRFIDAffectation(Optional ByVal champs As String = "/CODE/") As Integer
-        Dim Code As String
-
-
-        Code = element(GetIndexOfChamps("CODE"))
-
 
         fRFIDAffectation = New RFIDAffectation
         fRFIDAffectation.BringToFront()
-        fRFIDAffectation.lblCode.Text = Code
+        fRFIDAffectation.lblCode.Text = element(GetIndexOfChamps("CODE"))
         If fRFIDAffectation.ShowDialog = DialogResult.OK Then
             ' The serial read by the affectation dialog is stored in the PUCE field of the current
             ' element.

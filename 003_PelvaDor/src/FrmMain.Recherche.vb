@@ -10,7 +10,7 @@ Partial Public Class FrmMain
     ''' <summary>
     ''' retourne l'index de l'élément recherché dans la DB
     ''' </summary>
-    Public Function RechercheElement(ByVal c As String, Optional ByVal col As String = "CODE") As Integer
+    Public Function RechercheElement(ByVal valeur As String, Optional ByVal col As String = "CODE") As Integer
 
         Dim sqlCmd As SQLiteCommand
         Dim sqlDr As SQLiteDataReader
@@ -31,7 +31,7 @@ Partial Public Class FrmMain
         If System.IO.File.Exists(gPPCTelvitia.dbName) = False Then Exit Function
 
         'L'élément en cours correspond déjà au code recherché
-        If gParametres.newFamilles.IndexOf(",") = -1 And element(GetIndexOfChamps(col)).CompareTo(c) = 0 Then
+        If gParametres.newFamilles.IndexOf(",") = -1 And element(GetIndexOfChamps(col)).CompareTo(valeur) = 0 Then
             RechercheElement = element(GetIndexOfChamps("NUM"))
             Exit Function
         End If
@@ -85,7 +85,7 @@ Partial Public Class FrmMain
         sqlparam.Direction = ParameterDirection.Input
         sqlparam.ParameterName = "$" & col
         sqlparam.Size = DBSizes(GetIndexOfChamps(col))
-        sqlparam.Value = c
+        sqlparam.Value = valeur
         sqlCmd.Parameters.Add(sqlparam)
         ' $TAGFAM is bound only when the family clause was appended, so the bound parameters match
         ' the placeholders.
@@ -135,7 +135,7 @@ Partial Public Class FrmMain
             sqlparam.Direction = ParameterDirection.Input
             sqlparam.ParameterName = "$" & col
             sqlparam.Size = DBSizes(GetIndexOfChamps(col))
-            sqlparam.Value = c
+            sqlparam.Value = valeur
             sqlCmd.Parameters.Add(sqlparam)
             If sqlrq.Contains("$TAGFAM") Then sqlCmd.Parameters.AddWithValue("$TAGFAM", tagFilterValue)
 
@@ -187,7 +187,7 @@ Partial Public Class FrmMain
                     sqlparam.Direction = ParameterDirection.Input
                     sqlparam.ParameterName = "$" & col
                     sqlparam.Size = DBSizes(GetIndexOfChamps(col))
-                    sqlparam.Value = c
+                    sqlparam.Value = valeur
                     sqlCmd.Parameters.Add(sqlparam)
 
                     sqlDr = sqlCmd.ExecuteReader(CommandBehavior.Default)
@@ -243,7 +243,7 @@ Partial Public Class FrmMain
                             sqlparam.Direction = ParameterDirection.Input
                             sqlparam.ParameterName = "$" & col
                             sqlparam.Size = DBSizes(GetIndexOfChamps(col))
-                            sqlparam.Value = c
+                            sqlparam.Value = valeur
                             sqlCmd.Parameters.Add(sqlparam)
 
                             sqlDr = sqlCmd.ExecuteReader(CommandBehavior.Default)
@@ -280,7 +280,7 @@ Partial Public Class FrmMain
                 sqlparam.Direction = ParameterDirection.Input
                 sqlparam.ParameterName = "$" & col
                 sqlparam.Size = DBSizes(GetIndexOfChamps(col))
-                sqlparam.Value = c
+                sqlparam.Value = valeur
                 sqlCmd.Parameters.Add(sqlparam)
 
                 sqlDr = sqlCmd.ExecuteReader(CommandBehavior.Default)
@@ -328,7 +328,7 @@ Partial Public Class FrmMain
                 sqlparam.Direction = ParameterDirection.Input
                 sqlparam.ParameterName = "$" & col
                 sqlparam.Size = DBSizes(GetIndexOfChamps(col))
-                sqlparam.Value = c
+                sqlparam.Value = valeur
                 sqlCmd.Parameters.Add(sqlparam)
 
                 sqlDr = sqlCmd.ExecuteReader(CommandBehavior.Default)
@@ -490,9 +490,8 @@ Partial Public Class FrmMain
             Exit Function
         End If
 
-        ' This local hides the element() field for the rest of the function.
-        Dim element As Integer
-        element = -1
+        Dim ElementTrouve As Integer
+        ElementTrouve = -1
 
         sql = "SELECT [NUM] FROM [ELEMENTS] WHERE [NUM]>" & index & " AND ([VALID]<>'Y' OR [VALID] is NULL) "
 
@@ -513,14 +512,14 @@ Partial Public Class FrmMain
 
         If (DB.ExecuteSimpleSQL(sql) Is Nothing) = False Then
             If DB.dr.Read() Then
-                element = DB.dr.Item(0)
+                ElementTrouve = DB.dr.Item(0)
             End If
             DB.dr.Close()
         End If
 
         DB.CloseConnexion()
 
-        SuivantNonVu = element
+        SuivantNonVu = ElementTrouve
 
     End Function
     ''' <summary>
@@ -531,7 +530,7 @@ Partial Public Class FrmMain
 
         Dim DB As SQLiteDBTools
         Dim sql As String
-        Dim element As Int32
+        Dim ElementTrouve As Int32
 
         If System.IO.File.Exists(gPPCTelvitia.dbName) = False Then Exit Function
 
@@ -540,7 +539,7 @@ Partial Public Class FrmMain
             Exit Function
         End If
 
-        element = -1
+        ElementTrouve = -1
         sql = "SELECT NUM FROM ELEMENTS WHERE NUM<" & index & " AND VALID='Y' "
 
         If Not getFiltre() = "" Then sql = sql & " AND " & getFiltre()
@@ -557,14 +556,14 @@ Partial Public Class FrmMain
 
         If (DB.ExecuteSimpleSQL(sql) Is Nothing) = False Then
             If DB.dr.Read() Then
-                element = DB.dr.Item(0)
+                ElementTrouve = DB.dr.Item(0)
             End If
             DB.dr.Close()
         End If
 
         DB.CloseConnexion()
 
-        PrecedentVu = element
+        PrecedentVu = ElementTrouve
 
     End Function
 
