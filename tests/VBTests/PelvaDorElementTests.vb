@@ -1,6 +1,6 @@
 Imports PelvaDor
 
-' P5 à P14 : les boutons de l'élément de PelvaDor cliqués sur C1 (ouvert à toutes les actions), la
+' Les boutons de l'élément de PelvaDor cliqués sur C1 (ouvert à toutes les actions), la
 ' saisie faite dans le dialogue ouvert, puis l'écran et la ligne ELEMENTS vérifiés.
 Public Class PelvaDorElementTests
 
@@ -40,7 +40,7 @@ Public Class PelvaDorElementTests
     End Function
 
     <Fact>
-    Public Sub P5_FiltreNonVusPuisAnnulation()
+    Public Sub FiltreNonVusPuisAnnulation()
         Dim codes As New List(Of String)
         PelvaDorTests.Lancer(Tournee(),
             Sub(f) PelvaDorTests.Cliquer(f, "PCB_Filtre"),
@@ -73,7 +73,7 @@ Public Class PelvaDorElementTests
     End Sub
 
     <Fact>
-    Public Sub P6_AnomalieLeveeImagesEtNotes()
+    Public Sub AnomalieLeveeImagesEtNotes()
         Dim d As String = Tournee()
         File.WriteAllText(d & "a.bmp", "a")
         Directory.CreateDirectory(d & "photos/r")
@@ -106,7 +106,7 @@ Public Class PelvaDorElementTests
     End Sub
 
     <Fact>
-    Public Sub P7_CaracteristiquesDuTypeSeulementEtTypeHorsTYPES()
+    Public Sub CaracteristiquesDuTypeSeulementEtTypeHorsTYPES()
         Dim ligne = Jouer(Of FrmCaract)("PCB_Caract",
             Sub(c)
                 Assert.Equal("Poids *", c.CTRLcaract1.Nom.Text)
@@ -124,7 +124,7 @@ Public Class PelvaDorElementTests
     End Sub
 
     <Fact>
-    Public Sub P8_OperationsDeLaFamilleEtDuType()
+    Public Sub OperationsDeLaFamilleEtDuType()
         Dim ligne = Jouer(Of FrmOperations)("PCB_Operations",
             Sub(o)
                 Assert.Equal("2", o.LBL_NB.Text)
@@ -136,7 +136,7 @@ Public Class PelvaDorElementTests
     End Sub
 
     <Fact>
-    Public Sub P9_Stock()
+    Public Sub Stock()
         Dim ligne = Jouer(Of FrmStock)("PCB_Stock",
             Sub(s)
                 s.NUD_Stock.Value = 5
@@ -147,7 +147,7 @@ Public Class PelvaDorElementTests
     End Sub
 
     <Fact>
-    Public Sub P10_Deplacer()
+    Public Sub Deplacer()
         Dim ligne = Jouer(Of FrmLocalisation)("PCB_Move",
             Sub(l)
                 Assert.Equal("S1", l.CBX_SITE.Text)
@@ -159,7 +159,7 @@ Public Class PelvaDorElementTests
     End Sub
 
     <Fact>
-    Public Sub P11_RechercheDuLieu()
+    Public Sub RechercheDuLieu()
         Jouer(Of FrmEchange)("PCB_RechercheLoc",
             Sub(e)
                 e.TXT_Code.Text = "/l3"
@@ -168,7 +168,7 @@ Public Class PelvaDorElementTests
     End Sub
 
     <Fact>
-    Public Sub P12_ChangementDeType()
+    Public Sub ChangementDeType()
         Dim ligne = Jouer(Of FrmTypeChange)("PCB_FamilleType",
             Sub(t)
                 Assert.Equal("T1", t.CBX_Type.SelectedItem)
@@ -179,7 +179,7 @@ Public Class PelvaDorElementTests
     End Sub
 
     <Fact>
-    Public Sub P13_EchangeDeCode()
+    Public Sub EchangeDeCode()
         Dim ligne = Jouer(Of FrmEchange)("PCB_Echange",
             Sub(e)
                 e.TXT_Code.Text = "n1"
@@ -189,7 +189,7 @@ Public Class PelvaDorElementTests
     End Sub
 
     <Fact>
-    Public Sub P14_EntiteDeLaListeDuParametre()
+    Public Sub EntiteDeLaListeDuParametre()
         Dim ligne = Jouer(Of FrmEntite)("PCB_Entite",
             Sub(e)
                 Assert.Equal(2, e.CBX_Entites.Items.Count)

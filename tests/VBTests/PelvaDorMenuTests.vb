@@ -1,7 +1,7 @@
 Imports System.Reflection
 Imports PelvaDor
 
-' P15 à P28 : les menus et les autres actions de FrmMain sur la tournée de PelvaDorTests, les
+' Les menus et les autres actions de FrmMain sur la tournée de PelvaDorTests, les
 ' dialogues ouverts remplis ou fermés par le test, puis la base et les fichiers vérifiés.
 Public Class PelvaDorMenuTests
 
@@ -37,7 +37,7 @@ Public Class PelvaDorMenuTests
     End Sub
 
     <Fact>
-    Public Sub P15_StatsDesElementsVusEtRestants()
+    Public Sub StatsDesElementsVusEtRestants()
         Dim texte As String = ""
         PelvaDorTests.Lancer(PelvaDorTests.Tournee("r.db", False),
             Sub(f) f.IMNU_Stats.PerformClick(),
@@ -50,7 +50,7 @@ Public Class PelvaDorMenuTests
     End Sub
 
     <Fact>
-    Public Sub P16_LocalisationParDefautDansPARAMS()
+    Public Sub LocalisationParDefautDansPARAMS()
         Dim d As String = PelvaDorTests.Tournee("r.db", False)
         PelvaDorTests.Lancer(d,
             Sub(f) f.IMNU_LocalDefaut.PerformClick(),
@@ -71,7 +71,7 @@ Public Class PelvaDorMenuTests
     End Sub
 
     <Fact>
-    Public Sub P17_NouvelleBaseCreeeEtOuverte()
+    Public Sub NouvelleBaseCreeeEtOuverte()
         Dim d As String = PelvaDorTests.Tournee("r.db", False)
         PelvaDorTests.Lancer(d,
             Sub(f) f.IMNU_Nouveau.PerformClick(),
@@ -91,7 +91,7 @@ Public Class PelvaDorMenuTests
     End Sub
 
     <Fact>
-    Public Sub P18_FinDeTravailArchiveLesVusDansRetour()
+    Public Sub FinDeTravailArchiveLesVusDansRetour()
         Dim d As String = PelvaDorTests.Tournee("r.db", False)
         ' les chemins de la configuration livrée, avec des \
         Ini(d, "<dirRetour relatif=""1"">retour\</dirRetour>")
@@ -108,7 +108,7 @@ Public Class PelvaDorMenuTests
     End Sub
 
     <Fact>
-    Public Sub P18_VidageTotalDeplaceLaBaseDansRetour()
+    Public Sub VidageTotalDeplaceLaBaseDansRetour()
         Dim d As String = PelvaDorTests.Tournee("r.db", False)
         Ini(d, "<dirRetour relatif=""1"">retour/</dirRetour>")
         PelvaDorTests.Sql(d & "db/r.db", "UPDATE PARAMS SET VALEUR='MTNNNNNN' WHERE PARAM='GENERAL'")
@@ -123,7 +123,7 @@ Public Class PelvaDorMenuTests
     End Sub
 
     <Fact>
-    Public Sub P20_SuperviseurEtTemoinDeConnexion()
+    Public Sub SuperviseurEtTemoinDeConnexion()
         Dim d As String = PelvaDorTests.Tournee("r.db", False)
         Ini(d, "<superviseur><actif>1</actif></superviseur>", "<option><superviseur>1</superviseur></option>")
         Dim log As New VBNorvato.DbLog(d & "logs.db")
@@ -151,7 +151,7 @@ Public Class PelvaDorMenuTests
     End Sub
 
     <Fact>
-    Public Sub P21_AProposEnregistreLIdentifiantDuTerminal()
+    Public Sub AProposEnregistreLIdentifiantDuTerminal()
         Dim d As String = PelvaDorTests.Tournee("r.db", False)
         Dim infos As String = ""
         PelvaDorTests.Lancer(d,
@@ -168,7 +168,7 @@ Public Class PelvaDorMenuTests
     End Sub
 
     <Fact>
-    Public Sub P22_BoutonsLarges()
+    Public Sub BoutonsLarges()
         PelvaDorTests.Lancer(PelvaDorTests.Tournee("r.db", False),
             Sub(f)
                 Dim hauteur As Integer = f.PCB_Maintenance.Height
@@ -186,7 +186,7 @@ Public Class PelvaDorMenuTests
 
     ' Sous Mono, sans moteur, WebBrowser ne garde pas l'adresse : le clic doit seulement passer.
     <Fact>
-    Public Sub P23_DocumentDeLElement()
+    Public Sub DocumentDeLElement()
         Dim d As String = PelvaDorTests.Tournee("r.db", False)
         PelvaDorTests.Sql(d & "db/r.db", "UPDATE ELEMENTS SET DOCUMENT='notice.pdf' WHERE CODE='C1'")
         PelvaDorTests.Lancer(d,
@@ -201,7 +201,7 @@ Public Class PelvaDorMenuTests
     End Sub
 
     <Fact>
-    Public Sub P24_SignatureEnregistreeAvecLesPhotos()
+    Public Sub SignatureEnregistreeAvecLesPhotos()
         Dim d As String = PelvaDorTests.Tournee("r.db", False)
         PelvaDorTests.Lancer(d,
             Sub(f)
@@ -214,7 +214,7 @@ Public Class PelvaDorMenuTests
     End Sub
 
     <Fact>
-    Public Sub P25_PuceLueRechercheLElementPuisAffectation()
+    Public Sub PuceLueRechercheLElementPuisAffectation()
         Dim d As String = PelvaDorTests.Tournee("r.db", False)
         ' la puce du simulateur : numéro 54455354, code TEST écrit dedans
         PelvaDorTests.Sql(d & "db/r.db", "INSERT INTO ELEMENTS (CODE,FAM,TYPE) VALUES ('TEST','EXT','T1')")
@@ -247,7 +247,7 @@ Public Class PelvaDorMenuTests
     End Sub
 
     <Fact>
-    Public Sub P26_ModeAffectationAvecMotDePasse()
+    Public Sub ModeAffectationAvecMotDePasse()
         Dim d As String = PelvaDorTests.Tournee("r.db", False)
         PelvaDorTests.Sql(d & "db/r.db", "INSERT INTO PARAMS VALUES ('PASSWORD','pw')")
         Dim mnu As MenuItem = Nothing
@@ -285,7 +285,7 @@ Public Class PelvaDorMenuTests
     End Sub
 
     <Fact>
-    Public Sub P27_MaintenanceEtSupprimer()
+    Public Sub MaintenanceEtSupprimer()
         Dim d As String = PelvaDorTests.Tournee("r.db", False)
         PelvaDorTests.Sql(d & "db/r.db", "UPDATE PARAMS SET VALEUR='MPNNSNNN' WHERE PARAM='GENERAL'", "UPDATE ELEMENTS SET OPAUTOR='M' WHERE CODE='C1'")
         Dim etapes As New List(Of String)
@@ -303,7 +303,7 @@ Public Class PelvaDorMenuTests
     End Sub
 
     <Fact>
-    Public Sub P28_AlarmesSurDatesDepassees()
+    Public Sub AlarmesSurDatesDepassees()
         Dim d As String = PelvaDorTests.Tournee("r.db", False)
         PelvaDorTests.Sql(d & "db/r.db", "UPDATE ELEMENTS SET DATE_PROVERIF='2000-01-01 00:00:00' WHERE CODE='C2'")
         PelvaDorTests.Sql(d & "ppcsysm.db", "INSERT INTO TYPES (FAM,TYPE,OpV) VALUES ('EXT','T1','Vérif')")

@@ -88,7 +88,7 @@ Public Class PelvaDorTests
     End Sub
 
     <Fact>
-    Public Sub P1_SansBaseLExplorateurOuvreLaBaseChoisie()
+    Public Sub SansBaseLExplorateurOuvreLaBaseChoisie()
         Dim d As String = Tournee("", False)
         Dim r As DialogResult = Lancer(d,
             Sub(f)
@@ -108,7 +108,7 @@ Public Class PelvaDorTests
     End Sub
 
     <Fact>
-    Public Sub P2_LoginContreUSERSPuisDeconnexion()
+    Public Sub LoginContreUSERSPuisDeconnexion()
         Dim d As String = Tournee("r.db", True)
         Dim r As DialogResult = Lancer(d,
             Sub(f)
@@ -130,7 +130,7 @@ Public Class PelvaDorTests
     End Sub
 
     <Fact>
-    Public Sub P3_ParcoursBoutonsEtVusNonVus()
+    Public Sub ParcoursBoutonsEtVusNonVus()
         Dim codes As New List(Of String)
         Lancer(Tournee("r.db", False),
             Sub(f)
@@ -149,7 +149,7 @@ Public Class PelvaDorTests
     End Sub
 
     <Fact>
-    Public Sub P4_CodeLuTrouveEtValideRechercheSansValider()
+    Public Sub CodeLuTrouveEtValideRechercheSansValider()
         Dim d As String = Tournee("r.db", False)
         Lancer(d,
             Sub(f)
@@ -169,7 +169,7 @@ Public Class PelvaDorTests
 
     ' TOUREFF B : hors tournée, ni affiché au départ ni par Début
     <Fact>
-    Public Sub P5_DebutSauteLesElementsHorsTournee()
+    Public Sub DebutSauteLesElementsHorsTournee()
         Dim d As String = Tournee("r.db", False)
         Sql(d & "db/r.db", "UPDATE ELEMENTS SET TOUREFF='B' WHERE CODE='C1'")
         Dim codes As New List(Of String)
@@ -184,7 +184,7 @@ Public Class PelvaDorTests
     End Sub
 
     <Fact>
-    Public Sub P19_QuitterFermeLApplication()
+    Public Sub QuitterFermeLApplication()
         Dim r As DialogResult = Lancer(Tournee("r.db", False), Sub(f) f.IMNU_Quitter.PerformClick())
         Assert.Equal(DialogResult.No, r)
         Assert.True(gStartBar.Visible)
