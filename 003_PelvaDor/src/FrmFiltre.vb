@@ -493,7 +493,7 @@ Public Class FrmFiltre
             Exit Sub
         End If
 
-        Dim BaseVide As Boolean = False
+        Dim elementsTrouves As Boolean = False
 
         Dim valideFiltre As String
         valideFiltre = getFiltre()
@@ -517,7 +517,7 @@ Public Class FrmFiltre
 
             If db.dr.Read Then
                 If CInt(db.dr.Item(0)) > 0 Then
-                    BaseVide = True
+                    elementsTrouves = True
                 End If
             End If
             db.dr.Close()
@@ -526,7 +526,7 @@ Public Class FrmFiltre
         db.CloseConnexion()
         db = Nothing
 
-        If BaseVide Then
+        If elementsTrouves Then
             Me.DialogResult = Windows.Forms.DialogResult.OK
         Else
             MsgBox("Aucun élément de la base ne répond à ce filtre.", MsgBoxStyle.OkOnly, "Filtre trop fort!")
@@ -940,7 +940,7 @@ Public Class FrmFiltre
             Exit Sub
         End If
 
-        Dim BaseVide As Boolean = False
+        Dim elementsTrouves As Boolean = False
 
         Dim valideFiltre As String
         valideFiltre = getFiltre()
@@ -962,13 +962,13 @@ Public Class FrmFiltre
             valideFiltre = "SELECT COUNT([NUM]) FROM [ELEMENTS] WHERE " & valideFiltre
         End If
 
-        ' If the query fails, BaseVide stays False and the "no element" message is shown.
+        ' If the query fails, elementsTrouves stays False and the "no element" message is shown.
         If db.ExecuteSimpleSQL(valideFiltre) IsNot Nothing Then
 
 
             If db.dr.Read Then
                 If CInt(db.dr.Item(0)) > 0 Then
-                    BaseVide = True
+                    elementsTrouves = True
                 End If
             End If
             db.dr.Close()
@@ -977,7 +977,7 @@ Public Class FrmFiltre
         db.CloseConnexion()
         db = Nothing
 
-        If BaseVide Then
+        If elementsTrouves Then
             Me.DialogResult = Windows.Forms.DialogResult.OK
         Else
             MsgBox("Aucun élément de la base ne répond à ce filtre.", MsgBoxStyle.OkOnly, "Filtre trop fort!")

@@ -514,11 +514,11 @@ Partial Public Class FrmMain
         ' The previous mode and filter text decide below whether the list must be recounted and
         ' reloaded.
         Dim oldFilter As Boolean = Me.ModeFiltre
-        Dim oldavaFilter As String
+        Dim oldActuelFiltre As String
         If Me.monFiltre Is Nothing Then
             Me.monFiltre = New FrmFiltre(Me.element(GetIndexOfChamps("FAM")), Me.element(GetIndexOfChamps("SITE")), Me.element(GetIndexOfChamps("BATIMENT")), Me.element(GetIndexOfChamps("NIVEAU")), gParametres.isOrdonner)
             ' The first filter is compared against an empty string.
-            oldavaFilter = ""
+            oldActuelFiltre = ""
         Else
             'Changement du site & batiment & niveau depuis le dernier élément scanné
             Me.monFiltre.dSite = Me.element(GetIndexOfChamps("SITE"))
@@ -526,7 +526,7 @@ Partial Public Class FrmMain
             Me.monFiltre.dNiveau = Me.element(GetIndexOfChamps("NIVEAU"))
             ' The previous filter text is kept for comparison, because the dialog is reused and
             ' reopened from the last scanned location.
-            oldavaFilter = Me.getFiltre
+            oldActuelFiltre = Me.getFiltre
         End If
         ' With isOrdonner, the filter form is marked as not loaded so it reloads its data.
         If gParametres.isOrdonner Then Me.monFiltre.isLoaded = False
@@ -552,7 +552,7 @@ Partial Public Class FrmMain
         End If
         ' Recounts and reloads only when filtering was switched or its text changed; otherwise the
         ' form is just reactivated.
-        If oldFilter <> Me.ModeFiltre OrElse oldavaFilter.CompareTo(Me.actuelFiltre) <> 0 Then
+        If oldFilter <> Me.ModeFiltre OrElse oldActuelFiltre.CompareTo(Me.actuelFiltre) <> 0 Then
             Me.nbVu = -1
             Me.getNBElement()
             Me.rafraichir(0)

@@ -453,7 +453,7 @@ Partial Public Class FrmMain
 
 
     Private Function loadDB() As Boolean
-        Dim bool As Boolean = False
+        Dim baseUtilisable As Boolean = False
 
         Dim dOpt As New SQLiteDBTools(gPPCTelvitia.dbName)
 
@@ -477,9 +477,9 @@ Partial Public Class FrmMain
             dOpt.dr.Close()
             ' The base is usable only if a General parameter was read.
             If gParametres.General Is Nothing Or gParametres.General = "" Then
-                bool = False
+                baseUtilisable = False
             Else
-                bool = True
+                baseUtilisable = True
             End If
 
             'gestion version
@@ -493,11 +493,11 @@ Partial Public Class FrmMain
                 End If
             End If
         Else
-            bool = False
+            baseUtilisable = False
         End If
         dOpt.CloseConnexion()
         dOpt = Nothing
-        Return bool
+        Return baseUtilisable
     End Function         ' Charge la Table Parms  en cours par les informations
     Private Function checkVersionDB() As String
         If gParametres.version <> "" Then Return gParametres.version
@@ -535,7 +535,7 @@ Partial Public Class FrmMain
     End Function
     Private Function login() As Boolean
         Dim dOpt As SQLiteDBTools
-        Dim boolOption As Boolean
+        Dim loginOK As Boolean
         Dim nmbUsers As Long = 0
 
         ' on vérifie si on est en mode SUpErvieur
@@ -562,7 +562,7 @@ Partial Public Class FrmMain
                 If fLogin.TestLogin(UserLog, Me.userPWD) Then
                     Me.userLogin = UserLog
                     Me.userDROIT = fLogin.DROIT
-                    boolOption = True
+                    loginOK = True
                 Else
                     erreurLogin = True
                     MsgBox("Login incorrect")
@@ -572,21 +572,21 @@ Partial Public Class FrmMain
             End If
 
             If erreurLogin Then
-                boolOption = False
+                loginOK = False
                 If fLogin.ShowDialog = Windows.Forms.DialogResult.OK Then
                     UserLog = fLogin.TXT_Login.Text
                     Me.userLogin = UserLog
                     Me.userPWD = fLogin.TXT_PWD.Text
                     Me.userDROIT = fLogin.DROIT
-                    boolOption = True
+                    loginOK = True
                 End If
             End If
             fLogin = Nothing
         Else
             Me.userLogin = UserLog
-            boolOption = True
+            loginOK = True
         End If
-        Return boolOption
+        Return loginOK
     End Function            ' control l'appel de FrmLogin  si un SUPERVISEur
     Private Sub GestionMainControl()
         PCB_Debut.Visible = True

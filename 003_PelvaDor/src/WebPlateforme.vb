@@ -21,17 +21,17 @@ Module WebPlateforme
 	''' <param name="wt">Tool de connexion</param>
 	''' <param name="urlServeur">Racine de la plateforme</param>
 	''' <param name="app">Nom de l'application</param>
-	''' <param name="l">Login</param>
-	''' <param name="p">Password</param>
-	Public Function webPlateform_getGroupes(ByRef wt As WebTools, urlServeur As String, app As String, Optional ByVal l As String = "", Optional ByVal p As String = "") As TelbevanWebGroupe()
+	''' <param name="login">Login</param>
+	''' <param name="pwd">Password</param>
+	Public Function webPlateform_getGroupes(ByRef wt As WebTools, urlServeur As String, app As String, Optional ByVal login As String = "", Optional ByVal pwd As String = "") As TelbevanWebGroupe()
 		Dim sR As String
 		Dim sPars As String
 		Dim url As String
 		Try
 			' Signs in again only when both login and password are given; otherwise the request
 			' relies on the state already held by wt.
-			If l <> "" And p <> "" Then
-				If webPlateform_Connect(wt, urlServeur, l, p) = False Then
+			If login <> "" And pwd <> "" Then
+				If webPlateform_Connect(wt, urlServeur, login, pwd) = False Then
 					' Every failure path returns a one-element array holding Nothing, not an empty
 					' array or Nothing, so callers must test element 0.
 					Dim gr1(0) As TelbevanWebGroupe
@@ -81,16 +81,16 @@ Module WebPlateforme
 	''' <param name="urlServeur">Racine de la plateforme</param>
 	''' <param name="app">Nom de l'application</param>
 	''' <param name="gid">ID du groupe</param>
-	''' <param name="l">Login</param>
-	''' <param name="p">Password</param>
-	Public Function webPlateform_getAffaires(ByRef wt As WebTools, urlServeur As String, app As String, gid As String, Optional ByVal l As String = "", Optional ByVal p As String = "") As TelbevanWebGroupe()
+	''' <param name="login">Login</param>
+	''' <param name="pwd">Password</param>
+	Public Function webPlateform_getAffaires(ByRef wt As WebTools, urlServeur As String, app As String, gid As String, Optional ByVal login As String = "", Optional ByVal pwd As String = "") As TelbevanWebGroupe()
 		Dim sR As String
 		Dim sPars As String
 		Dim url As String
 		Dim xmli As XmlInfo
 		Try
-			If l <> "" And p <> "" Then
-				If webPlateform_Connect(wt, urlServeur, l, p) = False Then
+			If login <> "" And pwd <> "" Then
+				If webPlateform_Connect(wt, urlServeur, login, pwd) = False Then
 					Dim gr1(0) As TelbevanWebGroupe
 					gr1(0) = Nothing
 					Return gr1
@@ -263,15 +263,15 @@ Module WebPlateforme
 	''' <summary>
 	''' Permet de communiquer avec le serveur de l'application
 	''' </summary>
-	Public Function webPlateform_Servercommunication(ByRef wt As WebTools, urlServeur As String, app As String, params As String, Optional ByVal l As String = "", Optional ByVal p As String = "", Optional ByVal msgAlert As Boolean = True) As String
+	Public Function webPlateform_Servercommunication(ByRef wt As WebTools, urlServeur As String, app As String, params As String, Optional ByVal login As String = "", Optional ByVal pwd As String = "", Optional ByVal msgAlert As Boolean = True) As String
 		Dim sR As String
 		Dim sUrl As String
-		Dim xmli As ExtraInfo = New ExtraInfo()
-		xmli.Separator = "&"
-		xmli.Total = params
+		Dim xParams As ExtraInfo = New ExtraInfo()
+		xParams.Separator = "&"
+		xParams.Total = params
 		Try
-			If l <> "" And p <> "" Then
-				If webPlateform_Connect(wt, urlServeur, l, p, msgAlert) = False Then Return ""
+			If login <> "" And pwd <> "" Then
+				If webPlateform_Connect(wt, urlServeur, login, pwd, msgAlert) = False Then Return ""
 			End If
 			sUrl = urlServeur
 			If sUrl.LastIndexOf("/") < sUrl.Length - 1 Then sUrl &= "/"
@@ -298,9 +298,9 @@ Module WebPlateforme
 	''' <param name="login">login</param>
 	''' <param name="pwd">mot de passe</param>
 	Public Function webPlateForm_downloadFile(ByVal wt As WebTools, url As String, saveFile As String, Optional ByVal params As String = "", Optional ByVal ecraseSiExisteDeja As Boolean = False, Optional ByVal login As String = "", Optional ByVal pwd As String = "") As String
-		Dim xmli As ExtraInfo = New ExtraInfo()
-		xmli.Separator = "&"
-		xmli.Total = params
+		Dim xParams As ExtraInfo = New ExtraInfo()
+		xParams.Separator = "&"
+		xParams.Total = params
 		Try
 			If login <> "" And pwd <> "" Then
 				If webPlateform_Connect(wt, url, login, pwd, False) = False Then Return ""
@@ -354,18 +354,18 @@ Module WebPlateforme
 	''' <param name="app">nom de l'application</param>
 	''' <param name="params">param à passer à la page : exemple : a=4092&f=73 ....</param>
 	''' <param name="fn">fichier à envoyer</param>
-	''' <param name="l">login</param>
-	''' <param name="p">mot de passe</param>
+	''' <param name="login">login</param>
+	''' <param name="pwd">mot de passe</param>
 	''' <param name="msgAlert">True si affichage des erreurs</param>
-	Public Function webPlateform_ServerSend(ByRef wt As WebTools, urlServeur As String, app As String, params As String, fn As String, Optional ByVal l As String = "", Optional ByVal p As String = "", Optional ByVal msgAlert As Boolean = True) As String
+	Public Function webPlateform_ServerSend(ByRef wt As WebTools, urlServeur As String, app As String, params As String, fn As String, Optional ByVal login As String = "", Optional ByVal pwd As String = "", Optional ByVal msgAlert As Boolean = True) As String
 		Dim sR As String
 		Dim sUrl As String
-		Dim xmli As ExtraInfo = New ExtraInfo()
-		xmli.Separator = "&"
-		xmli.Total = params
+		Dim xParams As ExtraInfo = New ExtraInfo()
+		xParams.Separator = "&"
+		xParams.Total = params
 		Try
-			If l <> "" And p <> "" Then
-				If webPlateform_Connect(wt, urlServeur, l, p, msgAlert) = False Then Return ""
+			If login <> "" And pwd <> "" Then
+				If webPlateform_Connect(wt, urlServeur, login, pwd, msgAlert) = False Then Return ""
 			End If
 			sUrl = urlServeur
 			If sUrl.LastIndexOf("/") < sUrl.Length - 1 Then sUrl &= "/"
