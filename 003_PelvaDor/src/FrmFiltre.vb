@@ -91,7 +91,7 @@ Public Class FrmFiltre
             resizeControl(LBL_Zone)
             resizeControl(LBL_Lieu)
 
-            resizeControl(Label1)
+            resizeControl(LBL_Element)
 
             resizeControl(CBX_Famille)
             resizeControl(CBX_Type)
@@ -157,7 +157,7 @@ Public Class FrmFiltre
 
             CBX_Site.Items.Clear()
             ' The blank first entry means "no site". Selecting index 0 clears the lower levels,
-            ' and getFiltre2 only filters on an index above 0.
+            ' and getFiltreSelection only filters on an index above 0.
             CBX_Site.Items.Add("")
 
             CBX_Famille.Items.Clear()
@@ -216,15 +216,15 @@ Public Class FrmFiltre
                 ' sits at index 0, getFiltre adds no family condition for it.
                 CBX_Famille.SelectedIndex = 0
                 infoSelected = CType(CBX_Famille.SelectedItem, ExtraInfo)
-                Dim strQuery2 As String
+                Dim strQueryTypes As String
 
                 If ValidOnly Then
-                    strQuery2 = "SELECT DISTINCT [TYPE] FROM [ELEMENTS] WHERE [TYPE] NOT NULL AND [VALID]='Y' AND [FAM]='" & Replace(infoSelected.Value("TAG"), "'", "''") & "' ORDER BY [TYPE] ASC"
+                    strQueryTypes = "SELECT DISTINCT [TYPE] FROM [ELEMENTS] WHERE [TYPE] NOT NULL AND [VALID]='Y' AND [FAM]='" & Replace(infoSelected.Value("TAG"), "'", "''") & "' ORDER BY [TYPE] ASC"
                 Else
-                    strQuery2 = "SELECT DISTINCT [TYPE] FROM [ELEMENTS] WHERE [TYPE] NOT NULL AND [FAM]='" & Replace(infoSelected.Value("TAG"), "'", "''") & "' ORDER BY [TYPE] ASC"
+                    strQueryTypes = "SELECT DISTINCT [TYPE] FROM [ELEMENTS] WHERE [TYPE] NOT NULL AND [FAM]='" & Replace(infoSelected.Value("TAG"), "'", "''") & "' ORDER BY [TYPE] ASC"
                 End If
 
-                If db.ExecuteSimpleSQL(strQuery2) IsNot Nothing Then
+                If db.ExecuteSimpleSQL(strQueryTypes) IsNot Nothing Then
 
                     Do While db.dr.Read
                         CBX_Type.Items.Add(CStr(db.dr.Item(0)))
@@ -239,16 +239,16 @@ Public Class FrmFiltre
                 CBX_Type.Visible = False
             End If
 
-            Dim strQuery4 As String
+            Dim strQuerySites As String
 
             If ValidOnly Then
                 ' NOTNULL is SQLite's alternate spelling of NOT NULL.
-                strQuery4 = "SELECT DISTINCT [SITE] FROM [ELEMENTS] WHERE [VALID]='Y' AND [SITE] NOTNULL ORDER BY [SITE] ASC"
+                strQuerySites = "SELECT DISTINCT [SITE] FROM [ELEMENTS] WHERE [VALID]='Y' AND [SITE] NOTNULL ORDER BY [SITE] ASC"
             Else
-                strQuery4 = "SELECT DISTINCT [SITE] FROM [ELEMENTS] WHERE [SITE] NOT NULL ORDER BY [SITE] ASC"
+                strQuerySites = "SELECT DISTINCT [SITE] FROM [ELEMENTS] WHERE [SITE] NOT NULL ORDER BY [SITE] ASC"
             End If
 
-            If db.ExecuteSimpleSQL(strQuery4) IsNot Nothing Then
+            If db.ExecuteSimpleSQL(strQuerySites) IsNot Nothing Then
 
                 Do While db.dr.Read
                     CBX_Site.Items.Add(CStr(db.dr.Item(0)))
@@ -289,7 +289,7 @@ Public Class FrmFiltre
     ''' item is ignored. TYPE is considered only when a family is selected. Quotes are doubled, so
     ''' O'Neil becomes 'O''Neil'.
     ''' </summary>
-    Function getFiltre2() As String
+    Function getFiltreSelection() As String
         Dim valideFiltre As String = ""
 
         'verifie si une famille de type est renseigné
@@ -493,7 +493,7 @@ Public Class FrmFiltre
             Exit Sub
         End If
 
-        Dim BaseVide As Boolean = False
+        Dim elementsTrouves As Boolean = False
 
         Dim valideFiltre As String
         valideFiltre = getFiltre()
@@ -517,7 +517,7 @@ Public Class FrmFiltre
 
             If db.dr.Read Then
                 If CInt(db.dr.Item(0)) > 0 Then
-                    BaseVide = True
+                    elementsTrouves = True
                 End If
             End If
             db.dr.Close()
@@ -526,7 +526,7 @@ Public Class FrmFiltre
         db.CloseConnexion()
         db = Nothing
 
-        If BaseVide Then
+        If elementsTrouves Then
             Me.DialogResult = Windows.Forms.DialogResult.OK
         Else
             MsgBox("Aucun élément de la base ne répond à ce filtre.", MsgBoxStyle.OkOnly, "Filtre trop fort!")
@@ -564,7 +564,7 @@ Public Class FrmFiltre
 
             ' on retire tout les types qui ne sont pas issus de la famille 
             CBX_Type.Items.Clear()
-            ' The blank first entry means "no type", consistent with getFiltre2 testing
+            ' The blank first entry means "no type", consistent with getFiltreSelection testing
             ' SelectedIndex > 0.
             CBX_Type.Items.Add("")
 
@@ -940,7 +940,7 @@ Public Class FrmFiltre
             Exit Sub
         End If
 
-        Dim BaseVide As Boolean = False
+        Dim elementsTrouves As Boolean = False
 
         Dim valideFiltre As String
         valideFiltre = getFiltre()
@@ -962,13 +962,13 @@ Public Class FrmFiltre
             valideFiltre = "SELECT COUNT([NUM]) FROM [ELEMENTS] WHERE " & valideFiltre
         End If
 
-        ' If the query fails, BaseVide stays False and the "no element" message is shown.
+        ' If the query fails, elementsTrouves stays False and the "no element" message is shown.
         If db.ExecuteSimpleSQL(valideFiltre) IsNot Nothing Then
 
 
             If db.dr.Read Then
                 If CInt(db.dr.Item(0)) > 0 Then
-                    BaseVide = True
+                    elementsTrouves = True
                 End If
             End If
             db.dr.Close()
@@ -977,7 +977,7 @@ Public Class FrmFiltre
         db.CloseConnexion()
         db = Nothing
 
-        If BaseVide Then
+        If elementsTrouves Then
             Me.DialogResult = Windows.Forms.DialogResult.OK
         Else
             MsgBox("Aucun élément de la base ne répond à ce filtre.", MsgBoxStyle.OkOnly, "Filtre trop fort!")
