@@ -11,7 +11,7 @@ Public Class AndroidSynchroTests
     Private ReadOnly dev As String = Path.Combine(racine, "dev")
 
     Public Sub New()
-        Dim bin As String = Path.Combine(Path.GetDirectoryName(GetType(AndroidSynchroTests).Assembly.Location), "..", "..", "..", "..", "001_AndroidSynchro", "src", "bin", "Debug")
+        Dim bin As String = Path.Combine(Path.GetDirectoryName(GetType(AndroidSynchroTests).Assembly.Location), "..", "..", "..", "..", "AndroidSynchro", "bin", "Debug")
         Directory.CreateDirectory(racine)
         Process.Start("cp", "-r """ & bin & """ """ & app & """").WaitForExit()
         For Each d As String In {"retour", "BDD", "ppcsys", "modelsr", "modelsm", "photos"}

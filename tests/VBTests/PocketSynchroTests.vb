@@ -12,7 +12,7 @@ Public Class PocketSynchroTests
     Private ReadOnly enfants As New List(Of Process)
 
     Public Sub New()
-        Dim bin As String = Path.Combine(Path.GetDirectoryName(GetType(PocketSynchroTests).Assembly.Location), "..", "..", "..", "..", "010_PocketSynchro", "src", "bin", "Debug")
+        Dim bin As String = Path.Combine(Path.GetDirectoryName(GetType(PocketSynchroTests).Assembly.Location), "..", "..", "..", "..", "PocketSynchro", "bin", "Debug")
         Directory.CreateDirectory(prog)
         For Each f As String In Directory.GetFiles(bin)
             File.Copy(f, Path.Combine(prog, Path.GetFileName(f)))
