@@ -23,16 +23,16 @@ Partial Class FrmMaintenance
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.PCB_Fermer = New System.Windows.Forms.Button()
-        Me.Panel2 = New System.Windows.Forms.Panel()
+        Me.PNL_Retour = New System.Windows.Forms.Panel()
         Me.PCB_DelRetour = New System.Windows.Forms.Button()
         Me.LBX_Retour = New System.Windows.Forms.ListBox()
         Me.LBL_Retour = New System.Windows.Forms.Label()
-        Me.Panel1 = New System.Windows.Forms.Panel()
+        Me.PNL_EnCours = New System.Windows.Forms.Panel()
         Me.PCB_DelEnCours = New System.Windows.Forms.Button()
         Me.LBX_EnCours = New System.Windows.Forms.ListBox()
         Me.LBL_EnCours = New System.Windows.Forms.Label()
-        Me.Panel2.SuspendLayout()
-        Me.Panel1.SuspendLayout()
+        Me.PNL_Retour.SuspendLayout()
+        Me.PNL_EnCours.SuspendLayout()
         Me.SuspendLayout()
         '
         'PCB_Fermer
@@ -45,15 +45,15 @@ Partial Class FrmMaintenance
         Me.PCB_Fermer.Text = "Fermer"
         Me.PCB_Fermer.UseVisualStyleBackColor = True
         '
-        'Panel2
+        'PNL_Retour
         '
-        Me.Panel2.Controls.Add(Me.PCB_DelRetour)
-        Me.Panel2.Controls.Add(Me.LBX_Retour)
-        Me.Panel2.Controls.Add(Me.LBL_Retour)
-        Me.Panel2.Location = New System.Drawing.Point(239, 3)
-        Me.Panel2.Name = "Panel2"
-        Me.Panel2.Size = New System.Drawing.Size(236, 182)
-        Me.Panel2.TabIndex = 4
+        Me.PNL_Retour.Controls.Add(Me.PCB_DelRetour)
+        Me.PNL_Retour.Controls.Add(Me.LBX_Retour)
+        Me.PNL_Retour.Controls.Add(Me.LBL_Retour)
+        Me.PNL_Retour.Location = New System.Drawing.Point(239, 3)
+        Me.PNL_Retour.Name = "PNL_Retour"
+        Me.PNL_Retour.Size = New System.Drawing.Size(236, 182)
+        Me.PNL_Retour.TabIndex = 4
         '
         'PCB_DelRetour
         '
@@ -88,15 +88,15 @@ Partial Class FrmMaintenance
         Me.LBL_Retour.TabIndex = 0
         Me.LBL_Retour.Text = "Bases de retour :"
         '
-        'Panel1
+        'PNL_EnCours
         '
-        Me.Panel1.Controls.Add(Me.PCB_DelEnCours)
-        Me.Panel1.Controls.Add(Me.LBX_EnCours)
-        Me.Panel1.Controls.Add(Me.LBL_EnCours)
-        Me.Panel1.Location = New System.Drawing.Point(4, 3)
-        Me.Panel1.Name = "Panel1"
-        Me.Panel1.Size = New System.Drawing.Size(233, 182)
-        Me.Panel1.TabIndex = 3
+        Me.PNL_EnCours.Controls.Add(Me.PCB_DelEnCours)
+        Me.PNL_EnCours.Controls.Add(Me.LBX_EnCours)
+        Me.PNL_EnCours.Controls.Add(Me.LBL_EnCours)
+        Me.PNL_EnCours.Location = New System.Drawing.Point(4, 3)
+        Me.PNL_EnCours.Name = "PNL_EnCours"
+        Me.PNL_EnCours.Size = New System.Drawing.Size(233, 182)
+        Me.PNL_EnCours.TabIndex = 3
         '
         'PCB_DelEnCours
         '
@@ -137,23 +137,23 @@ Partial Class FrmMaintenance
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(478, 214)
         Me.Controls.Add(Me.PCB_Fermer)
-        Me.Controls.Add(Me.Panel2)
-        Me.Controls.Add(Me.Panel1)
+        Me.Controls.Add(Me.PNL_Retour)
+        Me.Controls.Add(Me.PNL_EnCours)
         Me.Name = "FrmMaintenance"
         Me.Text = "Android Maintenance"
-        Me.Panel2.ResumeLayout(False)
-        Me.Panel2.PerformLayout()
-        Me.Panel1.ResumeLayout(False)
-        Me.Panel1.PerformLayout()
+        Me.PNL_Retour.ResumeLayout(False)
+        Me.PNL_Retour.PerformLayout()
+        Me.PNL_EnCours.ResumeLayout(False)
+        Me.PNL_EnCours.PerformLayout()
         Me.ResumeLayout(False)
 
     End Sub
     Friend WithEvents PCB_Fermer As System.Windows.Forms.Button
-    Friend WithEvents Panel2 As System.Windows.Forms.Panel
+    Friend WithEvents PNL_Retour As System.Windows.Forms.Panel
     Friend WithEvents PCB_DelRetour As System.Windows.Forms.Button
     Friend WithEvents LBX_Retour As System.Windows.Forms.ListBox
     Friend WithEvents LBL_Retour As System.Windows.Forms.Label
-    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents PNL_EnCours As System.Windows.Forms.Panel
     Friend WithEvents PCB_DelEnCours As System.Windows.Forms.Button
     Friend WithEvents LBX_EnCours As System.Windows.Forms.ListBox
     Friend WithEvents LBL_EnCours As System.Windows.Forms.Label

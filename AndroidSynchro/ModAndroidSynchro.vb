@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Threading
 
 
-Module Module1
+Module ModAndroidSynchro
 
     ''' <summary>
     ''' Class utilisée pour récupérer la configuration au format json de Android
