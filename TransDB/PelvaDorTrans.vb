@@ -151,7 +151,7 @@ Public Class PelvaDorTrans
     ''' for unknown names, are ignored.
     ''' </summary>
     Public Function cloneTable(ByVal sC As SQLiteConnection, ByVal dC As OleDbConnection) As Boolean
-        Dim dvskCMD As OleDbCommand
+        Dim cmd As OleDbCommand
         Dim schemaTable As DataTable
         Dim i As Integer
         Dim restrictions(3) As String
@@ -170,20 +170,20 @@ Public Class PelvaDorTrans
             tablename = schemaTable.Rows(i)("TABLE_NAME")
 
             Try
-                dvskCMD = dC.CreateCommand
-                dvskCMD.CommandText = SQLCreateTable(tablename, "ACCESS")
-                dvskCMD.ExecuteNonQuery()
+                cmd = dC.CreateCommand
+                cmd.CommandText = SQLCreateTable(tablename, "ACCESS")
+                cmd.ExecuteNonQuery()
             Catch ex As Exception
-                dvskCMD = Nothing
+                cmd = Nothing
             End Try
 
-            dvskCMD = Nothing
+            cmd = Nothing
         Next
 
     End Function
 
     Public Function cloneTable(ByVal sC As OleDbConnection, ByVal dC As SQLiteConnection) As Boolean
-        Dim dvskCMD As SQLiteCommand
+        Dim cmd As SQLiteCommand
         Dim schemaTable As DataTable
         Dim i As Integer
         Dim restrictions(3) As String
@@ -202,14 +202,14 @@ Public Class PelvaDorTrans
             tablename = schemaTable.Rows(i)("TABLE_NAME")
 
             Try
-                dvskCMD = dC.CreateCommand
-                dvskCMD.CommandText = SQLCreateTable(tablename, "SQLITE")
-                dvskCMD.ExecuteNonQuery()
+                cmd = dC.CreateCommand
+                cmd.CommandText = SQLCreateTable(tablename, "SQLITE")
+                cmd.ExecuteNonQuery()
             Catch ex As Exception
-                dvskCMD = Nothing
+                cmd = Nothing
             End Try
 
-            dvskCMD = Nothing
+            cmd = Nothing
         Next
 
     End Function
@@ -500,20 +500,19 @@ Public Class PelvaDorTrans
 
     End Function
     Public Function DBtoMDB2(ByVal sC As SQLiteConnection, ByVal dC As OleDbConnection) As String
-        Dim dvsklDBcmd As OleDbCommand
-        Dim dvsklDBdapt As OleDbDataAdapter
+        Dim mdbCmd As OleDbCommand
+        Dim mdbAdapt As OleDbDataAdapter
         Dim schemaTable As DataTable
         Dim i As Integer
         Dim NOMCOL As String
         Dim table As DataTable
         Dim j As Integer = 0
-        Dim dvskscmd As SQLiteCommand
-        Dim dvskDBAdapt As SQLiteDataAdapter
+        Dim dbAdapt As SQLiteDataAdapter
         Dim restrictions(3) As String
         Dim SrcFName As String
         Dim tgtTable As DataTable
         Dim ds1 As DataSet
-        Dim vdsk As DataSet
+        Dim ds As DataSet
         Dim olecb As OleDbCommandBuilder
 
 
@@ -529,37 +528,37 @@ Public Class PelvaDorTrans
         For i = 0 To schemaTable.Rows.Count - 1
             SrcFName = schemaTable.Rows(i)("TABLE_NAME")
 
-            vdsk = New DataSet("datasource")
+            ds = New DataSet("datasource")
             ' Table names are bracketed so that reserved words and names with spaces still parse.
-            dvskDBAdapt = New SQLiteDataAdapter("SELECT * from [" & SrcFName & "]", sC)
-            dvskDBAdapt.FillSchema(vdsk, SchemaType.Source, SrcFName)
-            dvskDBAdapt.Fill(vdsk, SrcFName)
+            dbAdapt = New SQLiteDataAdapter("SELECT * from [" & SrcFName & "]", sC)
+            dbAdapt.FillSchema(ds, SchemaType.Source, SrcFName)
+            dbAdapt.Fill(ds, SrcFName)
             ds1 = New DataSet("DataDestination")
-            ds1.Tables.Add(vdsk.Tables(0).Clone)
+            ds1.Tables.Add(ds.Tables(0).Clone)
             ' ELEMENTS and unknown tables are never copied by this method.
             If SrcFName <> "ELEMENTS" And SQLCreateTable(SrcFName, "ACCESS").Length > 0 Then
 
                 Try
-                    dvsklDBcmd = dC.CreateCommand
-                    dvsklDBcmd.CommandText = SQLCreateTable(SrcFName, "ACCESS")
-                    dvsklDBcmd.ExecuteNonQuery()
+                    mdbCmd = dC.CreateCommand
+                    mdbCmd.CommandText = SQLCreateTable(SrcFName, "ACCESS")
+                    mdbCmd.ExecuteNonQuery()
 
                 Catch ex As Exception
-                    dvsklDBcmd = Nothing
+                    mdbCmd = Nothing
                 End Try
 
-                dvsklDBcmd = Nothing
-                dvsklDBdapt = New OleDbDataAdapter("SELECT * from [" & SrcFName & "]", dC)
-                olecb = New OleDbCommandBuilder(dvsklDBdapt)
-                dvsklDBdapt.InsertCommand = olecb.GetInsertCommand()
+                mdbCmd = Nothing
+                mdbAdapt = New OleDbDataAdapter("SELECT * from [" & SrcFName & "]", dC)
+                olecb = New OleDbCommandBuilder(mdbAdapt)
+                mdbAdapt.InsertCommand = olecb.GetInsertCommand()
 
                 ' Rows already in the destination are loaded too, but they stay Unchanged, so
                 ' Update does not write them again.
-                dvsklDBdapt.FillSchema(ds1, SchemaType.Source, SrcFName)
-                dvsklDBdapt.Fill(ds1, SrcFName)
+                mdbAdapt.FillSchema(ds1, SchemaType.Source, SrcFName)
+                mdbAdapt.Fill(ds1, SrcFName)
 
                 tgtTable = ds1.Tables(0)
-                table = vdsk.Tables(0)
+                table = ds.Tables(0)
 
                 For j = 0 To table.Rows.Count - 1
 
@@ -572,7 +571,7 @@ Public Class PelvaDorTrans
 
                 Try
 
-                    j = dvsklDBdapt.Update(ds1, SrcFName)
+                    j = mdbAdapt.Update(ds1, SrcFName)
 
                 Catch ex1 As Exception
                 End Try
@@ -590,17 +589,17 @@ Public Class PelvaDorTrans
     ''' fails.
     ''' </summary>
     Public Function DBtoMDB(ByVal sC As SQLiteConnection, ByVal dC As OleDbConnection) As Boolean
-        Dim dvsklDBcmd As OleDbCommand
-        Dim dvsklDBdapt As OleDbDataAdapter
+        Dim mdbCmd As OleDbCommand
+        Dim mdbAdapt As OleDbDataAdapter
         Dim schemaTable As DataTable
         Dim i As Integer
         Dim table As DataTable
         Dim j As Integer = 0
-        Dim dvskDBAdapt As SQLiteDataAdapter
+        Dim dbAdapt As SQLiteDataAdapter
         Dim restrictions(3) As String
         Dim SrcFName As String
         Dim srcTable As DataTable
-        Dim vdsk As DataSet
+        Dim ds As DataSet
         Dim olecb As OleDbCommandBuilder
         Dim SQLText As String
         Dim ELEMENTSSQLelm As String
@@ -637,26 +636,26 @@ Public Class PelvaDorTrans
                 ' A failed CREATE, for example because the table already exists, is ignored. The
                 ' rows are then added to whatever table is there.
                 Try
-                    dvsklDBcmd = dC.CreateCommand
-                    dvsklDBcmd.CommandText = SQLText
-                    dvsklDBcmd.ExecuteNonQuery()
+                    mdbCmd = dC.CreateCommand
+                    mdbCmd.CommandText = SQLText
+                    mdbCmd.ExecuteNonQuery()
 
                 Catch ex As Exception
-                    dvsklDBcmd = Nothing
+                    mdbCmd = Nothing
                 End Try
-                dvsklDBcmd = Nothing
+                mdbCmd = Nothing
 
                 srcTable = New DataTable(SrcFName)
-                dvskDBAdapt = New SQLiteDataAdapter("SELECT " & SQLSelect(SrcFName, "SQLITE") & " from [" & SrcFName & "]", sC)
-                dvskDBAdapt.Fill(srcTable)
-                vdsk = New DataSet("Data")
-                dvsklDBdapt = New OleDbDataAdapter("SELECT " & SQLSelect(SrcFName, "ACCESS") & " from [" & SrcFName & "]", dC)
-                olecb = New OleDbCommandBuilder(dvsklDBdapt)
-                dvsklDBdapt.InsertCommand = olecb.GetInsertCommand()
-                dvsklDBdapt.FillSchema(vdsk, SchemaType.Source, SrcFName)
-                dvsklDBdapt.Fill(vdsk, SrcFName)
+                dbAdapt = New SQLiteDataAdapter("SELECT " & SQLSelect(SrcFName, "SQLITE") & " from [" & SrcFName & "]", sC)
+                dbAdapt.Fill(srcTable)
+                ds = New DataSet("Data")
+                mdbAdapt = New OleDbDataAdapter("SELECT " & SQLSelect(SrcFName, "ACCESS") & " from [" & SrcFName & "]", dC)
+                olecb = New OleDbCommandBuilder(mdbAdapt)
+                mdbAdapt.InsertCommand = olecb.GetInsertCommand()
+                mdbAdapt.FillSchema(ds, SchemaType.Source, SrcFName)
+                mdbAdapt.Fill(ds, SrcFName)
 
-                table = vdsk.Tables(0)
+                table = ds.Tables(0)
 
                 If SrcFName = "ELEMENTS" Then
                     initDBColsElement(sC)
@@ -717,9 +716,9 @@ Public Class PelvaDorTrans
                         Next
 
                         Try
-                            dvsklDBcmd = dC.CreateCommand
-                            dvsklDBcmd.CommandText = ELEMENTSSQLelm
-                            dvsklDBcmd.ExecuteNonQuery()
+                            mdbCmd = dC.CreateCommand
+                            mdbCmd.CommandText = ELEMENTSSQLelm
+                            mdbCmd.ExecuteNonQuery()
 
                         Catch ex2 As Exception
                             DBtoMDB = False
@@ -731,7 +730,7 @@ Public Class PelvaDorTrans
 
                     Next
                 Else
-                    table = vdsk.Tables(0)
+                    table = ds.Tables(0)
 
                     For j = 0 To srcTable.Rows.Count - 1
 
@@ -742,8 +741,8 @@ Public Class PelvaDorTrans
 
                     Try
 
-                        j = dvsklDBdapt.Update(vdsk, SrcFName)
-                        dvsklDBdapt = Nothing
+                        j = mdbAdapt.Update(ds, SrcFName)
+                        mdbAdapt = Nothing
                     Catch ex1 As Exception
                         DBtoMDB = False
                         ' This leaves the table loop, so no table after the failing one is copied.
@@ -754,8 +753,8 @@ Public Class PelvaDorTrans
 
                 srcTable = Nothing
                 table = Nothing
-                dvsklDBdapt = Nothing
-                dvskDBAdapt = Nothing
+                mdbAdapt = Nothing
+                dbAdapt = Nothing
                 olecb = Nothing
             End If
         Next
@@ -764,17 +763,17 @@ Public Class PelvaDorTrans
 
     End Function
     Public Function DBtoMDBODBC(ByVal sC As SQLiteConnection, ByVal dC As Odbc.OdbcConnection) As String
-        Dim dvsklDBcmd As Odbc.OdbcCommand
-        Dim dvsklDBdapt As Odbc.OdbcDataAdapter
+        Dim mdbCmd As Odbc.OdbcCommand
+        Dim mdbAdapt As Odbc.OdbcDataAdapter
         Dim dtm As DataTable
         Dim i As Integer
         Dim table As DataTable
         Dim j As Integer = 0
-        Dim dvskDBAdapt As SQLiteDataAdapter
+        Dim dbAdapt As SQLiteDataAdapter
         Dim restrictions(3) As String
         Dim SrcFName As String
         Dim srcTable As DataTable
-        Dim vdsk As DataSet
+        Dim ds As DataSet
         Dim olecb As Odbc.OdbcCommandBuilder
         Dim ELEMENTSSQLelm As String
 
@@ -794,30 +793,30 @@ Public Class PelvaDorTrans
             If SrcFName = "ELEMENTS" Then initDBColsElement(sC)
 
             Try
-                dvsklDBcmd = dC.CreateCommand
-                dvsklDBcmd.CommandText = SQLCreateTable(SrcFName, "ACCESS")
-                dvsklDBcmd.ExecuteNonQuery()
+                mdbCmd = dC.CreateCommand
+                mdbCmd.CommandText = SQLCreateTable(SrcFName, "ACCESS")
+                mdbCmd.ExecuteNonQuery()
 
             Catch ex As Exception
-                dvsklDBcmd = Nothing
+                mdbCmd = Nothing
             End Try
 
-            dvsklDBcmd = Nothing
+            mdbCmd = Nothing
 
             srcTable = New DataTable(SrcFName)
-            dvskDBAdapt = New SQLiteDataAdapter("SELECT " & SQLSelect(SrcFName, "SQLITE") & " from [" & SrcFName & "]", sC)
-            dvskDBAdapt.Fill(srcTable)
-            vdsk = New DataSet("Data")
-            dvsklDBdapt = New Odbc.OdbcDataAdapter("SELECT " & SQLSelect(SrcFName, "ACCESS") & " from [" & SrcFName & "]", dC)
-            olecb = New Odbc.OdbcCommandBuilder(dvsklDBdapt)
+            dbAdapt = New SQLiteDataAdapter("SELECT " & SQLSelect(SrcFName, "SQLITE") & " from [" & SrcFName & "]", sC)
+            dbAdapt.Fill(srcTable)
+            ds = New DataSet("Data")
+            mdbAdapt = New Odbc.OdbcDataAdapter("SELECT " & SQLSelect(SrcFName, "ACCESS") & " from [" & SrcFName & "]", dC)
+            olecb = New Odbc.OdbcCommandBuilder(mdbAdapt)
             If SrcFName = "ELEMENTS" Then
-                dvsklDBcmd = olecb.GetInsertCommand
+                mdbCmd = olecb.GetInsertCommand
             End If
-            dvsklDBdapt.InsertCommand = dvsklDBcmd
-            dvsklDBdapt.FillSchema(vdsk, SchemaType.Source, SrcFName)
-            dvsklDBdapt.Fill(vdsk, SrcFName)
+            mdbAdapt.InsertCommand = mdbCmd
+            mdbAdapt.FillSchema(ds, SchemaType.Source, SrcFName)
+            mdbAdapt.Fill(ds, SrcFName)
 
-            table = vdsk.Tables(0)
+            table = ds.Tables(0)
 
             If SrcFName = "ELEMENTS" Then
                 table.Columns(0).AutoIncrement = True
@@ -837,7 +836,7 @@ Public Class PelvaDorTrans
 
 
             Else
-                table = vdsk.Tables(0)
+                table = ds.Tables(0)
 
                 For j = 0 To srcTable.Rows.Count - 1
                     table.ImportRow(srcTable.Rows(j))
@@ -849,8 +848,8 @@ Public Class PelvaDorTrans
 
             Try
 
-                j = dvsklDBdapt.Update(vdsk, SrcFName)
-                dvsklDBdapt = Nothing
+                j = mdbAdapt.Update(ds, SrcFName)
+                mdbAdapt = Nothing
             Catch ex2 As Exception
                 ' The message of the last failed table is returned; Nothing means every table was copied.
                 DBtoMDBODBC = ex2.Message
@@ -867,9 +866,9 @@ Public Class PelvaDorTrans
     ''' table whose Update fails.
     ''' </summary>
     Public Function MDBtoDB(ByVal sC As OleDbConnection, ByVal dC As SQLiteConnection) As Boolean
-        Dim dvskcmd As SQLiteCommand
-        Dim dvskAdapt As SQLiteDataAdapter
-        Dim dvskoleAdapt As OleDbDataAdapter
+        Dim cmd As SQLiteCommand
+        Dim dbAdapt As SQLiteDataAdapter
+        Dim mdbAdapt As OleDbDataAdapter
         Dim table As DataTable
 
         Dim schemaTable As DataTable
@@ -878,7 +877,7 @@ Public Class PelvaDorTrans
         Dim restrictions(3) As String
         Dim SrcFName As String
         Dim tgtTable As DataTable
-        Dim vdsk As DataSet
+        Dim ds As DataSet
         Dim olecb As SQLiteCommandBuilder
 
         MDBtoDB = True
@@ -901,26 +900,26 @@ Public Class PelvaDorTrans
             End If
 
             Try
-                dvskcmd = dC.CreateCommand
-                dvskcmd.CommandText = SQLCreateTable(SrcFName, "SQLITE")
+                cmd = dC.CreateCommand
+                cmd.CommandText = SQLCreateTable(SrcFName, "SQLITE")
 
-                dvskcmd.ExecuteNonQuery()
+                cmd.ExecuteNonQuery()
             Catch ex As Exception
-                dvskcmd = Nothing
+                cmd = Nothing
             End Try
-            dvskcmd = Nothing
+            cmd = Nothing
 
             table = New DataTable(SrcFName)
-            dvskoleAdapt = New OleDbDataAdapter("SELECT " & SQLSelect(SrcFName, "ACCESS") & " from [" & SrcFName & "]", sC)
-            dvskoleAdapt.Fill(table)
-            vdsk = New DataSet("Data")
-            dvskAdapt = New SQLiteDataAdapter("SELECT " & SQLSelect(SrcFName, "SQLITE") & " from [" & SrcFName & "]", dC)
-            olecb = New SQLiteCommandBuilder(dvskAdapt)
-            dvskAdapt.InsertCommand = olecb.GetInsertCommand()
-            dvskAdapt.FillSchema(vdsk, SchemaType.Source, SrcFName)
-            dvskAdapt.Fill(vdsk, SrcFName)
+            mdbAdapt = New OleDbDataAdapter("SELECT " & SQLSelect(SrcFName, "ACCESS") & " from [" & SrcFName & "]", sC)
+            mdbAdapt.Fill(table)
+            ds = New DataSet("Data")
+            dbAdapt = New SQLiteDataAdapter("SELECT " & SQLSelect(SrcFName, "SQLITE") & " from [" & SrcFName & "]", dC)
+            olecb = New SQLiteCommandBuilder(dbAdapt)
+            dbAdapt.InsertCommand = olecb.GetInsertCommand()
+            dbAdapt.FillSchema(ds, SchemaType.Source, SrcFName)
+            dbAdapt.Fill(ds, SrcFName)
 
-            tgtTable = vdsk.Tables(0)
+            tgtTable = ds.Tables(0)
 
             For j = 0 To table.Rows.Count - 1
                 tgtTable.ImportRow(table.Rows(j))
@@ -928,7 +927,7 @@ Public Class PelvaDorTrans
                 tgtTable.Rows(tgtTable.Rows.Count - 1).SetAdded()
             Next
             Try
-                j = dvskAdapt.Update(vdsk, SrcFName)
+                j = dbAdapt.Update(ds, SrcFName)
             Catch ex1 As Exception
                 MDBtoDB = False
                 ' Leaves the table loop at the first failed Update, so later tables are not copied
@@ -938,8 +937,8 @@ Public Class PelvaDorTrans
 
             table = Nothing
             tgtTable = Nothing
-            dvskAdapt = Nothing
-            dvskoleAdapt = Nothing
+            dbAdapt = Nothing
+            mdbAdapt = Nothing
             olecb = Nothing
         Next
         schemaTable = Nothing
