@@ -655,6 +655,8 @@ Partial Public Class FrmMain
     Private Sub Gestion_TOUREFF()
 
 
+        'Revision 1.7.5 
+        'ajette du controle en reliation avec Supprimer élément et famille/type
         If element(GetIndexOfChamps("TOUREFF")).IndexOf("S") >= 0 Then
             ' In TOUREFF, S ticks CHK_Supprimer and A enables PCB_FamilleType. This A is unrelated
             ' to the A in OPAUTOR. TOUREFF also drives the B exclusion and the X test in
